@@ -76,7 +76,7 @@ Public Class WizardProcessor
     ''' <returns>An instance of WizardPage to go to next, or Nothing if there should be no change to the page (may be due to an error)</returns>
     ''' <remarks></remarks>
     Public Overridable Function HandlePageChange(ByVal WizardID As Long, ByVal CurrentPageCode As String, ByVal GE As ZalleviaGenericEntityBase, ByVal Type As WizardPage.PageMovementType, ByRef Result As WizardPageResult, ByVal AllowGUI As Boolean, ByVal ParamArray SelectedItems() As Object) As WizardPage
-        Return HandlePageChange(Me.MetadataCache.Wizard(WizardID, False), CurrentPageCode, GE, Type, Result, AllowGUI, SelectedItems)
+        Return HandlePageChange(Me.MetadataCache.Wizards(WizardID, False), CurrentPageCode, GE, Type, Result, AllowGUI, SelectedItems)
     End Function
     ''' <summary>
     ''' Primary logic called by the Wizard UI to determine what page and how to proceed when a page change is requested through
@@ -92,7 +92,7 @@ Public Class WizardProcessor
     ''' <remarks></remarks>
     Public Overridable Function HandlePageChange(ByVal WizardID As Long, ByVal CurrentPageCode As String, ByVal GE As ZalleviaGenericEntityBase, ByVal Type As WizardPage.PageMovementType, ByRef Result As WizardPageResult) As WizardPage
         ' This overload passes no selected items and allows the GUI event.
-        Return HandlePageChange(Me.MetadataCache.Wizard(WizardID, False), CurrentPageCode, GE, Type, Result)
+        Return HandlePageChange(Me.MetadataCache.Wizards(WizardID, False), CurrentPageCode, GE, Type, Result)
     End Function
 
 
@@ -160,7 +160,7 @@ Public Class WizardProcessor
     ''' <returns>An instance of WizardPage to go to next, or Nothing if there should be no change to the page (may be due to an error)</returns>
     ''' <remarks></remarks>
     Public Overridable Function HandlePageChange(ByVal WizardID As Long, ByVal CurrentPageID As Long, ByVal GE As ZalleviaGenericEntityBase, ByVal Type As WizardPage.PageMovementType, ByRef Result As WizardPageResult) As WizardPage
-        Return HandlePageChange(Me.MetadataCache.Wizard(WizardID, False), CurrentPageID, GE, Type, Result)
+        Return HandlePageChange(Me.MetadataCache.Wizards(WizardID, False), CurrentPageID, GE, Type, Result)
     End Function
 
     ''' <summary>

@@ -1,11 +1,11 @@
-
+Namespace BoundControls
 '''<summary>
 '''  A strongly-typed resource class, for looking up localized strings, etc.
 '''</summary>
 <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "2.0.0.0"),  _
  Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
  Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()>  _
-Friend Class DataControlStrings
+Friend Class DataControlResourceString
     
     Private Shared resourceMan As Global.System.Resources.ResourceManager
     
@@ -23,7 +23,7 @@ Friend Class DataControlStrings
     Friend Shared ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
         Get
             If Object.ReferenceEquals(resourceMan, Nothing) Then
-                Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Zallevia.Framework.WindowsControls.DataControlStrings", GetType(DataControlStrings).Assembly)
+                Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Zallevia.Framework.WindowsControls.DataControlStrings", GetType(DataControlResourceString).Assembly)
                 resourceMan = temp
             End If
             Return resourceMan
@@ -278,3 +278,4 @@ Friend Class DataControlStrings
         End Get
     End Property
 End Class
+End Namespace

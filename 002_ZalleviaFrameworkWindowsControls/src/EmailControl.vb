@@ -98,7 +98,7 @@ Partial Public Class EmailControl
 
 #Region "Public Methods"
 
-    Protected Overrides Sub OnFormComponentConfig(ByVal FormTemplateContext As Zallevia.Framework.BusinessLogic.GenericEntity.ZalleviaFormTemplateContext)
+    Protected Overrides Sub OnFormComponentConfig(ByVal FormTemplateContext As ZalleviaFormTemplateContext)
         MyBase.OnFormComponentConfig(FormTemplateContext)
 
         Configure(FormTemplateContext)

@@ -1,7 +1,8 @@
+Namespace BoundControls
 <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "2.0.0.0"), _
  Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
  Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()> _
-Friend Class ExceptionStrings
+Friend Class ExceptionResourceString
 
     Private Shared resourceMan As Global.System.Resources.ResourceManager
 
@@ -16,12 +17,17 @@ Friend Class ExceptionStrings
     Friend Shared ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
         Get
             If Object.ReferenceEquals(resourceMan, Nothing) Then
-                Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Zallevia.Framework.WindowsControls.ExceptionStrings", GetType(ExceptionStrings).Assembly)
+                Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Zallevia.Framework.WindowsControls.ExceptionStrings", GetType(ExceptionResourceString).Assembly)
                 resourceMan = temp
             End If
             Return resourceMan
         End Get
     End Property
+
+    ''' <summary>The text stored under the key, or the key itself when there is none.</summary>
+    Friend Shared Function GetString(ByVal Name As String) As String
+        Return If(ResourceManager.GetString(Name, resourceCulture), Name)
+    End Function
 
     <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
     Friend Shared Property Culture() As Global.System.Globalization.CultureInfo
@@ -94,3 +100,4 @@ Friend Class ExceptionStrings
     End Property
 
 End Class
+End Namespace

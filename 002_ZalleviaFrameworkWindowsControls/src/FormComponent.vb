@@ -401,7 +401,7 @@ Public Class FormComponent
     ''' <summary>
     ''' Returns the Context object available to this component.
     ''' </summary>
-    Protected Overridable ReadOnly Property FormTemplateContext() As ZalleviaFormTemplateContext
+    Protected Overridable ReadOnly Property FormTemplateContext() As ZalleviaFormTemplateContext Implements IFormComponent.FormTemplateContext
         Get
             ' Nothing until the first configuration call.
             FormTemplateContext = m_oFormTemplateContext

@@ -9,7 +9,7 @@ Imports Zallevia.Framework.BusinessLogic
 ''' Allows a collection of options to be presented similar to a radio button group.
 ''' </summary>
 Public Class GroupedOptions
-    Inherits GroupBox
+    Inherits System.Windows.Forms.GroupBox
     Implements IFormComponent
 
 #Region " Class Level Variables "
@@ -351,7 +351,7 @@ Public Class GroupedOptions
     ''' The context is stored first so the Text and Options setters below can translate. Style
     ''' is set before Options so the new buttons are placed once, in the right layout.
     ''' </summary>
-    Public Sub FormComponentConfig(ByVal FormTemplateContext As Zallevia.Framework.BusinessLogic.ZalleviaFormTemplateContext) Implements IFormComponent.FormComponentConfig
+    Public Sub FormComponentConfig(ByVal FormTemplateContext As ZalleviaFormTemplateContext) Implements IFormComponent.FormComponentConfig
         m_oFormTemplateContext = FormTemplateContext
         Try
             ' IsDefined accepts a name only in exact case, or an Int32 value. A missing
@@ -370,7 +370,7 @@ Public Class GroupedOptions
         Me.Options = Convert.ToString(FormTemplateContext.Properties("Options"))
     End Sub
 
-    Public ReadOnly Property FormTemplateContext() As ZalleviaFormTemplateContext
+    Public ReadOnly Property FormTemplateContext() As ZalleviaFormTemplateContext Implements IFormComponent.FormTemplateContext
         Get
             Return m_oFormTemplateContext
         End Get

@@ -73,6 +73,7 @@ Public Interface IFormComponent
     ''' </summary>
     ''' <param name="FormTemplateContext">The Parent form</param>
     Sub FormComponentConfig(ByVal FormTemplateContext As ZalleviaFormTemplateContext)
+    ReadOnly Property FormTemplateContext() As ZalleviaFormTemplateContext
 
     ''' <summary>
     ''' Control reports that it has gotten focus

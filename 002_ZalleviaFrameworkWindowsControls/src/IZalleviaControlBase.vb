@@ -76,6 +76,8 @@ Public Interface IZalleviaDataFieldControlBase
     ''' m_strFieldName will be set to the field name
     ''' </value>
     Property DataField() As String
+    ''' <summary>The field's value as the control shows it.</summary>
+    Property Value() As Object
     ''' <summary>
     ''' Read, Edit and Required have no setter here, so consumers can only query them and each
     ''' implementer decides how they are set.

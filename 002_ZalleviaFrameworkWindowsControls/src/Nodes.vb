@@ -20,7 +20,7 @@ Friend NotInheritable Class NodeCollection
             Return CType(m_Nodes(CStr(ID)), Node)
         End Get
     End Property
-    Friend Shared ReadOnly Property HashCode(ByVal Code As Integer) As Node
+    Friend Shared ReadOnly Property HashNode(ByVal Code As Integer) As Node
         Get
             Return CType(m_HashCode(CStr(Code)), Node)
         End Get

@@ -139,7 +139,7 @@ Public Class ZalleviaActiveButton
         End If
     End Sub
 
-    Public ReadOnly Property FormTemplateContext() As Zallevia.Framework.Application.ZalleviaFormTemplateContext
+    Public ReadOnly Property FormTemplateContext() As ZalleviaFormTemplateContext Implements IFormComponent.FormTemplateContext
         Get
             Return m_oFormTemplateContext
         End Get

@@ -443,7 +443,7 @@ Public Class ZalleviaControlBase
         Me.FormComponentConfig(FormTemplateContext)
     End Sub
 
-    ReadOnly Property FormTemplateContext() As ZalleviaFormTemplateContext
+    ReadOnly Property FormTemplateContext() As ZalleviaFormTemplateContext Implements IFormComponent.FormTemplateContext
         Get
             ' With no stored context and no DataControl, each call returns a new empty
             ' context. Anything set on it is not kept.

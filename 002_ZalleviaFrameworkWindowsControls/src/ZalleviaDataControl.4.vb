@@ -15,7 +15,6 @@ Partial Public Class ZalleviaDataControl
 
 #Region "Local Variables"
 
-    Private WithEvents Notes As frmNotes
 
 #End Region
 
@@ -403,7 +402,7 @@ Partial Public Class ZalleviaDataControl
     Private Sub ReadControl()
         Dim oTI As IFormComponent
         For Each oTI In Me.BoundControls
-            oTI.Control.Refresh()
+            oTI.Refresh()
         Next
     End Sub
 

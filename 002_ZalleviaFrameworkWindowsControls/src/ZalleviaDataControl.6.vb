@@ -459,12 +459,6 @@ Partial Public Class ZalleviaDataControl
     End Sub
 
 
-#Region "custom events"
-    Public Delegate Sub BeforeDisplayHelpEventHandler(ByRef Cancel As Boolean)
-    Public Delegate Sub AfterDisplayHelpEventHandler()
-
-#End Region
-
 #Region "GEChanged() event"
     Protected Overridable Sub GEChanged(ByVal e As ZalleviaFormTemplateContext.GEChangedArgs)
         ' Button states are updated before the warning handler moves to the new GE.

@@ -422,7 +422,7 @@ Public Class ZalleviaDataFieldControlBase
 
 #Region " Must Be Implemented By Derived Classes "
 
-	Public Overridable Property Value() As Object
+	Public Overridable Property Value() As Object Implements IZalleviaDataFieldControlBase.Value
 		Get
 			' The base getter always returns Nothing; derived controls supply the real value.
 			' The setter here only tracks m_oOldValue and raises ValueChanged.
@@ -674,7 +674,7 @@ Public Class ZalleviaDataFieldControlBase
        ''' Overrides the ConfigHelp() message of the base class to provide field specific help
        ''' </summary>
        ''' <param name="FTC">The Form template context to use</param>
-       Protected Overrides Sub ConfigHelp(ByVal FTC As Framework.BusinessLogic.GenericEntity.ZalleviaFormTemplateContext)
+       Protected Overrides Sub ConfigHelp(ByVal FTC As ZalleviaFormTemplateContext)
            ' Field help text is built only when FieldHelp is Nothing.
            If FieldHelp Is Nothing Then
                'Call the base class implementation to get the control level help
@@ -1102,7 +1102,7 @@ Public Class ZalleviaDataFieldControlBase
 		Dim sPrefix As String
            Dim iPos As Integer
 		Select Case Me.ExtendedType
-			Case ExtendedType.PostalCity
+			Case ExtendedType.City
 				' A prefix is taken only when "city" does not start the name (index > 0).
 				' "ShipCity" gives the prefix "Ship" and the filter "Entity|ShipCity". Plain
 				' "City" leaves sPrefix Nothing, and concatenating Nothing gives
@@ -1114,7 +1114,7 @@ Public Class ZalleviaDataFieldControlBase
 				' keys LookupPostalInfo builds for the same field, or this control never
 				' receives the looked-up value.
 				m_sMessageFilter = FormTemplateContext.GE.EntityName & "|" & sPrefix & "City"
-			Case ExtendedType.PostalState
+			Case ExtendedType.State
                    ' "stateprovince" is tested before "state" because "state" also occurs inside
                    ' it. Testing "state" first would turn "HomeStateProvince" into the filter
                    ' "Entity|HomeState", which never matches the "StateProvince" messages
@@ -1131,22 +1131,22 @@ Public Class ZalleviaDataFieldControlBase
                        End If
                        m_sMessageFilter = FormTemplateContext.GE.EntityName & "|" & sPrefix & "State"
                    End If
-               Case ExtendedType.PostalCounty
+               Case ExtendedType.County
 				If Me.DataField.ToLower().IndexOf("county") > 0 Then
 					sPrefix = Me.DataField.Substring(0, Me.DataField.ToLower().IndexOf("county"))
 				End If
 				m_sMessageFilter = FormTemplateContext.GE.EntityName & "|" & sPrefix & "County"
-			Case ExtendedType.PostalCountry
+			Case ExtendedType.Country
 				If Me.DataField.ToLower().IndexOf("country") > 0 Then
 					sPrefix = Me.DataField.Substring(0, Me.DataField.ToLower().IndexOf("country"))
 				End If
 				m_sMessageFilter = FormTemplateContext.GE.EntityName & "|" & sPrefix & "Country"
-			Case ExtendedType.PostalUSCongressional
+			Case ExtendedType.USCongress
 				If Me.DataField.ToLower().IndexOf("uscongress") > 0 Then
 					sPrefix = Me.DataField.Substring(0, Me.DataField.ToLower().IndexOf("uscongress"))
 				End If
 				m_sMessageFilter = FormTemplateContext.GE.EntityName & "|" & sPrefix & "USCongress"
-			Case ExtendedType.PhoneAreaCode
+			Case ExtendedType.AreaCode
 				If Me.DataField.ToLower().IndexOf("areacode") > 0 Then
 					sPrefix = Me.DataField.Substring(0, Me.DataField.ToLower().IndexOf("areacode"))
 				End If
@@ -1172,7 +1172,7 @@ Public Class ZalleviaDataFieldControlBase
 						Value = CStr(FormTemplateContext.GE.GetValue(DataField))
 					End If
 				End If
-			Case ExtendedType.PostalCountry
+			Case ExtendedType.Country
 				FormTemplateContext.GE.SetValue(DataField, Value)
 		End Select
 		'Now reset new value flag
