@@ -392,7 +392,7 @@ Public Class FormComponent
 
 #Region "IFormComponent implementation"
 
-    Protected Overridable ReadOnly Property Control() As Control
+    Protected Overridable ReadOnly Property Control() As Control Implements IFormComponent.Control
         Get
             Return Me
         End Get

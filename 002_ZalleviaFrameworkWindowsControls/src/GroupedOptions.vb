@@ -339,7 +339,7 @@ Public Class GroupedOptions
 
     Private Event FormComponentClick As IFormComponent.ClickEventHandler Implements IFormComponent.Click
 
-    Public ReadOnly Property Control() As System.Windows.Forms.Control
+    Public ReadOnly Property Control() As System.Windows.Forms.Control Implements IFormComponent.Control
         Get
             Return Me
         End Get

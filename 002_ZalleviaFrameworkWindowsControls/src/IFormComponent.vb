@@ -74,6 +74,7 @@ Public Interface IFormComponent
     ''' <param name="FormTemplateContext">The Parent form</param>
     Sub FormComponentConfig(ByVal FormTemplateContext As ZalleviaFormTemplateContext)
     ReadOnly Property FormTemplateContext() As ZalleviaFormTemplateContext
+    ReadOnly Property Control() As Control
 
     ''' <summary>
     ''' Control reports that it has gotten focus

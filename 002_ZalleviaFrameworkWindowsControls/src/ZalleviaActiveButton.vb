@@ -119,7 +119,7 @@ Public Class ZalleviaActiveButton
         RaiseEvent LostFocus(Me, e)
     End Sub
 
-    Public ReadOnly Property Control() As System.Windows.Forms.Control
+    Public ReadOnly Property Control() As System.Windows.Forms.Control Implements IFormComponent.Control
         Get
             Return Me
         End Get

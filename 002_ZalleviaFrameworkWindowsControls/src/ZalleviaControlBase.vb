@@ -373,7 +373,7 @@ Public Class ZalleviaControlBase
     ''' <summary>
     ''' This returns the wrapper itself, not InternalControl.
     ''' </summary>
-    Public ReadOnly Property Control() As Control
+    Public ReadOnly Property Control() As Control Implements IFormComponent.Control
         Get
             Return Me
         End Get

@@ -402,7 +402,7 @@ Partial Public Class ZalleviaDataControl
     Private Sub ReadControl()
         Dim oTI As IFormComponent
         For Each oTI In Me.BoundControls
-            oTI.Refresh()
+            oTI.Control.Refresh()
         Next
     End Sub
 
