@@ -1,0 +1,55 @@
+Imports Zallevia.Framework.Application
+Imports Zallevia.Framework.DataServices
+
+Namespace BusinessLogic
+
+    ''' <summary>A command of the user interface (a row of Commands), e.g. DATACONTROL_SAVE, with its culture strings.</summary>
+    Public Class CommandMetaData
+        Public ReadOnly Property ID As Long
+        Public ReadOnly Property Name As String
+        ''' <summary>The culture string of the command's caption; 0 for none.</summary>
+        Public ReadOnly Property CultureStringID As Long
+        ''' <summary>The culture string of the command's tooltip; 0 for none.</summary>
+        Public ReadOnly Property ToolTipCultureStringID As Long
+
+        Friend Sub New(ByVal Row As DataRow)
+            ID = Number(Row("ID"))
+            Name = Text(Row("Name"))
+            CultureStringID = Number(Row("CultureStringID"))
+            ToolTipCultureStringID = Number(Row("ToolTipCultureStringID"))
+        End Sub
+    End Class
+
+    ''' <summary>The commands of a database, read once and shared by every application of that database.</summary>
+    Public NotInheritable Class CommandMetadataCache
+        Private Shared ReadOnly s_Caches As New MetadataStore(Of CommandMetadataCache)(Function(c) New CommandMetadataCache(c))
+        Private ReadOnly m_Credentials As UserCredentials
+        Private m_Commands As Dictionary(Of String, CommandMetaData)
+
+        Private Sub New(ByVal Credentials As UserCredentials)
+            m_Credentials = Credentials
+        End Sub
+
+        Public Shared Function Instance(ByVal App As ZalleviaApplication) As CommandMetadataCache
+            Return s_Caches.Get(App.UserCredentials)
+        End Function
+
+        ''' <summary>The command with that name (any case), or Nothing. Refresh reads the commands again first.</summary>
+        Public Function Commands(ByVal Name As String, ByVal Refresh As Boolean) As CommandMetaData
+            SyncLock Me
+                If Refresh OrElse m_Commands Is Nothing Then
+                    Dim da As New DataAction(m_Credentials)
+                    Dim loaded As New Dictionary(Of String, CommandMetaData)(StringComparer.OrdinalIgnoreCase)
+                    For Each row As DataRow In da.GetDataTable("SELECT ID, Name, CultureStringID, ToolTipCultureStringID FROM " & m_Credentials.EntitiesDatabase & "..Commands").Rows
+                        loaded(Text(row("Name"))) = New CommandMetaData(row)
+                    Next
+                    m_Commands = loaded
+                End If
+                Dim command As CommandMetaData = Nothing
+                m_Commands.TryGetValue(If(Name, ""), command)
+                Return command
+            End SyncLock
+        End Function
+    End Class
+
+End Namespace
