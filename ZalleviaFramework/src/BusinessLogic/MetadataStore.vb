@@ -6,7 +6,7 @@ Namespace BusinessLogic
 
     ''' <summary>
     ''' Holds one loaded copy of some metadata per database, so that every user of the same database shares it.
-    ''' A database is told apart by the connection string and the user's entities database.
+    ''' A database is told apart by its connection string (with |DataDirectory| expanded) and the user's entities database.
     ''' </summary>
     Friend NotInheritable Class MetadataStore(Of T)
         Private ReadOnly m_Items As New ConcurrentDictionary(Of String, T)
@@ -19,7 +19,9 @@ Namespace BusinessLogic
         ''' <summary>The metadata of the user's database, loaded on first use or when Refresh is set.</summary>
         Public Function [Get](ByVal Credentials As UserCredentials, Optional ByVal Refresh As Boolean = False) As T
             Dim setting As ConnectionStringSettings = ConfigurationManager.ConnectionStrings(DataAction.ConnectionSettingName)
-            Dim key As String = If(setting Is Nothing, "", setting.ConnectionString) & "|" & Credentials.EntitiesDatabase
+            Dim connection As String = If(setting Is Nothing, "", setting.ConnectionString)
+            connection = connection.Replace("|DataDirectory|", Convert.ToString(AppDomain.CurrentDomain.GetData("DataDirectory")))
+            Dim key As String = connection & "|" & Credentials.EntitiesDatabase
             If Refresh Then m_Items.TryRemove(key, Nothing)
             Return m_Items.GetOrAdd(key, Function(k) m_Load(Credentials))
         End Function
