@@ -41,7 +41,7 @@ Public Class FrameworkCoreTests
         Assert.Equal("", m_App.GetEntityName())
         Assert.Equal(2, m_App.Command.Parameters.Count)
         Assert.Equal("Subject", m_App.Command.Parameters(1).Name)
-        Assert.Equal("RE: a=b", m_App.Command.Parameters(1).Value)
+        Assert.Equal("RE: a=b", CStr(m_App.Command.Parameters(1).Value))
     End Sub
 
     <Fact>

@@ -96,14 +96,10 @@ Namespace Application
 
     ''' <summary>A currency (a row of CurrencyTypes).</summary>
     Public Class CurrencyTypeData
-        Public ReadOnly Property ID As Long
-        Public ReadOnly Property Name As String
         ''' <summary>The format of amounts, e.g. "$#,##0.00".</summary>
         Public ReadOnly Property FormatString As String
 
         Friend Sub New(ByVal Row As DataRow)
-            ID = Number(Row("ID"))
-            Name = Text(Row("Name"))
             FormatString = Text(Row("FormatString"))
         End Sub
     End Class
@@ -121,7 +117,7 @@ Namespace Application
         Public Function CurrencyType(ByVal CurrencyTypeID As Integer, ByVal Refresh As Boolean) As CurrencyTypeData
             If Refresh OrElse m_Types Is Nothing Then
                 Dim da As New DataAction(m_App.UserCredentials)
-                Dim sql As String = "SELECT ID, Name, FormatString FROM " & m_App.GetEntityBaseDatabase("Currency Types") & "..CurrencyTypes"
+                Dim sql As String = "SELECT ID, FormatString FROM " & m_App.GetEntityBaseDatabase("Currency Types") & "..CurrencyTypes"
                 m_Types = New Dictionary(Of Long, CurrencyTypeData)
                 For Each row As DataRow In da.GetDataTable(sql, If(Refresh, IZalleviaDataAction.DSLCacheSetting.RefreshData, IZalleviaDataAction.DSLCacheSetting.BaseTables)).Rows
                     m_Types(Number(row("ID"))) = New CurrencyTypeData(row)

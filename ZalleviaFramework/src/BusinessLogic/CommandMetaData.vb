@@ -5,16 +5,12 @@ Namespace BusinessLogic
 
     ''' <summary>A command of the user interface (a row of Commands), e.g. DATACONTROL_SAVE, with its culture strings.</summary>
     Public Class CommandMetaData
-        Public ReadOnly Property ID As Long
-        Public ReadOnly Property Name As String
         ''' <summary>The culture string of the command's caption; 0 for none.</summary>
         Public ReadOnly Property CultureStringID As Long
         ''' <summary>The culture string of the command's tooltip; 0 for none.</summary>
         Public ReadOnly Property ToolTipCultureStringID As Long
 
         Friend Sub New(ByVal Row As DataRow)
-            ID = Number(Row("ID"))
-            Name = Text(Row("Name"))
             CultureStringID = Number(Row("CultureStringID"))
             ToolTipCultureStringID = Number(Row("ToolTipCultureStringID"))
         End Sub
@@ -40,7 +36,7 @@ Namespace BusinessLogic
                 If Refresh OrElse m_Commands Is Nothing Then
                     Dim da As New DataAction(m_Credentials)
                     Dim loaded As New Dictionary(Of String, CommandMetaData)(StringComparer.OrdinalIgnoreCase)
-                    For Each row As DataRow In da.GetDataTable("SELECT ID, Name, CultureStringID, ToolTipCultureStringID FROM " & m_Credentials.EntitiesDatabase & "..Commands").Rows
+                    For Each row As DataRow In da.GetDataTable("SELECT Name, CultureStringID, ToolTipCultureStringID FROM " & m_Credentials.EntitiesDatabase & "..Commands").Rows
                         loaded(Text(row("Name"))) = New CommandMetaData(row)
                     Next
                     m_Commands = loaded

@@ -55,14 +55,12 @@ Namespace BusinessLogic
 
     ''' <summary>What a user may do with one field of an entity with field-level security.</summary>
     Public Class EntityFieldPermission
-        Public ReadOnly Property FieldName As String
         Public ReadOnly Property Read As EntityPermissionType
         Public ReadOnly Property Edit As EntityPermissionType
         ''' <summary>Whether the field may be edited in a grid of sub-type records.</summary>
         Public ReadOnly Property InPlaceEdit As EntityPermissionType
 
-        Friend Sub New(ByVal FieldName As String, ByVal Read As Boolean, ByVal Edit As Boolean, ByVal InPlaceEdit As Boolean)
-            Me.FieldName = FieldName
+        Friend Sub New(ByVal Read As Boolean, ByVal Edit As Boolean, ByVal InPlaceEdit As Boolean)
             Me.Read = If(Read, EntityPermissionType.Allow, EntityPermissionType.Deny)
             Me.Edit = If(Edit, EntityPermissionType.Allow, EntityPermissionType.Deny)
             Me.InPlaceEdit = If(InPlaceEdit, EntityPermissionType.Allow, EntityPermissionType.Deny)
@@ -80,7 +78,7 @@ Namespace BusinessLogic
             Get
                 Dim permission As EntityFieldPermission = Nothing
                 If m_Fields.TryGetValue(FieldName, permission) Then Return permission
-                Return New EntityFieldPermission(FieldName, True, True, True)
+                Return New EntityFieldPermission(True, True, True)
             End Get
         End Property
 
@@ -88,7 +86,7 @@ Namespace BusinessLogic
             Dim result As New EntityFieldPermissions
             Dim rows As DataTable = EntityPermissions.ReadRows(Credentials, EntityID, "FieldName, UserID, CanRead, CanEdit, InPlaceEdit", "EntityFieldPermissions")
             For Each row As DataRow In rows.Select("", "UserID ASC")
-                result.m_Fields(Text(row("FieldName"))) = New EntityFieldPermission(Text(row("FieldName")), Flag(row("CanRead")), Flag(row("CanEdit")), Flag(row("InPlaceEdit")))
+                result.m_Fields(Text(row("FieldName"))) = New EntityFieldPermission(Flag(row("CanRead")), Flag(row("CanEdit")), Flag(row("InPlaceEdit")))
             Next
             Return result
         End Function

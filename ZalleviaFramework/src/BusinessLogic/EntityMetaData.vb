@@ -33,7 +33,6 @@ Namespace BusinessLogic
         Public ReadOnly Property Name As String
         ''' <summary>The name shown to users; the entity's name when none is set.</summary>
         Public ReadOnly Property DisplayName As String
-        Public ReadOnly Property Description As String
         ''' <summary>The database that holds the entity's table and view (the entities database when none is set).</summary>
         Public ReadOnly Property BaseDatabase As String
         ''' <summary>The table that records are saved to.</summary>
@@ -61,7 +60,6 @@ Namespace BusinessLogic
             Name = Text(Row("Name"))
             DisplayName = Text(Row("DisplayName"))
             If DisplayName = "" Then DisplayName = Name
-            Description = Text(Row("Description"))
             BaseDatabase = Text(Row("BaseDatabase"))
             If BaseDatabase = "" Then BaseDatabase = EntitiesDatabase
             BaseTable = Text(Row("BaseTable"))
