@@ -20,8 +20,8 @@ Public Module WizardConstants
     Public Const ENTITY_WIZARDS_GOTOPAGECODE As String = "GoToPageCode"
     ''' <summary>Culture-string key of the wizard message title.</summary>
     Public Const ENTITY_WIZARDS_TABLE_TITLE As String = "Wizard"
-    ''' <summary>The culture the wizard title falls back to.</summary>
-    Public Const ENTITY_WIZARDS_TABLE_TITLE_DEFAULT As Long = 1033
+    ''' <summary>The wizard message title where the user's culture has no translation.</summary>
+    Public Const ENTITY_WIZARDS_TABLE_TITLE_DEFAULT As String = "Wizard"
 End Module
 
 ''' <summary>A wizard definition: its pages in order and what Finish and Cancel do.</summary>
