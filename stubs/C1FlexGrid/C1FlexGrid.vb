@@ -1,7 +1,7 @@
 ' Stand-in for C1.Win.C1FlexGrid (ComponentOne FlexGrid for WinForms): an unbound grid built on a DataGridView, with
 ' the rows, columns, editing (text or combo list), sorting and events that the Windows Controls part uses. Row 0 is
 ' the fixed header row (the DataGridView's column headers), so grid row r is DataGridView row r - 1.
-Imports System.ComponentModel
+Imports System.Collections
 
 Namespace C1.Win.C1FlexGrid
 
@@ -491,8 +491,11 @@ Namespace C1.Win.C1FlexGrid
             Cols.ForEach(Sub(c) c.Caption = "")
         End Sub
 
+        ''' <summary>Sizes each data column (not the fixed ones) to its widest caption or value.</summary>
         Public Sub AutoSizeCols()
-            AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
+            For i As Integer = Cols.Fixed To Cols.Count - 1
+                AutoResizeColumn(i, DataGridViewAutoSizeColumnMode.AllCells)
+            Next
         End Sub
 
         ''' <summary>The cursor row (1 and up), or -1. Setting it selects that row (its cell in the cursor column).</summary>
@@ -661,8 +664,34 @@ Namespace C1.Win.C1FlexGrid
             If args.Cancel Then Return
             m_SortCol = e.ColumnIndex
             m_SortOrder = order
-            Sort(Columns(e.ColumnIndex), If(order = SortFlags.Ascending, ListSortDirection.Ascending, ListSortDirection.Descending))
+            Sort(New CellComparer(e.ColumnIndex, order = SortFlags.Descending))
         End Sub
+
+        ''' <summary>Orders rows by their values in one column: empty cells first, then by value (as text if the types differ).</summary>
+        Private Class CellComparer
+            Implements IComparer
+            Private ReadOnly m_Col As Integer
+            Private ReadOnly m_Descending As Boolean
+
+            Public Sub New(ByVal col As Integer, ByVal descending As Boolean)
+                m_Col = col
+                m_Descending = descending
+            End Sub
+
+            Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
+                Dim a As Object = CType(x, DataGridViewRow).Cells(m_Col).Value
+                Dim b As Object = CType(y, DataGridViewRow).Cells(m_Col).Value
+                Dim result As Integer
+                If a Is Nothing OrElse b Is Nothing Then
+                    result = If(a Is Nothing, 0, 1) - If(b Is Nothing, 0, 1)
+                ElseIf a.GetType() Is b.GetType() AndAlso TypeOf a Is IComparable Then
+                    result = CType(a, IComparable).CompareTo(b)
+                Else
+                    result = String.Compare(a.ToString(), b.ToString(), StringComparison.CurrentCultureIgnoreCase)
+                End If
+                Return If(m_Descending, -result, result)
+            End Function
+        End Class
     End Class
 
 End Namespace

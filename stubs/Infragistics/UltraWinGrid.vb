@@ -38,6 +38,20 @@ Namespace Infragistics.Win.UltraWinGrid
         Protected Overrides Function GetKeyForItem(ByVal item As UltraGridColumn) As String
             Return item.Key
         End Function
+
+        Default Public Shadows ReadOnly Property Item(ByVal index As Integer) As UltraGridColumn
+            Get
+                Return MyBase.Item(index)
+            End Get
+        End Property
+
+        ''' <summary>A key not here yet adds the column, so sort keys can be set before the data arrives.</summary>
+        Default Public Shadows ReadOnly Property Item(ByVal key As String) As UltraGridColumn
+            Get
+                If Not Contains(key) Then Add(New UltraGridColumn(key))
+                Return MyBase.Item(key)
+            End Get
+        End Property
     End Class
 
     ''' <summary>Sort keys of a band; an UltraCombo re-sorts its rows when they change.</summary>
@@ -290,6 +304,10 @@ Namespace Infragistics.Win.UltraWinGrid
                 Return MyBase.Text
             End Get
             Set(ByVal value As String)
+                If m_Filling Then
+                    MyBase.Text = value
+                    Return
+                End If
                 For Each r As UltraGridRow In m_Rows
                     If String.Equals(GetRowText(r), value, StringComparison.OrdinalIgnoreCase) Then
                         SelectedRow = r
@@ -386,7 +404,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
     ''' <summary>
     ''' A grid over the table of an UltraDataSource (or a DataTable), in data order; the first band's columns give the
-    ''' headers and widths. A ticked check box is written to its row at once.
+    ''' headers and widths.
     ''' </summary>
     Public Class UltraGrid
         Inherits DataGridView
@@ -432,6 +450,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Private Sub ApplyLayout()
             For Each c As DataGridViewColumn In Columns
                 c.SortMode = DataGridViewColumnSortMode.NotSortable
+                If TypeOf c Is DataGridViewCheckBoxColumn Then c.ReadOnly = True
                 If DisplayLayout.Bands.Count = 0 OrElse Not DisplayLayout.Bands(0).Columns.Contains(c.DataPropertyName) Then Continue For
                 Dim uc As UltraGridColumn = DisplayLayout.Bands(0).Columns(c.DataPropertyName)
                 c.Width = uc.Width
@@ -444,9 +463,13 @@ Namespace Infragistics.Win.UltraWinGrid
             MyBase.OnDataBindingComplete(e)
         End Sub
 
-        Protected Overrides Sub OnCurrentCellDirtyStateChanged(ByVal e As EventArgs)
-            MyBase.OnCurrentCellDirtyStateChanged(e)
-            If IsCurrentCellDirty AndAlso TypeOf CurrentCell Is DataGridViewCheckBoxCell Then CommitEdit(DataGridViewDataErrorContexts.Commit)
+        ''' <summary>A click on a check box writes the toggled value to its data row at once.</summary>
+        Protected Overrides Sub OnCellMouseClick(ByVal e As DataGridViewCellMouseEventArgs)
+            MyBase.OnCellMouseClick(e)
+            If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse Not TypeOf Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then Return
+            Dim row As DataRow = CType(MyBase.Rows(e.RowIndex).DataBoundItem, DataRowView).Row
+            Dim name As String = Columns(e.ColumnIndex).DataPropertyName
+            row(name) = Not (TypeOf row(name) Is Boolean AndAlso CBool(row(name)))
         End Sub
     End Class
 

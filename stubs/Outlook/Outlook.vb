@@ -38,13 +38,10 @@ Namespace Microsoft.Office.Interop.Outlook
         ''' <summary>Opens a compose window (not modal) showing the recipients, subject and body; edits there are kept.</summary>
         Public Sub Display()
             Dim f As New Form() With {.Text = "Message", .Width = 520, .Height = 380}
-            Dim txtTo As New TextBox() With {.Dock = DockStyle.Top, .Text = String.Join("; ", Recipients.ConvertAll(Function(r) r.Name))}
-            Dim txtSubject As New TextBox() With {.Dock = DockStyle.Top, .Text = Subject}
-            Dim txtBody As New TextBox() With {.Dock = DockStyle.Fill, .Multiline = True, .ScrollBars = ScrollBars.Vertical, .Text = Body}
-            f.Controls.Add(txtBody)
-            f.Controls.Add(txtSubject)
-            f.Controls.Add(txtTo)
-            f.Controls.Add(New Label() With {.Dock = DockStyle.Top, .Text = "To / Subject:"})
+            f.Controls.Add(New TextBox() With {.Dock = DockStyle.Fill, .Multiline = True, .ScrollBars = ScrollBars.Vertical, .Text = Body})
+            Dim txtBody As Control = f.Controls(0)
+            Dim txtSubject As TextBox = AddField(f, "Subject:", Subject)
+            Dim txtTo As TextBox = AddField(f, "To:", String.Join("; ", Recipients.ConvertAll(Function(r) r.Name)))
             AddHandler f.FormClosed, Sub()
                                          Recipients.Clear()
                                          For Each name As String In txtTo.Text.Split(";"c)
@@ -55,6 +52,15 @@ Namespace Microsoft.Office.Interop.Outlook
                                      End Sub
             f.Show()
         End Sub
+
+        Private Shared Function AddField(ByVal f As Form, ByVal caption As String, ByVal text As String) As TextBox
+            Dim row As New Panel() With {.Dock = DockStyle.Top, .Height = 24}
+            Dim box As New TextBox() With {.Dock = DockStyle.Fill, .Text = text}
+            row.Controls.Add(box)
+            row.Controls.Add(New Label() With {.Dock = DockStyle.Left, .Width = 60, .Text = caption})
+            f.Controls.Add(row)
+            Return box
+        End Function
 
         ''' <summary>Writes the message as text: a To and a Subject line, an empty line, then the body.</summary>
         Public Sub SaveAs(ByVal path As String, ByVal type As OlSaveAsType)
