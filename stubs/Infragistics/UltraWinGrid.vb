@@ -148,17 +148,23 @@ Namespace Infragistics.Win.UltraWinGrid
     Public Class UltraGridRow
         Private ReadOnly m_Combo As UltraCombo
         Private ReadOnly m_GridRow As DataGridViewRow
+        Private ReadOnly m_Row As DataRow
 
         Friend Sub New(ByVal combo As UltraCombo, ByVal gridRow As DataGridViewRow, ByVal row As DataRow, ByVal index As Integer)
             m_Combo = combo
             m_GridRow = gridRow
+            m_Row = row
             Me.Index = index
-            ListIndex = row.Table.Rows.IndexOf(row)
             Cells = New CellsCollection(row)
         End Sub
 
         Public ReadOnly Property Index() As Integer
+
         Public ReadOnly Property ListIndex() As Integer
+            Get
+                Return m_Row.Table.Rows.IndexOf(m_Row)
+            End Get
+        End Property
         Public ReadOnly Property Cells() As CellsCollection
 
         Public Property Selected() As Boolean

@@ -140,7 +140,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         End Property
     End Class
 
-    ''' <summary>The properties of one tool on one toolbar. Visible Default follows SharedProps.Visible.</summary>
+    ''' <summary>The properties of one tool on one toolbar. Visible False hides this instance; SharedProps.Visible False hides all.</summary>
     Public Class InstanceProps
         Private ReadOnly m_Tool As ToolBase
         Private m_IsFirstInGroup As Boolean
@@ -434,7 +434,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                 End If
                 b.ToolTipText = tip
                 b.Enabled = sp.Enabled
-                b.Visible = If(t.InstanceProps.Visible = DefaultableBoolean.Default, sp.Visible, t.InstanceProps.Visible = DefaultableBoolean.True)
+                b.Visible = sp.Visible AndAlso t.InstanceProps.Visible <> DefaultableBoolean.False
             Next
         End Sub
 
