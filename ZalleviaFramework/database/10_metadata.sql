@@ -62,7 +62,7 @@ GO
 
 CREATE TABLE Contacts (ID int IDENTITY(1,1) PRIMARY KEY, Name nvarchar(100) NOT NULL, Email nvarchar(100) NULL,
   ContactType nvarchar(20) NULL, CompanyID int NULL, PostalCode nvarchar(10) NULL, City nvarchar(50) NULL, State nvarchar(50) NULL,
-  Country nvarchar(50) NULL, CurrencyTypeID int NULL, CreditLimit money NULL, Birthday datetime NULL, IsActive bit NOT NULL DEFAULT 1)
+  County nvarchar(50) NULL, USCongress nvarchar(10) NULL, PhoneAreaCode nvarchar(10) NULL, Country nvarchar(50) NULL, CurrencyTypeID int NULL, CreditLimit money NULL, Birthday datetime NULL, IsActive bit NOT NULL DEFAULT 1)
 GO
 
 CREATE TABLE ContactPhones (ID int IDENTITY(1,1) PRIMARY KEY, ContactID int NOT NULL, Sequence int NOT NULL DEFAULT 0,
