@@ -25,7 +25,7 @@ Public Class GenericEntityTests
         Dim ge As ZalleviaGenericEntityBase = Contact(1)
         Assert.Equal("Northwind Traders", ge.GetValue("CompanyID_Name"))
         ge.SetValue("Name", "Ann Jones")
-        ge.SetValue("CreditLimit", "7,500.25")
+        ge.SetValue("CreditLimit", "$7,500.25")
         ge.SetValue("CompanyID", 2)
         Assert.True(ge.IsDirty)
         Assert.True(ge.Save(True))

@@ -1,3 +1,4 @@
+Imports System.Text.RegularExpressions
 Imports Zallevia.Framework.Application
 
 Namespace BusinessLogic.GenericEntity
@@ -216,6 +217,9 @@ Namespace BusinessLogic.GenericEntity
             Try
                 Return CTypeDynamic(Value, m_Type)
             Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is OverflowException
+                ' Amounts come back from the controls as formatted text, e.g. "$5,000.00" or "5,000.00 €".
+                Dim number As String = Regex.Replace(Convert.ToString(Value), "[^0-9.,-]", "")
+                If m_Type IsNot GetType(Date) AndAlso m_Type IsNot GetType(Boolean) AndAlso IsNumeric(number) Then Return CTypeDynamic(number, m_Type)
                 Return Value
             End Try
         End Function

@@ -150,7 +150,7 @@ Namespace BusinessLogic.GenericEntity
                 If cboField.SelectedIndex < 0 AndAlso cboField.Items.Count > 0 Then cboField.SelectedIndex = 0
                 cboCompare.Items.AddRange({"contains", "is equal to", "starts with"})
                 cboCompare.SelectedIndex = Compare
-                dlg.Controls.AddRange({New Label With {.Text = "Field:", .Bounds = New Rectangle(10, 13, 65, 18)}, cboField,
+                dlg.Controls.AddRange(New Control() {New Label With {.Text = "Field:", .Bounds = New Rectangle(10, 13, 65, 18)}, cboField,
                                        New Label With {.Text = "Match:", .Bounds = New Rectangle(10, 43, 65, 18)}, cboCompare,
                                        New Label With {.Text = "Value:", .Bounds = New Rectangle(10, 73, 65, 18)}, txtValue, btnFind, btnCancel})
                 dlg.AcceptButton = btnFind
