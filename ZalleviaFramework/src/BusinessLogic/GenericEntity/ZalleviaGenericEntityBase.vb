@@ -246,7 +246,7 @@ Namespace BusinessLogic.GenericEntity
             Return False
         End Function
 
-        Friend Sub AddMissing(ByVal Missing As List(Of String), ByVal Prefix As String)
+        Private Sub AddMissing(ByVal Missing As List(Of String), ByVal Prefix As String)
             For Each f As ZalleviaDataFieldBase In SavedFields
                 If f.IsRequired AndAlso f.ParentLinkedValue = "" AndAlso Convert.ToString(f.Value).Trim() = "" Then Missing.Add(Prefix & f.DisplayNameWCulture)
             Next
