@@ -69,14 +69,14 @@ INSERT INTO ProcessFlowStepProperties (StepID, Name, Value) VALUES
     (1, 'GoToPageCode', ''),
     (2, 'ResultCode', 'NoPageChange'),
     (2, 'DisplayUserMessage', 'True'),
-    (2, 'UserMessage', 'Type the first and last name of the new contact, then press Next.'),
+    (2, 'UserMessage', 'Type the name and e-mail address of the new contact, then press Next.'),
     (2, 'GoToPageCode', '')
 GO
 INSERT INTO Wizards (ID, Name, EntityName, FinishMode, FinishProcessFlowID, CancelProcessFlowID) VALUES
     (1, 'New Contact Wizard', 'Contacts', 'SaveAndRunProcessFlow', 1, NULL)
 GO
 INSERT INTO WizardPages (ID, WizardID, Sequence, Code, Name, Description, Fields) VALUES
-    (1, 1, 1, 'NAME', 'Name', 'Who is the new contact?', 'FirstName,LastName'),
+    (1, 1, 1, 'NAME', 'Name', 'Who is the new contact?', 'Name,Email'),
     (2, 1, 2, 'ADDRESS', 'Address', 'Where does the contact live?', 'City,PostalCode'),
     (3, 1, 3, 'CONFIRM', 'Confirm', 'Press Finish to save the contact.', '')
 GO

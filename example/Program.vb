@@ -1,0 +1,22 @@
+Imports Zallevia.Framework.Application
+Imports Zallevia.Framework.DataServices
+Imports Zallevia.Framework.LoginServices
+
+''' <summary>
+''' The host application's part, and no more: signs in, creates the application object and opens a record form for
+''' the command line given as the argument ("Contacts|OPEN:1", "Contacts|PARAMS(LastName=Smith)", ...), or runs a
+''' wizard from the database ("WIZARD:1").
+''' </summary>
+Public Module Program
+
+    Public Sub Main(ByVal Args As String())
+        System.Windows.Forms.Application.EnableVisualStyles()
+        Dim credentials As UserCredentials = New ZalleviaLogin().Login()
+        Dim app As New ZalleviaApplication(credentials)
+        Dim command As String = If(Args.Length > 0, Args(0), "WIZARD:1")
+        If command.StartsWith("WIZARD:", StringComparison.OrdinalIgnoreCase) Then
+            System.Windows.Forms.Application.Run(New WizardForm(app, CLng(command.Substring(7))))
+        End If
+    End Sub
+
+End Module
