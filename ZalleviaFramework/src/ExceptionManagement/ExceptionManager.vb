@@ -34,6 +34,9 @@ Namespace ExceptionManagement
     Public Class BaseApplicationException
         Inherits Exception
 
+        ''' <summary>Named details that go with the exception when it is published.</summary>
+        Public ReadOnly Property AdditionalInformation As New Specialized.NameValueCollection()
+
         Public Sub New()
         End Sub
 
