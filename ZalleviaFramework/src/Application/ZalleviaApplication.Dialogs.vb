@@ -59,10 +59,6 @@ Namespace Application
             Throw RecordFormsIssue()
         End Function
 
-        Public Sub PrintEntityRecord(ByVal EntityName As String, ByVal RecordID As Long)
-            Throw New NotImplementedException("Printing comes with the record-toolbar issue for print, templates, lists, notes and alerts (#11).")
-        End Sub
-
     End Class
 
 End Namespace
