@@ -80,6 +80,7 @@ Friend NotInheritable Class RootNode
         For i = 0 To m_Children.Count - 1
             InnerClear(m_Children.item(i))
         Next
+        m_Children.Clear()
         ' The shared indexes are cleared only after the recursion, because Remove finds each
         ' node through them.
         NodeCollection.m_Nodes.Clear()

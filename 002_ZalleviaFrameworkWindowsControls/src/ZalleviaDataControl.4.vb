@@ -784,6 +784,8 @@ Partial Public Class ZalleviaDataControl
         Notes = New frmNotes
         Notes.Config(Me, FormTemplateContext.GE.EntityID, EntityName, FormTemplateContext.GE.RecordID)
         Notes.ShowDialog()
+        BoundControls.Remove(Notes.ntView)
+        Notes.Dispose()
         ' The note count is checked again after the dialog closes, so the indicator reflects
         ' any notes added or removed.
         CheckRecordNoteCount()

@@ -401,6 +401,7 @@ Partial Public Class ZalleviaDataControl
         ' AfterNewRecord is raised only when the template dialog is accepted and any chosen
         ' template loads.
         If Me.InnerNewFromTemplate() Then
+            Me.Refresh()
             RaiseEvent AfterNewRecord()
         End If
 

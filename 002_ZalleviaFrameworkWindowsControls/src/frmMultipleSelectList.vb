@@ -237,7 +237,7 @@ Friend Class frmMultipleSelectList
             Try
                 ' Any exception from an ID that can't be matched is ignored, so the load still
                 ' returns True.
-                cmb.SelectedValue = lIDMatch
+                cmb.SelectedValue = Convert.ChangeType(lIDMatch, dt.Columns("ID").DataType)
             Catch
             End Try
             Return (True)

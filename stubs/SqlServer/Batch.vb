@@ -1,9 +1,11 @@
 ' Stands in for SQL Server's T-SQL engine (see SqlServerStandIn.vb). It runs a batch statement by statement, the
 ' subset that the framework sends:
 '   SELECT [TOP n] *|expr [[AS] alias|'alias'|[alias]], ... | @var = expr, ... [FROM name|(SELECT ...) [[AS] a]]
-'     [WHERE cond] [UNION [ALL] SELECT ...] [ORDER BY expr [ASC|DESC], ...]
+'     [WHERE cond] [UNION [ALL] SELECT ...] [ORDER BY expr [ASC|DESC], ...]; (SELECT ...) as a value: the first column of
+'     its first row, where table.column names a column of an enclosing query's row
 '   INSERT INTO name (cols) VALUES (...), (...);  UPDATE name SET col = expr, ... [WHERE cond];
-'   DELETE [FROM] name [WHERE cond];  [EXEC] proc [arg, ... | @name = arg, ...];  CREATE TABLE;  CREATE VIEW name AS SELECT
+'   DELETE [FROM] name [WHERE cond];  [EXEC] proc [arg, ... | @name = arg, ...];  CREATE TABLE (a column's DEFAULT may be
+'   GETDATE());  CREATE VIEW name AS SELECT
 ' Names may be db..obj, db.dbo.obj, [db].dbo.obj (only the last part counts). Expressions: literals ('text', N'text',
 ' numbers, NULL, -n), @parameters, columns, COUNT(*), SCOPE_IDENTITY(), @@IDENTITY, (...), comparisons, LIKE,
 ' IS [NOT] NULL, NOT, AND, OR. Statements are separated by ; or by nothing (a newline). Text compares ignoring case.
@@ -37,10 +39,15 @@ Namespace SqlServerStandIn
             Public Row As DataRow
             Public Out As DataRow
             Public Count As Integer
+            ''' <summary>The row's table name (or alias), and the scope of the query enclosing a sub-query.</summary>
+            Public Source As String
+            Public Outer As Scope
 
-            Public Function Value(ByVal Name As String) As Object
+            Public Function Value(ByVal Name As String, Optional ByVal Table As String = Nothing) As Object
+                If Outer IsNot Nothing AndAlso Table IsNot Nothing AndAlso Not String.Equals(Table, Source, StringComparison.OrdinalIgnoreCase) Then Return Outer.Value(Name, Table)
                 If Out IsNot Nothing AndAlso Out.Table.Columns.Contains(Name) Then Return Out(Name)
                 If Row IsNot Nothing AndAlso Row.Table.Columns.Contains(Name) Then Return Row(Name)
+                If Outer IsNot Nothing Then Return Outer.Value(Name, Table)
                 Throw New DataException("Invalid column name '" & Name & "'.")
             End Function
         End Class
@@ -59,6 +66,7 @@ Namespace SqlServerStandIn
             Public Source As Func(Of DataTable)
             Public Where As Func(Of Scope, Object)
             Public Aggregate As Boolean
+            Public [Alias] As String
         End Class
 
         Private Class Query
@@ -311,7 +319,16 @@ Namespace SqlServerStandIn
                     Dim p As DbParameter = Parameter(t.Text)
                     Return Function(s) If(p.Value, DBNull.Value)
                 Case Kind.Symbol
-                    If t.Text = "(" Then
+                    If t.Text = "(" AndAlso IsWord({"SELECT"}) Then
+                        Dim aggregate As Boolean = m_bAggregate
+                        Dim subQuery As Query = ParseQuery()
+                        m_bAggregate = aggregate
+                        Expect(")")
+                        Return Function(s)
+                                   Dim dt As DataTable = RunQuery(subQuery, s)
+                                   Return If(dt.Rows.Count = 0, DBNull.Value, dt.Rows(0)(0))
+                               End Function
+                    ElseIf t.Text = "(" Then
                         Dim inner As Func(Of Scope, Object) = ParseExpr()
                         Expect(")")
                         Return inner
@@ -337,13 +354,14 @@ Namespace SqlServerStandIn
                         End Select
                         If IsWord(ClauseWords, -1) OrElse IsWord(StatementWords, -1) Then Exit Select
                     End If
-                    Dim name As String = t.Text
+                    Dim name As String = t.Text, table As String = Nothing
                     While Accept(".")
+                        table = name
                         name = ExpectName()
                     End While
                     m_iColumnStart = start
                     m_iColumnEnd = m_iPos
-                    Return Function(s) s.Value(name)
+                    Return Function(s) s.Value(name, table)
             End Select
             m_iPos = start
             Throw SyntaxError()
@@ -454,8 +472,9 @@ Namespace SqlServerStandIn
                 Else
                     Dim name As String = ParseObjectName()
                     part.Source = Function() Source(name)
+                    part.Alias = name
                 End If
-                ParseAlias()
+                part.Alias = If(ParseAlias(), part.Alias)
             End If
             If Accept("WHERE") Then part.Where = ParseExpr()
             Return part
@@ -470,10 +489,10 @@ Namespace SqlServerStandIn
         End Function
 
         ''' <summary>Runs a query; Nothing for a SELECT that assigns variables.</summary>
-        Private Function RunQuery(ByVal q As Query) As DataTable
-            Dim result As DataTable = RunPart(q.Parts(0), q.OrderBy, q.Descending, q.Parts.Count = 1)
+        Private Function RunQuery(ByVal q As Query, Optional ByVal Outer As Scope = Nothing) As DataTable
+            Dim result As DataTable = RunPart(q.Parts(0), q.OrderBy, q.Descending, q.Parts.Count = 1, Outer)
             For i As Integer = 1 To q.Parts.Count - 1
-                result = Union(result, RunPart(q.Parts(i), Nothing, Nothing, False), q.UnionAll(i - 1))
+                result = Union(result, RunPart(q.Parts(i), Nothing, Nothing, False, Outer), q.UnionAll(i - 1))
             Next
             If q.Parts.Count > 1 AndAlso q.OrderBy.Count > 0 Then
                 result = Sorted(result, result.Rows.Cast(Of DataRow)().Select(Function(r) New Scope() With {.Out = r}), q.OrderBy, q.Descending, -1)
@@ -481,17 +500,18 @@ Namespace SqlServerStandIn
             Return result
         End Function
 
-        Private Function RunPart(ByVal Part As SelectPart, ByVal OrderBy As List(Of Func(Of Scope, Object)), ByVal Descending As List(Of Boolean), ByVal Sort As Boolean) As DataTable
+        Private Function RunPart(ByVal Part As SelectPart, ByVal OrderBy As List(Of Func(Of Scope, Object)), ByVal Descending As List(Of Boolean), ByVal Sort As Boolean, ByVal Outer As Scope) As DataTable
             Dim source As DataTable = If(Part.Source Is Nothing, Nothing, Part.Source())
             Dim scopes As New List(Of Scope)
             If source Is Nothing Then
-                scopes.Add(New Scope() With {.Count = 1})
+                scopes.Add(New Scope() With {.Count = 1, .Outer = Outer})
             Else
                 For Each row As DataRow In source.Rows
-                    If Part.Where Is Nothing OrElse True.Equals(Part.Where(New Scope() With {.Row = row})) Then scopes.Add(New Scope() With {.Row = row})
+                    Dim s As New Scope() With {.Row = row, .Source = Part.Alias, .Outer = Outer}
+                    If Part.Where Is Nothing OrElse True.Equals(Part.Where(s)) Then scopes.Add(s)
                 Next
             End If
-            If Part.Aggregate Then scopes = New List(Of Scope) From {New Scope() With {.Row = scopes.Select(Function(s) s.Row).FirstOrDefault(), .Count = scopes.Count}}
+            If Part.Aggregate Then scopes = New List(Of Scope) From {New Scope() With {.Row = scopes.Select(Function(s) s.Row).FirstOrDefault(), .Count = scopes.Count, .Source = Part.Alias, .Outer = Outer}}
 
             If Part.Items.Any(Function(i) i.Target IsNot Nothing) Then
                 For Each s As Scope In scopes
@@ -605,6 +625,9 @@ Namespace SqlServerStandIn
             Dim count As Integer = 0
             Do
                 Dim row As DataRow = table.NewRow()
+                For Each c As DataColumn In table.Columns
+                    If "GETDATE()".Equals(c.ExtendedProperties("Default")) Then row(c) = Date.Now
+                Next
                 Expect("(")
                 For i As Integer = 0 To columns.Count - 1
                     If i > 0 Then Expect(",")
@@ -691,7 +714,12 @@ Namespace SqlServerStandIn
                         Expect("NULL")
                         column.AllowDBNull = False
                     ElseIf Accept("DEFAULT") Then
-                        column.DefaultValue = ParseValue()
+                        If Accept("GETDATE") Then
+                            Expect("(") : Expect(")")
+                            column.ExtendedProperties("Default") = "GETDATE()"
+                        Else
+                            column.DefaultValue = ParseValue()
+                        End If
                     ElseIf Not Accept("NULL") Then
                         Exit Do
                     End If

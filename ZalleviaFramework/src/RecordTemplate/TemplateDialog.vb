@@ -1,5 +1,6 @@
 Imports Zallevia.Framework.Application
 Imports Zallevia.Framework.BusinessLogic.GenericEntity
+Imports Zallevia.Framework.DataServices
 
 Namespace RecordTemplate
 
@@ -11,31 +12,119 @@ Namespace RecordTemplate
         Function DisplaySaveDialog(ByVal EntityID As Long, ByVal GE As ZalleviaGenericEntityBase, ByRef TemplateID As Long, ByVal AllowProperties As Boolean) As Boolean
     End Interface
 
+    ''' <summary>
+    ''' The record template dialogs: pick one of the entity's templates (the user's own and the shared ones, table
+    ''' RecordTemplates) for a new record, or save a record's values as a new template.
+    ''' </summary>
     Public Class TemplateDialog
         Implements ITemplateDialog
 
+        Private m_App As ZalleviaApplication
+
         Public Sub Config(ByVal App As ZalleviaApplication) Implements ITemplateDialog.Config
-            Throw New NotImplementedException("Record templates come with the record-toolbar issue for print, templates, lists, notes and alerts (#11).")
+            m_App = App
         End Sub
 
         Public Function DisplayDialog(ByVal EntityID As Long, ByRef TemplateID As Long, ByVal AllowBlank As Boolean, ByVal Title As String, ByVal Prompt As String) As Boolean Implements ITemplateDialog.DisplayDialog
-            Throw New NotImplementedException("#11")
+            Dim da As New DataAction(m_App.UserCredentials)
+            Dim templates As DataTable = da.GetDataTableParametrized("SELECT ID, Name, Description FROM " & m_App.UserCredentials.EntitiesDatabase & "..RecordTemplates " &
+                "WHERE EntityID = @EntityID AND (IsGlobal = 1 OR UserID = @UserID) ORDER BY Name", CommandType.Text,
+                {da.GetDataParameter("@EntityID", SqlDbType.BigInt, EntityID), da.GetDataParameter("@UserID", SqlDbType.BigInt, m_App.UserCredentials.ZalleviaUserID)})
+            Using dlg As Form = NewDialog(If(Title <> "", Title, "New " & m_App.Entity(EntityID).DisplayName & " From Template"))
+                Dim list As New ListBox With {.Dock = DockStyle.Fill, .IntegralHeight = False}
+                Dim description As New Label With {.Dock = DockStyle.Bottom, .Height = 40}
+                If AllowBlank Then list.Items.Add(New ListItem("(Blank record)", 0L))
+                For Each row As DataRow In templates.Rows
+                    list.Items.Add(New ListItem(CStr(row("Name")), row))
+                Next
+                AddHandler list.SelectedIndexChanged, Sub() description.Text = If(TryCast(CType(list.SelectedItem, ListItem)?.Data, DataRow)?("Description").ToString(), "")
+                AddHandler list.DoubleClick, Sub() If list.SelectedItem IsNot Nothing Then dlg.DialogResult = DialogResult.OK
+                dlg.Controls.AddRange({list, description, New Label With {.Dock = DockStyle.Top, .Text = If(Prompt <> "", Prompt, "Choose a template for the new record:")}})
+                list.BringToFront()
+                If list.Items.Count > 0 Then list.SelectedIndex = 0
+                If dlg.ShowDialog() <> DialogResult.OK OrElse list.SelectedItem Is Nothing Then Return False
+                Dim data As Object = CType(list.SelectedItem, ListItem).Data
+                TemplateID = If(TypeOf data Is DataRow, CLng(CType(data, DataRow)("ID")), 0L)
+                Return True
+            End Using
         End Function
 
         Public Function DisplaySaveDialog(ByVal EntityID As Long, ByVal GE As ZalleviaGenericEntityBase, ByRef TemplateID As Long, ByVal AllowProperties As Boolean) As Boolean Implements ITemplateDialog.DisplaySaveDialog
-            Throw New NotImplementedException("#11")
+            Using dlg As Form = NewDialog("Save " & m_App.Entity(EntityID).DisplayName & " As Template")
+                Dim name As New TextBox With {.Dock = DockStyle.Top, .Name = "txtName"}
+                Dim description As New TextBox With {.Dock = DockStyle.Top, .Name = "txtDescription"}
+                Dim offer As New CheckBox With {.Dock = DockStyle.Top, .Text = "Offer it to all users", .Checked = True, .Visible = AllowProperties}
+                dlg.Controls.AddRange({offer, description, New Label With {.Dock = DockStyle.Top, .Text = "Description:"}, name, New Label With {.Dock = DockStyle.Top, .Text = "Template name:"}})
+                AddHandler dlg.FormClosing, Sub(sender As Object, e As FormClosingEventArgs)
+                                                If dlg.DialogResult = DialogResult.OK AndAlso name.Text.Trim() = "" Then
+                                                    MsgBox("Please enter a name for the template.", MsgBoxStyle.Exclamation, dlg.Text)
+                                                    e.Cancel = True
+                                                End If
+                                            End Sub
+                If dlg.ShowDialog() <> DialogResult.OK Then Return False
+                TemplateID = SaveTemplate(EntityID, GE, name.Text.Trim(), description.Text.Trim(), offer.Checked)
+                Return True
+            End Using
+        End Function
+
+        ''' <summary>Stores the values of the record's table columns (the key and empty ones excepted) as a new template.</summary>
+        Private Function SaveTemplate(ByVal EntityID As Long, ByVal GE As ZalleviaGenericEntityBase, ByVal Name As String, ByVal Description As String, ByVal IsGlobal As Boolean) As Long
+            Dim db As String = m_App.UserCredentials.EntitiesDatabase & ".."
+            Dim da As New DataAction(m_App.UserCredentials)
+            da.BeginTransaction()
+            Try
+                Dim id As Long = CLng(da.GetDataTableParametrized("INSERT INTO " & db & "RecordTemplates (EntityID, Name, Description, UserID, IsGlobal) " &
+                    "VALUES (@EntityID, @Name, @Description, @UserID, @IsGlobal); SELECT SCOPE_IDENTITY()", CommandType.Text,
+                    {da.GetDataParameter("@EntityID", SqlDbType.BigInt, EntityID), da.GetDataParameter("@Name", SqlDbType.NVarChar, Name),
+                     da.GetDataParameter("@Description", SqlDbType.NVarChar, Description), da.GetDataParameter("@UserID", SqlDbType.BigInt, m_App.UserCredentials.ZalleviaUserID),
+                     da.GetDataParameter("@IsGlobal", SqlDbType.Bit, IsGlobal)}).Rows(0)(0))
+                For Each f As ZalleviaDataFieldBase In GE.Fields
+                    If Not f.InTable OrElse f.Name = GE.PrimaryKey.Field OrElse Convert.ToString(f.Value) = "" Then Continue For
+                    da.ExecuteNonQueryParametrized("INSERT INTO " & db & "RecordTemplateValues (TemplateID, FieldName, Value) VALUES (@ID, @Field, @Value)", CommandType.Text,
+                        {da.GetDataParameter("@ID", SqlDbType.BigInt, id), da.GetDataParameter("@Field", SqlDbType.NVarChar, f.Name), da.GetDataParameter("@Value", SqlDbType.NVarChar, Convert.ToString(f.Value))})
+                Next
+                da.CommitTransaction()
+                Return id
+            Catch
+                da.RollbackTransaction()
+                Throw
+            End Try
+        End Function
+
+        ''' <summary>A small dialog with OK and Cancel; the caller adds the rest of its controls.</summary>
+        Private Shared Function NewDialog(ByVal Caption As String) As Form
+            Dim dlg As New Form With {.Text = Caption, .ClientSize = New Size(360, 240), .StartPosition = FormStartPosition.CenterParent, .Padding = New Padding(8),
+                                      .MinimizeBox = False, .MaximizeBox = False, .ShowInTaskbar = False}
+            Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 34}
+            Dim cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
+            Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
+            buttons.Controls.AddRange({cancel, ok})
+            dlg.Controls.Add(buttons)
+            dlg.AcceptButton = ok
+            dlg.CancelButton = cancel
+            Return dlg
         End Function
 
     End Class
 
+    ''' <summary>Fills a record with a template's values.</summary>
     Public Class TemplateObject
 
+        Private m_App As ZalleviaApplication
+
         Public Sub Config(ByVal App As ZalleviaApplication)
-            Throw New NotImplementedException("Record templates come with issue #11.")
+            m_App = App
         End Sub
 
+        ''' <summary>Sets the record's fields to the template's values; False when the template has none.</summary>
         Public Function LoadTemplate(ByVal TemplateID As Long, ByVal GE As ZalleviaGenericEntityBase) As Boolean
-            Throw New NotImplementedException("#11")
+            Dim da As New DataAction(m_App.UserCredentials)
+            Dim values As DataTable = da.GetDataTableParametrized("SELECT FieldName, Value FROM " & m_App.UserCredentials.EntitiesDatabase & "..RecordTemplateValues WHERE TemplateID = @ID",
+                                                                  CommandType.Text, {da.GetDataParameter("@ID", SqlDbType.BigInt, TemplateID)})
+            For Each row As DataRow In values.Rows
+                If GE.GetField(CStr(row("FieldName"))) IsNot Nothing Then GE.SetValue(CStr(row("FieldName")), row("Value"))
+            Next
+            Return values.Rows.Count > 0
         End Function
 
     End Class
