@@ -29,7 +29,7 @@ Namespace BusinessLogic.Reporting
 
         Public Sub New()
             Text = "Print"
-            ClientSize = New Size(780, 560)
+            ClientSize = New Size(1080, 720)
             StartPosition = FormStartPosition.CenterParent
             MinimizeBox = False
             ShowInTaskbar = False

@@ -40,6 +40,7 @@ Namespace RecordTemplate
                 AddHandler list.SelectedIndexChanged, Sub() description.Text = If(TryCast(CType(list.SelectedItem, ListItem)?.Data, DataRow)?("Description").ToString(), "")
                 AddHandler list.DoubleClick, Sub() If list.SelectedItem IsNot Nothing Then dlg.DialogResult = DialogResult.OK
                 dlg.Controls.AddRange({list, description, New Label With {.Dock = DockStyle.Top, .Text = If(Prompt <> "", Prompt, "Choose a template for the new record:")}})
+                description.BringToFront()
                 list.BringToFront()
                 If list.Items.Count > 0 Then list.SelectedIndex = 0
                 If dlg.ShowDialog() <> DialogResult.OK OrElse list.SelectedItem Is Nothing Then Return False
