@@ -49,11 +49,10 @@ CREATE TABLE RecordTemplateValues (ID int IDENTITY(1,1) PRIMARY KEY, TemplateID 
   Value nvarchar(MAX) NULL)
 GO
 
--- When a new record offers the template dialog: the row of EntityID 0 holds ShowTemplateOnNew for every entity and
--- its ShowTemplateScope ('Global': every entity, 'Service': the entities whose own row has ShowTemplateOnNew set);
--- an entity's row may also name the template that fills its new records (DefaultTemplateID).
+-- Whether a new record of an entity starts from the record-template dialog, and its default template
+-- (spGetUserEntityRecordTemplatePreferences, read for every new record).
 CREATE TABLE RecordTemplatePreferences (ID int IDENTITY(1,1) PRIMARY KEY, EntityID int NOT NULL, ShowTemplateOnNew bit NOT NULL DEFAULT 0,
-  ShowTemplateScope nvarchar(20) NULL, DefaultTemplateID int NULL)
+  ShowTemplateScope nvarchar(20) NULL, ShowTemplateOnNewEntity bit NOT NULL DEFAULT 0, DefaultTemplateID int NULL)
 GO
 
 CREATE TABLE Alerts (ID int IDENTITY(1,1) PRIMARY KEY, EntityID int NOT NULL, RecordID int NOT NULL, Subject nvarchar(200) NOT NULL,
@@ -100,8 +99,9 @@ INSERT INTO RecordTemplateValues (TemplateID, FieldName, Value) VALUES
   (3, 'ContactType', 'Partner')
 GO
 
-INSERT INTO RecordTemplatePreferences (EntityID, ShowTemplateOnNew, ShowTemplateScope, DefaultTemplateID) VALUES
-  (0, 0, 'Service', NULL), (4, 1, NULL, NULL)
+-- New contacts offer the template dialog once ShowTemplateOnNew is set.
+INSERT INTO RecordTemplatePreferences (EntityID, ShowTemplateOnNew, ShowTemplateScope, ShowTemplateOnNewEntity, DefaultTemplateID) VALUES
+  (4, 0, 'Service', 1, NULL)
 GO
 
 INSERT INTO Alerts (EntityID, RecordID, Subject, Message, AlertDate, Active) VALUES
