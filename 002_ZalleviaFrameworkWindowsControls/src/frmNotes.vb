@@ -12,8 +12,8 @@ Friend Class frmNotes
     End Sub
 
     Private Sub btnClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnClose.Click
-        ' Hides rather than closes, so the same instance can be shown again.
-        Me.Hide()
+        ' Closing a dialog shown with ShowDialog only hides it, so the same instance can be shown again.
+        Me.Close()
     End Sub
 
     ''' <summary>
