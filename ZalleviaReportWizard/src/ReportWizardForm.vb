@@ -13,7 +13,7 @@ Namespace BusinessLogic.Reporting
         Inherits Form
         Implements IReportWizard
 
-        Private ReadOnly lstReports As New ListBox With {.Dock = DockStyle.Left, .Width = 180, .IntegralHeight = False}
+        Private ReadOnly lstReports As New ListBox With {.Dock = DockStyle.Left, .Width = 150, .IntegralHeight = False}
         Private ReadOnly pnlPreview As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True, .FlowDirection = FlowDirection.TopDown,
                                                                  .WrapContents = False, .BackColor = Color.DimGray}
         Private WithEvents m_Document As New PrintDocument()
@@ -29,7 +29,7 @@ Namespace BusinessLogic.Reporting
 
         Public Sub New()
             Text = "Print"
-            ClientSize = New Size(1080, 720)
+            ClientSize = New Size(960, 680)
             StartPosition = FormStartPosition.CenterParent
             MinimizeBox = False
             ShowInTaskbar = False
@@ -127,7 +127,7 @@ Namespace BusinessLogic.Reporting
             End Using
         End Sub
 
-        ''' <summary>Shows the selected report's pages: Letter size at 100 dots an inch, one-inch margins, drawn by PrintPage.</summary>
+        ''' <summary>Shows the selected report's pages: Letter size with one-inch margins drawn by PrintPage at 90 dots an inch.</summary>
         Private Sub ShowPreview(ByVal sender As Object, ByVal e As EventArgs)
             For Each old As PictureBox In pnlPreview.Controls.OfType(Of PictureBox)().ToList()
                 old.Image.Dispose()
@@ -137,10 +137,11 @@ Namespace BusinessLogic.Reporting
             m_iLine = 0
             Dim args As PrintPageEventArgs
             Do
-                Dim page As New Bitmap(850, 1100)
+                Dim page As New Bitmap(765, 990)
                 page.SetResolution(100, 100)
                 Using g As Graphics = Graphics.FromImage(page)
                     g.Clear(Color.White)
+                    g.ScaleTransform(0.9F, 0.9F)
                     args = New PrintPageEventArgs(g, New Rectangle(100, 100, 650, 900), New Rectangle(0, 0, 850, 1100), Nothing)
                     m_Document_PrintPage(m_Document, args)
                 End Using
