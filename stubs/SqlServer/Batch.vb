@@ -4,6 +4,7 @@
 '     [WHERE cond] [UNION [ALL] SELECT ...] [ORDER BY expr [ASC|DESC], ...]
 '   INSERT INTO name (cols) VALUES (...), (...);  UPDATE name SET col = expr, ... [WHERE cond];
 '   DELETE [FROM] name [WHERE cond];  [EXEC] proc [arg, ... | @name = arg, ...];  CREATE TABLE;  CREATE VIEW name AS SELECT
+'   ALTER TABLE name ADD column, ...
 ' Names may be db..obj, db.dbo.obj, [db].dbo.obj (only the last part counts). Expressions: literals ('text', N'text',
 ' numbers, NULL, -n), @parameters, columns, COUNT(*), SCOPE_IDENTITY(), @@IDENTITY, (...), comparisons, LIKE,
 ' IS [NOT] NULL, NOT, AND, OR. Statements are separated by ; or by nothing (a newline). Text compares ignoring case.
@@ -68,7 +69,7 @@ Namespace SqlServerStandIn
             Public Descending As New List(Of Boolean)
         End Class
 
-        Private Shared ReadOnly StatementWords As String() = {"SELECT", "INSERT", "UPDATE", "DELETE", "EXEC", "EXECUTE", "CREATE"}
+        Private Shared ReadOnly StatementWords As String() = {"SELECT", "INSERT", "UPDATE", "DELETE", "EXEC", "EXECUTE", "CREATE", "ALTER"}
         Private Shared ReadOnly ClauseWords As String() = {"FROM", "WHERE", "ORDER", "UNION", "AS", "AND", "OR", "NOT", "LIKE", "IS", "ASC", "DESC"}
         Private Shared ReadOnly Comparisons As String() = {"=", "<>", "!=", "<", ">", "<=", ">="}
         Private Shared ReadOnly Invariant As CultureInfo = CultureInfo.InvariantCulture
@@ -105,6 +106,7 @@ Namespace SqlServerStandIn
                     Case "UPDATE" : RunUpdate()
                     Case "DELETE" : RunDelete()
                     Case "CREATE" : RunCreate()
+                    Case "ALTER" : RunAlter()
                     Case Else : RunProcedure()
                 End Select
             Loop
@@ -669,37 +671,54 @@ Namespace SqlServerStandIn
             Dim table As New DataTable(ParseObjectName())
             Expect("(")
             Do
-                Dim column As DataColumn = table.Columns.Add(ExpectName(), ClrType(ExpectName()))
-                If Accept("(") Then
-                    While Not Accept(")")
-                        NextToken()
-                    End While
-                End If
-                Do
-                    If Accept("IDENTITY") Then
-                        column.AutoIncrement = True
-                        If Accept("(") Then
-                            column.AutoIncrementSeed = CLng(ParseValue())
-                            Expect(",")
-                            column.AutoIncrementStep = CLng(ParseValue())
-                            Expect(")")
-                        End If
-                    ElseIf Accept("PRIMARY") Then
-                        Expect("KEY")
-                        table.PrimaryKey = {column}
-                    ElseIf Accept("NOT") Then
-                        Expect("NULL")
-                        column.AllowDBNull = False
-                    ElseIf Accept("DEFAULT") Then
-                        column.DefaultValue = ParseValue()
-                    ElseIf Not Accept("NULL") Then
-                        Exit Do
-                    End If
-                Loop
+                ParseColumn(table)
             Loop While Accept(",")
             Expect(")")
             m_oDb.Tables.Add(table)
             m_oDb.Dirty = True
+        End Sub
+
+        ''' <summary>ALTER TABLE name ADD column, ...: the new columns are empty (or their default) in the rows there are.</summary>
+        Private Sub RunAlter()
+            Expect("ALTER")
+            Expect("TABLE")
+            Dim table As DataTable = m_oDb.Table(ParseObjectName())
+            Expect("ADD")
+            Do
+                ParseColumn(table)
+            Loop While Accept(",")
+            m_oDb.Dirty = True
+        End Sub
+
+        ''' <summary>name type [(size)] [IDENTITY[(seed, step)]] [PRIMARY KEY] [NOT NULL|NULL] [DEFAULT literal]</summary>
+        Private Sub ParseColumn(ByVal Table As DataTable)
+            Dim column As DataColumn = Table.Columns.Add(ExpectName(), ClrType(ExpectName()))
+            If Accept("(") Then
+                While Not Accept(")")
+                    NextToken()
+                End While
+            End If
+            Do
+                If Accept("IDENTITY") Then
+                    column.AutoIncrement = True
+                    If Accept("(") Then
+                        column.AutoIncrementSeed = CLng(ParseValue())
+                        Expect(",")
+                        column.AutoIncrementStep = CLng(ParseValue())
+                        Expect(")")
+                    End If
+                ElseIf Accept("PRIMARY") Then
+                    Expect("KEY")
+                    Table.PrimaryKey = {column}
+                ElseIf Accept("NOT") Then
+                    Expect("NULL")
+                    column.AllowDBNull = False
+                ElseIf Accept("DEFAULT") Then
+                    column.DefaultValue = ParseValue()
+                ElseIf Not Accept("NULL") Then
+                    Exit Do
+                End If
+            Loop
         End Sub
 
         Private Shared Function ClrType(ByVal SqlType As String) As Type

@@ -1,0 +1,50 @@
+Namespace Application
+
+    ''' <summary>
+    ''' A list of records for the user to look at or pick from: the entity find dialog (a search box above the list
+    ''' searches again as the user types), the records that refer to a record, and a record's history.
+    ''' </summary>
+    Friend Class FindDialog
+        Inherits Form
+
+        Private ReadOnly m_Search As Func(Of String, DataTable)
+        Private ReadOnly txtSearch As New TextBox With {.Dock = DockStyle.Top}
+        Private ReadOnly grdList As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
+            .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = False, .RowHeadersVisible = False,
+            .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells}
+
+        ''' <summary>A list of the rows; with Search, a search box (starting with SearchText) that gives the rows shown.</summary>
+        Friend Sub New(ByVal Title As String, ByVal Rows As DataTable, ByVal Search As Func(Of String, DataTable), ByVal SearchText As String, ByVal CanCancel As Boolean)
+            Text = Title
+            ClientSize = New Size(520, 340)
+            StartPosition = FormStartPosition.CenterParent
+            MinimizeBox = False
+            ShowInTaskbar = False
+            Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 34}
+            Dim cmdCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Visible = CanCancel}
+            Dim cmdOK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
+            buttons.Controls.AddRange({cmdCancel, cmdOK})
+            Controls.AddRange({grdList, buttons})
+            AcceptButton = cmdOK
+            CancelButton = If(CanCancel, cmdCancel, cmdOK)
+            AddHandler grdList.CellDoubleClick, Sub(s, e) If e.RowIndex >= 0 Then DialogResult = DialogResult.OK
+            m_Search = Search
+            If Search IsNot Nothing Then
+                Controls.Add(txtSearch)
+                txtSearch.Text = SearchText
+                AddHandler txtSearch.TextChanged, Sub() grdList.DataSource = m_Search(txtSearch.Text)
+                Rows = Search(SearchText)
+            End If
+            grdList.DataSource = Rows
+        End Sub
+
+        ''' <summary>The row the user chose, or Nothing.</summary>
+        Friend ReadOnly Property SelectedRow As DataRow
+            Get
+                Return TryCast(grdList.CurrentRow?.DataBoundItem, DataRowView)?.Row
+            End Get
+        End Property
+
+    End Class
+
+End Namespace
