@@ -16,6 +16,12 @@ CREATE TABLE FormTemplateProperties (ID int IDENTITY(1,1) PRIMARY KEY, Component
   Value nvarchar(MAX) NULL)
 GO
 
+-- Whether a new record of an entity starts from the record-template dialog, and its default template
+-- (spGetUserEntityRecordTemplatePreferences, read for every new record).
+CREATE TABLE RecordTemplatePreferences (ID int IDENTITY(1,1) PRIMARY KEY, EntityID int NOT NULL, ShowTemplateOnNew bit NOT NULL DEFAULT 0,
+  ShowTemplateScope nvarchar(20) NULL, ShowTemplateOnNewEntity bit NOT NULL DEFAULT 0, DefaultTemplateID int NULL)
+GO
+
 -- Contacts: comments (rich text) and a script (a Scripts record the application creates for the contact).
 ALTER TABLE Contacts ADD Comments ntext NULL, ScriptID int NULL
 GO

@@ -1,0 +1,202 @@
+Imports Xunit
+Imports Zallevia.Framework.Application
+Imports Zallevia.Framework.DataServices
+Imports Zallevia.Framework.WindowsControls
+
+Public Class RecordFormTests
+
+    Private m_App As ZalleviaApplication
+    Private Shared s_Answer As EventHandler
+
+    Public Sub New()
+        RemoveHandler System.Windows.Forms.Application.Idle, s_Answer
+        TestDatabase.Fresh()
+        m_App = New ZalleviaApplication(New UserCredentials With {.ZalleviaUserID = 1, .CultureID = 1033, .EntitiesDatabase = "Zallevia"})
+    End Sub
+
+    ''' <summary>The record form of the command line, shown.</summary>
+    Private Function Open(ByVal CommandLine As String) As RecordForm
+        Dim form As RecordForm = RecordForm.Create(m_App, CommandLine)
+        form.Show()
+        System.Windows.Forms.Application.DoEvents()
+        Return form
+    End Function
+
+    Private Shared Function DC(ByVal Form As RecordForm) As ZalleviaDataControl
+        Return CType(Form.DataControl, ZalleviaDataControl)
+    End Function
+
+    Private Shared Function Field(ByVal Form As RecordForm, ByVal Name As String) As ZalleviaDataFieldControlBase
+        Return CType(Form.Components(Name), ZalleviaDataFieldControlBase)
+    End Function
+
+    Private Shared Sub Send(ByVal Form As RecordForm, ByVal Command As String)
+        DC(Form).FormTemplateContext.Coordinator.SendMessage(Nothing, "DATACONTROL", Command)
+    End Sub
+
+    ''' <summary>Answers the next modal windows (message boxes, dialogs), one action each in order, as they show.</summary>
+    Private Shared Sub Answer(ByVal ParamArray Actions() As Action(Of Form))
+        Dim answered As New HashSet(Of Form)
+        Dim handler As EventHandler = Nothing
+        handler = Sub(s, e)
+                      Dim dialog As Form = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible AndAlso Not answered.Contains(f))
+                      If dialog Is Nothing Then Return
+                      answered.Add(dialog)
+                      Actions(answered.Count - 1)(dialog)
+                      If answered.Count = Actions.Length Then RemoveHandler System.Windows.Forms.Application.Idle, handler
+                  End Sub
+        AddHandler System.Windows.Forms.Application.Idle, handler
+        s_Answer = handler
+    End Sub
+
+    Private Shared Function Reply(ByVal Result As DialogResult) As Action(Of Form)
+        Return Sub(f) f.DialogResult = Result
+    End Function
+
+    ''' <summary>Keeps the names listed by a list dialog (its "Name" or "Changes" column), then gives Result.</summary>
+    Private Shared Function ListAndReply(ByVal Names As List(Of String), ByVal Result As DialogResult, Optional ByVal Pick As String = Nothing) As Action(Of Form)
+        Return Sub(f)
+                   Dim grid As DataGridView = f.Controls.OfType(Of DataGridView)().Single()
+                   Dim column As String = If(grid.Columns.Contains("Name"), "Name", "Changes")
+                   For Each row As DataGridViewRow In grid.Rows
+                       Names.Add(CStr(row.Cells(column).Value))
+                       If CStr(row.Cells(column).Value) = Pick Then grid.CurrentCell = row.Cells(column)
+                   Next
+                   f.DialogResult = Result
+               End Sub
+    End Function
+
+    <Fact>
+    Public Sub CommandLineOpensTheRecordWithItsFieldsFilledAndTheUsersPermissions()
+        m_App = New ZalleviaApplication(New UserCredentials With {.ZalleviaUserID = 2, .CultureID = 1033, .EntitiesDatabase = "Zallevia"})
+        Using form As RecordForm = Open("Contacts|OPEN:1")
+            Assert.Equal("Ann Smith", Field(form, "txtName").Value)
+            Assert.Equal("Redmond", Field(form, "txtCity").Value)
+            Assert.Same(form.Components("txtName"), DC(form).BoundControls("Name"))
+            Assert.EndsWith("1", form.Text)
+            Assert.True(DC(form).tbarMain.Tools("SAVE").SharedProps.Visible)
+            Assert.False(DC(form).tbarMain.Tools("DELETE_RECORD").SharedProps.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ParamsStartANewRecordWithTheirValuesThatIsSaved()
+        Using form As RecordForm = Open("Contacts|PARAMS(Name=Ann|City=Oslo)")
+            Assert.Equal(-1L, DC(form).RecordID)
+            Assert.Equal("Ann", Field(form, "txtName").Value)
+            Assert.Equal("Oslo", Field(form, "txtCity").Value)
+            Assert.True(DC(form).Save())
+        End Using
+        Assert.Equal("Oslo", m_App.GetEntityObject("Contacts", 4).GetValue("City"))
+    End Sub
+
+    <Fact>
+    Public Sub FindLoadsTheChosenRecord()
+        Using form As RecordForm = Open("Companies|OPEN:1")
+            Dim listed As New List(Of String)
+            Answer(ListAndReply(listed, DialogResult.OK, "Contoso Ltd"))
+            Send(form, "FIND")
+            Assert.Equal({"Contoso Ltd", "Northwind Traders"}, listed)
+            Assert.Equal(2L, DC(form).RecordID)
+            Assert.Equal("Contoso Ltd", Field(form, "txtName").Value)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FindPicksTheOnlyMatchAtOnceAndListsSeveralWithinTheHiddenFilter()
+        Dim name As String = Nothing
+        Assert.Equal(2L, m_App.DisplayEntityFindDialog("Contacts", "Bru", "", name))
+        Assert.Equal("Bruno Weber", name)
+        Assert.Equal(-1L, m_App.DisplayEntityFindDialog("Contacts", "Zed", "", name))
+        Dim listed As New List(Of String)
+        Answer(ListAndReply(listed, DialogResult.Cancel))
+        Assert.Equal(0L, m_App.DisplayEntityFindDialog("Contacts", "", "ContactType <> 'Partner'", name))
+        Assert.Equal({"Ann Smith", "Bruno Weber"}, listed)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteIsRefusedWithTheDependenciesShownWhileOtherRecordsReferToTheRecord()
+        Dim listed As New List(Of String)
+        Using form As RecordForm = Open("Companies|OPEN:1")
+            Answer(Reply(DialogResult.Yes), Reply(DialogResult.Yes), ListAndReply(listed, DialogResult.OK))
+            Send(form, "DELETE")
+        End Using
+        Assert.Equal({"Ann Smith"}, listed)
+        Assert.NotNull(m_App.GetEntityObject("Companies", 1))
+        Using form As RecordForm = Open("Contacts|OPEN:3")
+            Answer(Reply(DialogResult.Yes))
+            Send(form, "DELETE")
+            Assert.Equal(-1L, DC(form).RecordID)
+        End Using
+        Assert.Null(m_App.GetEntityObject("Contacts", 3))
+    End Sub
+
+    <Fact>
+    Public Sub RecordHistoryListsTheSavedChanges()
+        Dim listed As New List(Of String)
+        Using form As RecordForm = Open("Companies|OPEN:2")
+            DC(form).SetValue("Name", "Contoso")
+            Assert.True(DC(form).Save())
+            Answer(ListAndReply(listed, DialogResult.Cancel))
+            Send(form, "RECORDHISTORY")
+        End Using
+        Assert.Equal({"Company Name: 'Contoso Ltd' -> 'Contoso'"}, listed)
+        Answer(Reply(DialogResult.Cancel))
+        Assert.False(m_App.ShowRecordHistory("Companies", 2))
+    End Sub
+
+    <Fact>
+    Public Sub ShowDependenciesListsTheRecordsThatReferToTheRecord()
+        Dim listed As New List(Of String)
+        Using form As RecordForm = Open("Companies|OPEN:1")
+            Dim strip As ToolStrip = DC(form).Controls.OfType(Of Control)().SelectMany(Function(c) c.Controls.Cast(Of Control)()).SelectMany(Function(c) c.Controls.Cast(Of Control)().Concat({c})).OfType(Of ToolStrip)().First()
+            Answer(ListAndReply(listed, DialogResult.OK))
+            strip.Items.Cast(Of ToolStripItem)().First(Function(i) TypeOf i.Tag Is Infragistics.Win.UltraWinToolbars.ToolBase AndAlso CType(i.Tag, Infragistics.Win.UltraWinToolbars.ToolBase).Key = "SHOW_DEPENDENCIES").PerformClick()
+        End Using
+        Assert.Equal({"Ann Smith"}, listed)
+    End Sub
+
+    <Fact>
+    Public Sub FieldsAreReadAndWrittenByName()
+        Using form As RecordForm = Open("Companies|OPEN:1")
+            Dim dcForm As ZalleviaDataControl = DC(form)
+            Assert.Equal("Northwind Traders", dcForm("Name"))
+            dcForm.SetValue("Name", "Northwind")
+            Assert.Equal("Northwind", Field(form, "txtName").Value)
+            Field(form, "txtName").Value = "Northwind Inc"
+            Assert.Equal("Northwind Inc", dcForm.GetValue("Name"))
+            Assert.Equal("Northwind", dcForm.EntityObject.GetValue("Name"))
+            dcForm.TransferDataToObject(False)
+            Assert.Equal("Northwind Inc", dcForm.EntityObject.GetValue("Name"))
+            dcForm.EntityObject.SetValue("WebSite", "http://northwind.example.org")
+            dcForm.RetrieveDataFromObject()
+            Assert.Equal("http://northwind.example.org", Field(form, "txtWebSite").Value)
+            Assert.Throws(Of ZalleviaDataFieldDoesNotExist)(Function() dcForm.GetValue("Phone"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TemplatePropertiesAndFieldSecurityConfigureTheFieldControls()
+        Dim da As New DataAction(m_App.UserCredentials)
+        da.ExecuteNonQuery("UPDATE Zallevia..Entities SET FieldLevelSecurity = 1 WHERE ID = 3; " &
+                           "INSERT INTO Zallevia..EntityFieldPermissions (EntityID, FieldName, UserID, CanRead, CanEdit) VALUES (3, 'WebSite', 0, 0, 0); " &
+                           "INSERT INTO Zallevia..FormTemplateComponents (ID, EntityID, Sequence, Name, TypeName, X, Y, Width, Height) VALUES (350, 3, 3, 'txtCopy', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 64, 420, 22); " &
+                           "INSERT INTO Zallevia..FormTemplateProperties (ComponentID, Name, Value) VALUES (301, 'LabelCaption', 'Firm'), (301, 'RunMode', 'New Only'), " &
+                           "(350, 'FieldName', 'Name'), (350, 'DisableGEDataTransfer', '1'), (350, 'LabelCaption', 'Copy')")
+        Using form As RecordForm = Open("Companies|OPEN:1")
+            Dim name As ZalleviaDataFieldControlBase = Field(form, "txtName")
+            Assert.Equal("Firm", name.LabelText)
+            Assert.True(name.Required)
+            Assert.False(name.Controls.OfType(Of TextBox)().Single().Enabled)
+            Assert.False(Field(form, "txtWebSite").Read)
+            Assert.Contains(Field(form, "txtWebSite").Controls.OfType(Of Label)(), Function(l) l.Visible AndAlso l.Text.EndsWith("WebSite"))
+            Dim copy As ZalleviaDataFieldControlBase = Field(form, "txtCopy")
+            Assert.Equal("Copy", copy.LabelText)
+            Assert.Equal("", copy.Value & "")
+            copy.Value = "Other"
+            DC(form).TransferDataToObject(False)
+            Assert.Equal("Northwind Traders", DC(form).EntityObject.GetValue("Name"))
+        End Using
+    End Sub
+
+End Class
