@@ -199,4 +199,34 @@ Public Class RecordFormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub WarningsOfTheLoadedRecordReachTheUser()
+        Dim titles As New List(Of String)
+        Using form As RecordForm = Open("Companies|OPEN:1")
+            DC(form).SetValue("Name", "")
+            Answer(Sub(f)
+                       titles.Add(f.Text)
+                       f.DialogResult = DialogResult.OK
+                   End Sub)
+            Assert.False(DC(form).Save())
+        End Using
+        Assert.Equal({"Company"}, titles)
+    End Sub
+
+    <Fact>
+    Public Sub SubTypeRecordDialogKeepsTheChangesOnOKAndUndoesThemOnCancel()
+        Dim phone As Zallevia.Framework.BusinessLogic.GenericEntity.ZalleviaGenericEntityBase = m_App.GetEntityObject("Contacts", 1).SubTypes("Contact Phones")(0)
+        Dim edit As Func(Of String, Action(Of Form)) = Function(Number) Sub(f)
+                                                                            Field(CType(f, RecordForm), "txtNumber").Value = Number
+                                                                            Dim buttons As ZalleviaDataControl = DC(CType(f, RecordForm))
+                                                                            If Number.StartsWith("1") Then buttons.cmdOK.PerformClick() Else buttons.cmdCancel.PerformClick()
+                                                                        End Sub
+        Answer(edit("111"))
+        Assert.Equal(DialogResult.OK, m_App.DisplaySubTypeEntityRecordDialog(phone, "Phone", Nothing))
+        Assert.Equal("111", phone.GetValue("Number"))
+        Answer(edit("222"))
+        Assert.Equal(DialogResult.Cancel, m_App.DisplaySubTypeEntityRecordDialog(phone, "Phone", Nothing))
+        Assert.Equal("111", phone.GetValue("Number"))
+    End Sub
+
 End Class

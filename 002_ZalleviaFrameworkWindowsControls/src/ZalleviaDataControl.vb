@@ -416,13 +416,9 @@ Partial Public Class ZalleviaDataControl
         ' The control counts as initialized as soon as an entity is supplied, even if that
         ' entity is Nothing.
         m_bIsInitialized = True
-        If m_oFormTemplateContext Is Nothing Then
-            m_oFormTemplateContext = New ZalleviaFormTemplateContext(Ge)
-        Else
-            ' Reusing the existing context keeps any context created by an earlier getter
-            ' call, and the WithEvents handlers stay attached to it.
-            m_oFormTemplateContext.GE = Ge
-        End If
+        ' Set through the property, so GEChanged attaches the warning handler to the first
+        ' entity too; an existing context is reused and keeps its WithEvents handlers.
+        FormTemplateContext.GE = Ge
     End Sub
 
     ''' <summary>

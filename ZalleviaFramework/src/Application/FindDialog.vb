@@ -11,13 +11,13 @@ Namespace Application
         Private ReadOnly txtSearch As New TextBox With {.Dock = DockStyle.Top}
         Private ReadOnly grdList As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
             .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = False, .RowHeadersVisible = False,
-            .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells}
+            .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill}
 
         ''' <summary>A list of the rows; with Search, a search box (starting with SearchText) that gives the rows shown.</summary>
         Friend Sub New(ByVal Title As String, ByVal Rows As DataTable, ByVal Search As Func(Of String, DataTable), ByVal SearchText As String, ByVal CanCancel As Boolean)
             Text = Title
             ClientSize = New Size(520, 340)
-            StartPosition = FormStartPosition.CenterParent
+            StartPosition = FormStartPosition.CenterScreen
             MinimizeBox = False
             ShowInTaskbar = False
             Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 34}

@@ -77,7 +77,7 @@ Namespace Application
             Dim da As New DataAction(m_App.UserCredentials)
             Dim db As String = m_App.UserCredentials.EntitiesDatabase & ".."
             Dim top As Integer = If(m_Dialog, 0, DataControl.Height)
-            Dim extent As New Size(300, 60)
+            Dim extent As New Size(640, 60)
             For Each row As DataRow In ZalleviaGenericEntityBase.Query(da, "SELECT * FROM " & db & "FormTemplateComponents WHERE EntityID = @EntityID ORDER BY Sequence", "@EntityID", CInt(m_GE.EntityID)).Rows
                 Try
                     Dim c As Control = CType(InstanceCreator.CreateInstance(CStr(row("AssemblyName")), CStr(row("TypeName"))), Control)
