@@ -5,6 +5,7 @@
 Public Class CodeScriptComponent
     Inherits WindowsControls.FormComponent
     Private m_sDataField As String = ""
+    Private m_bEnabledChanging As Boolean
 
     Public Overrides Property ApplicationObject() As Zallevia.Framework.Application.ZalleviaApplication
         Get
@@ -243,11 +244,11 @@ Public Class CodeScriptComponent
         End Try
     End Sub
     ''' <summary>
-    ''' Reloads the editor from the linked record. Unlike OnFormComponentConfig, the record's type
-    ''' and language are applied even when they are 0 or less.
+    ''' Reloads the editor from the linked record (through IFormComponent.Refresh and Refresh). Unlike
+    ''' OnFormComponentConfig, the record's type and language are applied even when they are 0 or less.
     ''' </summary>
-    Public Overrides Sub Refresh()
-        If Not m_sDataField Is Nothing AndAlso m_sDataField.Length > 0 Then
+    Protected Overrides Sub OnRefresh()
+        If Not m_bEnabledChanging AndAlso Not m_sDataField Is Nothing AndAlso m_sDataField.Length > 0 Then
             Dim oField As BusinessLogic.GenericEntity.ZalleviaDataFieldBase
             Dim lScriptLanguageID As Long
 
@@ -284,6 +285,20 @@ Public Class CodeScriptComponent
                 End If
             End If
         End If
+        MyBase.OnRefresh()
+    End Sub
+    ''' <summary>
+    ''' Mono repaints a control through Refresh when it or its form is enabled or disabled (as a modal
+    ''' dialog such as the script buttons' opens and closes); that repaint must not reload the script
+    ''' and drop the user's edits.
+    ''' </summary>
+    Protected Overrides Sub OnEnabledChanged(ByVal e As EventArgs)
+        m_bEnabledChanging = True
+        Try
+            MyBase.OnEnabledChanged(e)
+        Finally
+            m_bEnabledChanging = False
+        End Try
     End Sub
     Public Overrides Property Text() As String
         Get

@@ -365,7 +365,7 @@ ExitLoops:
             If oToken Is Nothing Then
                 tokStream = .GetTokenStream(.Tokens.IndexOf(SelectedView.Selection.EndOffset - 1 - iOffset))
             Else
-                tokStream = .GetTokenStream(.Tokens.IndexOf(oToken.EndOffset + 1))
+                tokStream = .GetTokenStream(.Tokens.IndexOf(oToken.StartOffset) + 1)
             End If
 
             Dim tok As Token
@@ -546,8 +546,8 @@ ExitLoops:
     End Sub
 
     ''' <summary>
-    ''' Reduces a path to its file name up to the first dot. Example: "C:\Repo\Foo.Bar.xml" gives
-    ''' "Foo". A blank input returns "".
+    ''' Reduces a path (\ or / separated) to its file name without its extension, the name of the
+    ''' assembly it documents. Example: "C:\Repo\Foo.Bar.xml" gives "Foo.Bar". A blank input returns "".
     ''' </summary>
     Public Function GetAssemblyNameFromFileName(ByVal FileName As String) As String
         Dim iChar As Integer
@@ -555,14 +555,14 @@ ExitLoops:
         If FileName.Length > 0 Then
             ' FileName is the XML file for the object in the repository
             For iChar = FileName.Length - 1 To 0 Step -1
-                If FileName.Substring(iChar, 1) = "\" Then
+                If FileName.Substring(iChar, 1) = "\" OrElse FileName.Substring(iChar, 1) = "/" Then
                     Exit For
                 End If
             Next
             If iChar > 0 Then
                 FileName = FileName.Substring(iChar + 1)
             End If
-            iChar = FileName.IndexOf(".")
+            iChar = FileName.LastIndexOf(".")
             If iChar >= 0 Then
                 FileName = FileName.Substring(0, iChar)
             End If
@@ -827,9 +827,9 @@ ExitLoops:
     ''' Resolves a dotted path to a type name one member at a time. The first segment of
     ''' sSubItemString is dropped because sItemFullName already holds its type. Example: for
     ''' "System.Data.DataRow" and "oRow.Table.Columns", Table gives "System.Data.DataTable". The
-    ''' recursion with "Table.Columns" then gives "System.Data.DataColumnCollection". Names match
-    ''' ignoring case, the first matching member wins, and a segment matching no member yields
-    ''' Nothing.
+    ''' recursion with "Table.Columns" then gives "System.Data.DataColumnCollection". A method gives
+    ''' its return type, a field its type. Names match ignoring case, the first matching member wins,
+    ''' and a segment matching no member yields Nothing.
     ''' </summary>
     Private Function GetSubItemTypeName(ByVal sItemFullName As String, ByVal sSubItemString As String) As String
         If sSubItemString.IndexOf(".") >= 0 Then
@@ -854,7 +854,9 @@ ExitLoops:
                             Case MemberTypes.Property
                                 sType = CType(member, PropertyInfo).PropertyType.FullName
                             Case MemberTypes.Method
-                                sType = CType(member, MethodInfo).Name
+                                sType = CType(member, MethodInfo).ReturnType.FullName
+                            Case MemberTypes.Field
+                                sType = CType(member, FieldInfo).FieldType.FullName
                         End Select
 
                         If bLast Then

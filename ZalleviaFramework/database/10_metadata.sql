@@ -57,7 +57,7 @@ CREATE TABLE RepositoryObjects (ID int IDENTITY(1,1) PRIMARY KEY, Name nvarchar(
 GO
 
 -- Sample business tables.
-CREATE TABLE Companies (ID int IDENTITY(1,1) PRIMARY KEY, Name nvarchar(100) NOT NULL, WebSite nvarchar(200) NULL)
+CREATE TABLE Companies (ID int IDENTITY(1,1) PRIMARY KEY, Name nvarchar(100) NOT NULL, WebSite nvarchar(200) NULL, ScriptID int NULL)
 GO
 
 CREATE TABLE Contacts (ID int IDENTITY(1,1) PRIMARY KEY, Name nvarchar(100) NOT NULL, Email nvarchar(100) NULL,

@@ -284,6 +284,7 @@ Namespace ActiproSoftware.SyntaxEditor
             Dim start As Integer = m_Editor.SelectionStart
             m_Editor.SelectedText = text
             m_Editor.Select(start + text.Length, 0)
+            m_Editor.Invalidate() ' Mono leaves the lines after a multi-line insert half drawn.
         End Sub
     End Class
 
