@@ -180,7 +180,7 @@ Public Class RecordFormTests
         Dim da As New DataAction(m_App.UserCredentials)
         da.ExecuteNonQuery("UPDATE Zallevia..Entities SET FieldLevelSecurity = 1 WHERE ID = 3; " &
                            "INSERT INTO Zallevia..EntityFieldPermissions (EntityID, FieldName, UserID, CanRead, CanEdit) VALUES (3, 'WebSite', 0, 0, 0); " &
-                           "INSERT INTO Zallevia..FormTemplateComponents (ID, EntityID, Sequence, Name, TypeName, X, Y, Width, Height) VALUES (350, 3, 3, 'txtCopy', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 64, 420, 22); " &
+                           "INSERT INTO Zallevia..FormTemplateComponents (ID, EntityID, Sequence, Name, TypeName, X, Y, Width, Height) VALUES (350, 3, 4, 'txtCopy', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 294, 420, 22); " &
                            "INSERT INTO Zallevia..FormTemplateProperties (ComponentID, Name, Value) VALUES (301, 'LabelCaption', 'Firm'), (301, 'RunMode', 'New Only'), " &
                            "(350, 'FieldName', 'Name'), (350, 'DisableGEDataTransfer', '1'), (350, 'LabelCaption', 'Copy')")
         Using form As RecordForm = Open("Companies|OPEN:1")

@@ -22,13 +22,12 @@ CREATE TABLE RecordTemplatePreferences (ID int IDENTITY(1,1) PRIMARY KEY, Entity
   ShowTemplateScope nvarchar(20) NULL, ShowTemplateOnNewEntity bit NOT NULL DEFAULT 0, DefaultTemplateID int NULL)
 GO
 
--- Contacts: comments (rich text) and a script (a Scripts record the application creates for the contact).
-ALTER TABLE Contacts ADD Comments ntext NULL, ScriptID int NULL
+-- Contacts: comments (rich text).
+ALTER TABLE Contacts ADD Comments ntext NULL
 GO
 
-INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType, SQLFieldSize, DefaultInView, LinkedEntity, LinkedEntityField, LinkType, HelpText) VALUES
-  (11901, 4, 18, 'Comments', 'Comments', 'ntext', 0, 0, NULL, NULL, NULL, 'Notes on the contact, with formatting.'),
-  (11902, 4, 19, 'ScriptID', 'Script', 'int', 4, 0, 'Scripts', 'ID', 'AppManaged', 'A script kept with the contact.')
+INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType, SQLFieldSize, DefaultInView, HelpText) VALUES
+  (11901, 4, 18, 'Comments', 'Comments', 'ntext', 0, 0, 'Notes on the contact, with formatting.')
 GO
 
 UPDATE Contacts SET Comments = 'Prefers e-mail. Met at the spring fair.' WHERE ID = 1
@@ -67,15 +66,15 @@ INSERT INTO FormTemplateComponents (ID, EntityID, Sequence, ParentID, Name, Type
   (435, 4, 35, 403, 'txtAreaCode', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 12, 142, 320, 22),
   (436, 4, 36, 403, 'txtCountry', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 12, 168, 320, 22),
   (440, 4, 40, 404, 'subPhones', 'Zallevia.Framework.WindowsControls.ZalleviaSubType', 4, 4, 620, 380),
-  (450, 4, 50, 405, 'rtbComments', 'Zallevia.Framework.WindowsControls.ZalleviaRichTextBox', 4, 4, 620, 200),
-  (451, 4, 51, 405, 'scrScript', 'Zallevia.Framework.WindowsControls.CodeScriptComponent', 4, 210, 620, 176),
+  (450, 4, 50, 405, 'rtbComments', 'Zallevia.Framework.WindowsControls.ZalleviaRichTextBox', 4, 4, 620, 380),
   (460, 4, 60, 406, 'attContact', 'Zallevia.Framework.WindowsControls.ZalleviaAttachmentsControl', 4, 4, 620, 380)
 GO
 
--- Companies (entity 3), Contact Phones (5, shown as a sub-type record dialog), Notes (7), Lists (8).
+-- Companies (entity 3, with the script of its ScriptID link), Contact Phones (5, shown as a sub-type record dialog), Notes (7), Lists (8).
 INSERT INTO FormTemplateComponents (ID, EntityID, Sequence, ParentID, Name, TypeName, X, Y, Width, Height) VALUES
   (301, 3, 1, 0, 'txtName', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 12, 420, 22),
   (302, 3, 2, 0, 'txtWebSite', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 38, 420, 22),
+  (303, 3, 3, 0, 'scrScript', 'Zallevia.Framework.WindowsControls.CodeScriptComponent', 8, 68, 620, 220),
   (501, 5, 1, 0, 'cboPhoneType', 'Zallevia.Framework.WindowsControls.ZalleviaComboBox', 8, 12, 320, 22),
   (502, 5, 2, 0, 'txtNumber', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 38, 320, 22),
   (701, 7, 1, 0, 'txtSubject', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 12, 500, 22),
@@ -106,8 +105,8 @@ INSERT INTO FormTemplateProperties (ComponentID, Name, Value) VALUES
   (436, 'FieldName', 'Country'), (436, 'LabelWidth', '130'),
   (440, 'SubTypeName', 'Contact Phones'), (440, 'AllowSort', 'True'), (440, 'AllowMove', 'True'), (440, 'AllowFind', 'True'),
   (450, 'FieldName', 'Comments'), (450, 'ShowLabel', '0'),
-  (451, 'DataField', 'ScriptID'), (451, 'ScriptTypeID', '1'), (451, 'ScriptLanguageID', '1'),
   (301, 'FieldName', 'Name'), (301, 'LabelWidth', '110'), (302, 'FieldName', 'WebSite'), (302, 'LabelWidth', '110'),
+  (303, 'DataField', 'ScriptID'), (303, 'ScriptTypeID', '1'), (303, 'ScriptLanguageID', '1'),
   (501, 'FieldName', 'PhoneType'), (501, 'LabelWidth', '80'), (502, 'FieldName', 'Number'), (502, 'LabelWidth', '80'),
   (701, 'FieldName', 'Subject'), (701, 'LabelWidth', '80'),
   (801, 'FieldName', 'Name'), (801, 'LabelWidth', '90'), (802, 'FieldName', 'Description'), (802, 'LabelWidth', '90'),
