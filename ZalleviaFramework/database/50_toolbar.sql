@@ -49,12 +49,6 @@ CREATE TABLE RecordTemplateValues (ID int IDENTITY(1,1) PRIMARY KEY, TemplateID 
   Value nvarchar(MAX) NULL)
 GO
 
--- Whether a new record of an entity starts from the record-template dialog, and its default template
--- (spGetUserEntityRecordTemplatePreferences, read for every new record).
-CREATE TABLE RecordTemplatePreferences (ID int IDENTITY(1,1) PRIMARY KEY, EntityID int NOT NULL, ShowTemplateOnNew bit NOT NULL DEFAULT 0,
-  ShowTemplateScope nvarchar(20) NULL, ShowTemplateOnNewEntity bit NOT NULL DEFAULT 0, DefaultTemplateID int NULL)
-GO
-
 CREATE TABLE Alerts (ID int IDENTITY(1,1) PRIMARY KEY, EntityID int NOT NULL, RecordID int NOT NULL, Subject nvarchar(200) NOT NULL,
   Message nvarchar(1000) NULL, AlertDate datetime NULL, Active bit NOT NULL DEFAULT 1)
 GO
@@ -99,7 +93,7 @@ INSERT INTO RecordTemplateValues (TemplateID, FieldName, Value) VALUES
   (3, 'ContactType', 'Partner')
 GO
 
--- New contacts offer the template dialog once ShowTemplateOnNew is set.
+-- New contacts offer the template dialog once ShowTemplateOnNew is set (the table is in 40_forms.sql).
 INSERT INTO RecordTemplatePreferences (EntityID, ShowTemplateOnNew, ShowTemplateScope, ShowTemplateOnNewEntity, DefaultTemplateID) VALUES
   (4, 0, 'Service', 1, NULL)
 GO
