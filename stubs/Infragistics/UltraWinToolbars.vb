@@ -332,6 +332,9 @@ Namespace Infragistics.Win.UltraWinToolbars
             AddHandler m_Strip.ParentChanged, AddressOf AttachForm
             AddHandler m_Strip.HandleCreated, AddressOf AttachForm
             AddHandler m_Strip.SizeChanged, Sub() If m_TopArea IsNot Nothing AndAlso m_Strip.Parent Is m_TopArea Then m_TopArea.Height = m_Strip.Height
+            ' Mono misplaces buttons that were once in the overflow menu: lay the strip out only once it has its window.
+            m_Strip.SuspendLayout()
+            AddHandler m_Strip.HandleCreated, Sub() m_Strip.ResumeLayout(True)
         End Sub
 
         Public Sub New(ByVal container As IContainer)
@@ -405,13 +408,15 @@ Namespace Infragistics.Win.UltraWinToolbars
         ''' <summary>Makes one button per tool instance (a separator before each first in a group).</summary>
         Friend Sub RebuildStrip()
             If m_Initializing Then Return
-            Do While m_Strip.Items.Count > 0
-                m_Strip.Items(0).Dispose()
-            Loop
+            Dim old As ToolStripItem() = m_Strip.Items.Cast(Of ToolStripItem)().ToArray()
+            m_Strip.Items.Clear()
+            For Each item As ToolStripItem In old
+                item.Dispose()
+            Next
             For Each bar As UltraToolbar In Toolbars
                 For Each t As ToolBase In bar.Tools
                     If t.InstanceProps.IsFirstInGroup AndAlso m_Strip.Items.Count > 0 Then m_Strip.Items.Add(New ToolStripSeparator())
-                    Dim b As New ToolStripButton() With {.Tag = t, .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText}
+                    Dim b As New ToolStripButton(t.SharedProps.Caption) With {.Tag = t, .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText}
                     AddHandler b.Click, Sub(sender As Object, e As EventArgs) RaiseEvent ToolClick(Me, New ToolClickEventArgs(CType(CType(sender, ToolStripItem).Tag, ToolBase)))
                     m_Strip.Items.Add(b)
                 Next
@@ -436,6 +441,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                 b.Enabled = sp.Enabled
                 b.Visible = sp.Visible AndAlso t.InstanceProps.Visible <> DefaultableBoolean.False
             Next
+            m_Strip.PerformLayout()
         End Sub
 
         Private Sub AttachForm(ByVal sender As Object, ByVal e As EventArgs)
