@@ -352,9 +352,6 @@ Partial Public Class ZalleviaTextBox
                 txtInner.Clear()
             End If
         Finally
-            ' This is cleared on every exit, so the Value setter treats the next assignment as
-            ' one from code again.
-            m_bNewTypedValue = False
             m_bFormatting = False
         End Try
     End Sub
@@ -559,6 +556,8 @@ Partial Public Class ZalleviaTextBox
                         ExtendedType = ExtendedType.File
                     Case "FILE FOLDER"
                         ExtendedType = ExtendedType.FileFolder
+                    Case Else
+                        If ConvertExtendedType.StringToExtendedType(sExt) <> ExtendedType.Null Then ExtendedType = ConvertExtendedType.StringToExtendedType(sExt)
                 End Select
             Else
                 ExtendedType = ExtendedType.Null
@@ -717,9 +716,11 @@ Partial Public Class ZalleviaTextBox
     End Sub
 
     Private Sub txtInner_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtInner.TextChanged
-        ' User edits go straight to MyBase.Value, while text written by formatting is skipped.
+        ' User edits go straight to MyBase.Value and mark the value as typed (for the postal-code
+        ' look-up on leaving), while text written by formatting is skipped.
         If Not m_bFormatting Then
             MyBase.Value = Value
+            m_bNewTypedValue = True
         End If
     End Sub
 

@@ -520,7 +520,7 @@ Public Property SelectionIndent() As Integer
     ''' Keeps base Value in step with the box, in the same form the setter stores. It also marks
     ''' the value as typed, which the setter clears.
     ''' </summary>
-    Private Sub BoundRichTextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.TextChanged
+    Private Sub BoundRichTextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RichTextBox.TextChanged
         m_bNewTypedValue = True
         Select Case ValueSource
             Case RichTextBoxValueSource.RichText
@@ -591,13 +591,14 @@ Public Property SelectionIndent() As Integer
         ' Empty or blank input searches nothing.
         strSearchText = InputBox(msg, "Zallevia Find", strSearchText)
         If Not strSearchText Is Nothing AndAlso strSearchText.Trim.Length > 0 Then
-            ' The search runs from the caret, or the start of the current selection, to the
-            ' end of the text, with no wrap to the beginning. Find selects the match it finds.
-            index = RichTextBox.Find(strSearchText, RichTextBox.SelectionStart, RichTextBoxFinds.None)
+            ' The search runs from the end of the current selection (so a repeated Find moves on to
+            ' the next match) to the end of the text, with no wrap to the beginning.
+            index = RichTextBox.Find(strSearchText, RichTextBox.SelectionStart + RichTextBox.SelectionLength, RichTextBoxFinds.None)
             If index < 0 Then
                 MsgBox("No text was found matching '" & strSearchText & "'.", MsgBoxStyle.Information, "Zallevia Find")
             Else
-                'focus on the text to find
+                'select and focus on the text found
+                RichTextBox.Select(index, strSearchText.Length)
                 RichTextBox.Focus()
             End If
         End If
@@ -634,10 +635,10 @@ Public Property SelectionIndent() As Integer
         With OpenFileDialog1
             .DefaultExt = "RTF"
             If .ShowDialog() = DialogResult.OK Then
-                ' This overload reads RTF only and replaces all content. A file that is not
-                ' RTF raises an exception. DefaultExt only completes names typed without an
+                ' Read as RTF (whatever the extension) and replaces all content. A file that is
+                ' not RTF raises an exception. DefaultExt only completes names typed without an
                 ' extension.
-                RichTextBox.LoadFile(.FileName)
+                RichTextBox.LoadFile(.FileName, RichTextBoxStreamType.RichText)
             End If
         End With
     End Sub
@@ -659,7 +660,7 @@ Public Property SelectionIndent() As Integer
             .DefaultExt = "RTF"
             If .ShowDialog() = DialogResult.OK Then
                 ' The file is written as RTF whatever ValueSource is set to.
-                RichTextBox.SaveFile(.FileName)
+                RichTextBox.SaveFile(.FileName, RichTextBoxStreamType.RichText)
             End If
         End With
     End Sub

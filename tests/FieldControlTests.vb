@@ -1,0 +1,178 @@
+Imports Xunit
+Imports Zallevia.Framework.Application
+Imports Zallevia.Framework.ApplicationFramework
+Imports Zallevia.Framework.BusinessLogic.GenericEntity
+Imports Zallevia.Framework.DataServices
+Imports Zallevia.Framework.WindowsControls
+Imports Zallevia.Framework.WindowsControls.Address
+
+''' <summary>
+''' The field controls and form components on a plain form, each configured the way a record form does it: with a
+''' context of its own over the record and its template properties, all contexts sharing one message coordinator.
+''' </summary>
+Public Class FieldControlTests
+    Implements IDisposable
+
+    Private ReadOnly m_App As ZalleviaApplication
+    Private ReadOnly m_Form As New Form With {.Width = 480, .Height = 640}
+    Private ReadOnly m_Coordinator As New ZalleviaMessageCoordinator
+    Private ReadOnly m_Contact As ZalleviaGenericEntityBase
+
+    Public Sub New()
+        TestDatabase.Fresh()
+        m_App = New ZalleviaApplication(New UserCredentials With {.ZalleviaUserID = 1, .CultureID = 1033, .EntitiesDatabase = "Zallevia"})
+        m_Contact = m_App.GetEntityObject("Contacts", 1)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Form.Dispose()
+    End Sub
+
+    Private Function Host(Of T As Control)(ByVal Component As T, ByVal GE As ZalleviaGenericEntityBase, ByVal ParamArray Properties() As String) As T
+        Component.SetBounds(8, 8 + 30 * m_Form.Controls.Count, 440, Math.Max(Component.Height, 22))
+        m_Form.Controls.Add(Component)
+        Dim context As New ZalleviaFormTemplateContext(GE, m_Coordinator)
+        For i As Integer = 0 To Properties.Length - 1 Step 2
+            context.Properties.AddProperty(Properties(i), Properties(i + 1))
+        Next
+        DirectCast(Component, IFormComponent).FormComponentConfig(context)
+        Return Component
+    End Function
+
+    Private Function Field(ByVal Name As String, ByVal ParamArray Properties() As String) As ZalleviaTextBox
+        Return Host(New ZalleviaTextBox, m_Contact, {"FieldName", Name}.Concat(Properties).ToArray())
+    End Function
+
+    ''' <summary>Answers the next dialog of that type from a timer, so that the modal loop does not wait for a user.</summary>
+    Private Shared Sub OnDialog(Of TForm As Form)(ByVal Answer As Action(Of TForm))
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog As TForm = System.Windows.Forms.Application.OpenForms.OfType(Of TForm)().FirstOrDefault(Function(f) f.Visible)
+                                   If dialog Is Nothing Then Return
+                                   timer.Dispose()
+                                   Answer(dialog)
+                               End Sub
+        timer.Start()
+    End Sub
+
+    <Fact>
+    Public Sub TextBoxSavesTypedTextFormatsMoneyInTheRecordsCurrencyAndTakesItsLengthFromTheColumn()
+        Dim name As ZalleviaTextBox = Field("Name")
+        Dim credit As ZalleviaTextBox = Field("CreditLimit")
+        Assert.Equal(100, name.MaxLength)
+        Assert.Equal("$5,000.00", credit.Value)
+        m_Contact.SetValue("CurrencyTypeID", 2)
+        Assert.Equal("5,000.00 €", credit.Value)
+        credit.FormatString = "#,##0"
+        Assert.Equal("5,000", credit.Value)
+        name.txtInner.Text = "Ann Jones"
+        name.TransferDataToObject(False)
+        credit.TransferDataToObject(False)
+        Assert.Equal("Ann Jones", m_Contact.GetValue("Name"))
+        Assert.Equal(Of Object)(5000D, m_Contact.GetValue("CreditLimit"))
+    End Sub
+
+    <Fact>
+    Public Sub SideButtonPicksADateAndWritesToTheAddressThroughOutlook()
+        Dim birthday As ZalleviaTextBox = Field("Birthday")
+        Dim email As ZalleviaTextBox = Field("Email")
+        Dim password As ZalleviaTextBox = Field("Name", "ExtendedType", "Password")
+        m_Form.Show()
+        Assert.Equal("*"c, password.PasswordChar)
+        OnDialog(Of ZalleviaSelectDate)(Sub(d)
+                                            d.TheDate = New Date(1981, 5, 3)
+                                            d.AcceptButton.PerformClick()
+                                        End Sub)
+        birthday.cmdExt.PerformClick()
+        Assert.Equal(New Date(1981, 5, 3).ToShortDateString(), birthday.Value)
+        email.cmdExt.PerformClick()
+        Dim compose As Form = System.Windows.Forms.Application.OpenForms.OfType(Of Form)().Single(Function(f) f.Text = "Message")
+        Assert.Contains(compose.Controls.OfType(Of Panel)(), Function(p) p.Controls(0).Text = "ann.smith@example.com")
+        compose.Close()
+    End Sub
+
+    <Fact>
+    Public Sub LeavingATypedPostalCodeFillsTheAddressAndAsksWhichPlaceWhenSeveralMatch()
+        m_Contact.SetValue("Country", Nothing)
+        Dim postal As ZalleviaTextBox = Field("PostalCode")
+        Dim city As ZalleviaTextBox = Field("City")
+        Dim country As ZalleviaTextBox = Field("Country")
+        Dim district As ZalleviaTextBox = Field("USCongress")
+        m_Form.Show()
+        OnDialog(Of PostalCodeSelectForm)(Sub(f)
+                                              f.Controls.OfType(Of ListView)().Single().Items(1).Selected = True
+                                              f.AcceptButton.PerformClick()
+                                          End Sub)
+        postal.txtInner.Focus()
+        postal.txtInner.Text = "10115"
+        city.txtInner.Focus()
+        Assert.Equal("New York", city.Value)
+        Assert.Equal("USA", country.Value)
+        Assert.Equal("NY-13", district.Value)
+        Assert.Equal("212", m_Contact.GetValue("PhoneAreaCode"))
+        Assert.Equal("10115", m_Contact.GetValue("PostalCode"))
+    End Sub
+
+    <Fact>
+    Public Sub CheckBoxShowsTheCaptionAndSavesItsState()
+        Dim active As ZalleviaCheckBox = Host(New ZalleviaCheckBox, m_Contact, "FieldName", "IsActive")
+        m_Form.Show()
+        Assert.Equal("Active", active.chkInternal.Text)
+        Assert.Equal(True, active.Value)
+        active.chkInternal.Checked = False
+        active.TransferDataToObject(False)
+        Assert.Equal(False, m_Contact.GetValue("IsActive"))
+    End Sub
+
+    <Fact>
+    Public Sub ComboBoxListsStaticValuesAndValuesReadAfreshFromTheDatabase()
+        Dim type As ZalleviaComboBox = Host(New ZalleviaComboBox, m_Contact, "FieldName", "ContactType", "DisplayMember", "Description", "Style", "DropDownList")
+        Assert.Equal({"", "Customer", "Supplier", "Business partner"}, Enumerable.Range(0, type.Count).Select(Function(i) type.Item(i).ToString()))
+        Assert.Equal("Customer", type.Value)
+        type.SelectedIndex = 3
+        type.TransferDataToObject(False)
+        Assert.Equal("Partner", m_Contact.GetValue("ContactType"))
+        Call New DataAction(m_App.UserCredentials).ExecuteNonQuery("INSERT INTO EntityFieldValues (EntityFieldID, Sequence, Value) VALUES (57, 5, 'France')")
+        Dim country As ZalleviaComboBox = Host(New ZalleviaComboBox, m_Contact, "FieldName", "Country")
+        Assert.Equal({"", "USA", "Canada", "Germany", "United Kingdom", "France"}, Enumerable.Range(0, country.Count).Select(Function(i) country.Item(i).ToString()))
+        Assert.Equal("USA", country.Value)
+    End Sub
+
+    <Fact>
+    Public Sub DataComboBoxListsTheSortedRowsWithABlankAndSavesTheValueWithItsName()
+        Dim company As New ZalleviaDataComboBox
+        company.SortColumns.Add(New ZalleviaDataComboBox.SortColumn("Name"))
+        Host(company, m_Contact, "FieldName", "CompanyID", "DisplaySQL", "SELECT ID, Name FROM Companies", "DisplayField", "Name", "ValueField", "ID")
+        Assert.Equal({"", "Contoso Ltd", "Northwind Traders"}, company.ucCombo.Rows.Select(Function(r) r.Cells("Name").Text))
+        Assert.Equal(1, company.Value)
+        company.Value = 2
+        company.TransferDataToObject(False)
+        Assert.Equal(2, m_Contact.GetValue("CompanyID"))
+        Assert.Equal("Contoso Ltd", m_Contact.GetValue("CompanyID_Name"))
+    End Sub
+
+    <Fact>
+    Public Sub RichTextBoxKeepsTheRtfFollowsTypingAndFormatsFromItsToolbar()
+        Dim document As ZalleviaGenericEntityBase = m_App.GetEntityObject("Documents", 1)
+        Dim body As ZalleviaRichTextBox = Host(New ZalleviaRichTextBox With {.Height = 200}, document, "FieldName", "Body")
+        m_Form.Show()
+        Dim box As RichTextBox = body.RichTextBox
+        Dim changes As Integer = 0
+        AddHandler body.ValueChanged, Sub(sender, oldValue, newValue) changes += 1
+        Assert.Equal("Dear Ann," & vbLf & "Welcome to Northwind Traders." & vbLf, box.Text)
+        box.Select(0, 4)
+        body.FormatTextToolbar1.BoldButton.PerformClick()
+        body.FormatTextToolbar1.AlignCenterButton.PerformClick()
+        Assert.True(box.SelectionFont.Bold)
+        Assert.Equal(HorizontalAlignment.Center, box.SelectionAlignment)
+        body.FormatTextToolbar1.CutButton.PerformClick()
+        Assert.StartsWith(" Ann,", box.Text)
+        Assert.True(changes > 0)
+        body.FormatTextToolbar1.btnPaste.PerformClick()
+        body.TransferDataToObject(False)
+        Assert.StartsWith("{\rtf", CStr(document.GetValue("Body")))
+        Assert.Contains("\b", CStr(document.GetValue("Body")))
+        Assert.StartsWith("Dear Ann,", box.Text)
+    End Sub
+
+End Class
