@@ -5,6 +5,8 @@ Imports Zallevia.Framework.BusinessLogic.GenericEntity
 Imports Zallevia.Framework.DataServices
 Imports Zallevia.Framework.WindowsControls
 Imports Zallevia.Framework.WindowsControls.Address
+Imports ZalleviaTabControl = Zallevia.Framework.WindowsControls.TabControl
+Imports ZalleviaGroupBox = Zallevia.Framework.WindowsControls.GroupBox
 
 ''' <summary>
 ''' The field controls and form components on a plain form, each configured the way a record form does it: with a
@@ -53,6 +55,11 @@ Public Class FieldControlTests
                                    Answer(dialog)
                                End Sub
         timer.Start()
+    End Sub
+
+    ''' <summary>Does what Windows Forms does on that mouse event (a click, the pointer entering or leaving).</summary>
+    Private Shared Sub Mouse(ByVal Target As Control, ByVal EventName As String)
+        GetType(Control).GetMethod("On" & EventName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {EventArgs.Empty})
     End Sub
 
     <Fact>
@@ -173,6 +180,104 @@ Public Class FieldControlTests
         Assert.StartsWith("{\rtf", CStr(document.GetValue("Body")))
         Assert.Contains("\b", CStr(document.GetValue("Body")))
         Assert.StartsWith("Dear Ann,", box.Text)
+    End Sub
+
+    <Fact>
+    Public Sub FormComponentConfiguresRefreshesTransfersHidesAndReportsItsChildren()
+        Dim component As New FormComponent
+        Dim panel As New Panel With {.Dock = DockStyle.Fill}
+        Dim name As New ZalleviaTextBox("Name")
+        Dim city As New ZalleviaTextBox("City") With {.Top = 30}
+        panel.Controls.AddRange({name, city})
+        component.Controls.Add(panel)
+        Dim fc As IFormComponent = Host(component, m_Contact)
+        Dim clicks As Integer = 0
+        AddHandler fc.Click, Sub(sender, e) clicks += 1
+        m_Form.Show()
+        Assert.Equal("Ann Smith", name.Value)
+        name.txtInner.Text = "Ann Jones"
+        fc.TransferDataToObject(False)
+        Assert.Equal("Ann Jones", m_Contact.GetValue("Name"))
+        m_Contact.SetValue("City", "Kirkland")
+        fc.Refresh()
+        Assert.Equal("Kirkland", city.Value)
+        fc.Hide()
+        Assert.False(component.Visible)
+        fc.Show()
+        Assert.True(component.Visible)
+        Mouse(component, "Click")
+        Assert.Equal(1, clicks)
+    End Sub
+
+    <Fact>
+    Public Sub LabelsFramesAndSeparatorsTakeTheirTranslatedTextAndStyleFromTheTemplate()
+        Dim spanish As New ZalleviaApplication(New UserCredentials With {.ZalleviaUserID = 1, .CultureID = 3082, .EntitiesDatabase = "Zallevia"})
+        Dim label As CultureLabel = Host(New CultureLabel, spanish.GetEntityObject("Contacts", 1), "Text", "Company", "TextAlignment", "MiddleLeft")
+        Assert.Equal("Empresa", label.Text)
+        Assert.Equal(ContentAlignment.MiddleLeft, label.TextAlignment)
+        Assert.Equal("Address", Host(New ZalleviaGroupBox, m_Contact, "Text", "Address").Text)
+        Assert.Equal(2, Host(New Separator, m_Contact, "Style", "Vertical").Width)
+    End Sub
+
+    <Fact>
+    Public Sub GroupedOptionsReportsTheOptionChosenByCodeOrByClick()
+        Dim options As GroupedOptions = Host(New GroupedOptions With {.Height = 60}, m_Contact, "Text", "Contact by", "Options", "Phone,Email,Letter", "Style", "Vertical")
+        Dim chosen As New List(Of String)
+        AddHandler options.OptionSelected, Sub(sender, e) chosen.Add(e.SelectedOption)
+        Assert.Equal("Phone", options.SelectedOption)
+        options.SelectedOption = "Letter"
+        DirectCast(options.Controls("Email"), RadioButton).Checked = True
+        Assert.Equal({"Letter", "Email"}, chosen)
+        Assert.Equal("Email", options.SelectedOption)
+    End Sub
+
+    <Fact>
+    Public Sub EmailControlEditsEachPickedEmailFieldInItsOwnTextBox()
+        Dim mail As EmailControl = Host(New EmailControl, m_Contact, "FieldString", "Email|Name", "AutoFindEmailFields", "False")
+        m_Form.Show()
+        System.Windows.Forms.Application.DoEvents()
+        Dim editor As ZalleviaTextBox = mail.Controls.OfType(Of ZalleviaTextBox)().Single()
+        Assert.Equal("ann.smith@example.com", editor.Value)
+        editor.txtInner.Text = "ann@northwind.example.com"
+        mail.EmailFieldList.SelectedIndex = 1
+        Assert.Equal("Ann Smith", mail.Controls("Name").Text)
+        DirectCast(mail, IFormComponent).TransferDataToObject(False)
+        Assert.Equal("ann@northwind.example.com", m_Contact.GetValue("Email"))
+        Dim found As EmailControl = Host(New EmailControl, m_Contact)
+        System.Windows.Forms.Application.DoEvents()
+        Assert.Equal({"E-mail"}, found.EmailFieldList.Items.Cast(Of Object).Select(Function(i) i.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub DisabledTabCannotBeSelected()
+        Dim tabs As New ZalleviaTabControl
+        tabs.TabPages.Add("General")
+        tabs.TabPages.Add("Address")
+        tabs.TabPages(1).Enabled = False
+        m_Form.Controls.Add(tabs)
+        m_Form.Show()
+        tabs.SelectedIndex = 1
+        Assert.Equal(0, tabs.SelectedIndex)
+        tabs.TabPages(1).Enabled = True
+        tabs.SelectedIndex = 1
+        Assert.Equal(1, tabs.SelectedIndex)
+    End Sub
+
+    <Fact>
+    Public Sub ActiveButtonLightsUpUnderThePointerAndReportsClicks()
+        Dim button As ZalleviaActiveButton = Host(New ZalleviaActiveButton With {.ToolTipText = "Find a company"}, m_Contact, "Text", " Find ")
+        Dim events As New List(Of String)
+        AddHandler button.Click, Sub(sender, e) events.Add("Click")
+        AddHandler button.ValueChanged, Sub(sender, oldValue, newValue) events.Add("ValueChanged")
+        m_Form.Show()
+        Assert.Equal("Find", button.Text)
+        Assert.Equal("Find a company", button.ToolTipText)
+        Mouse(button, "MouseEnter")
+        Assert.Equal(Color.FromArgb(181, 190, 214).ToArgb(), button.BackColor.ToArgb())
+        Mouse(button, "MouseLeave")
+        Assert.Equal(SystemColors.Control, button.BackColor)
+        button.PerformClick()
+        Assert.Equal({"Click", "ValueChanged"}, events)
     End Sub
 
 End Class
