@@ -107,12 +107,15 @@ Partial Public Class EmailControl
 
     Private Sub Configure(ByVal FormTemplateContext As ZalleviaFormTemplateContext)
         Try
-            ' A width property holding Nothing converts to 0.
             FieldString = Convert.ToString(FormTemplateContext.Properties("FieldString"))
 
-            EmailFieldListWidth = Convert.ToInt32(FormTemplateContext.Properties("EmailFieldListWidth"))
-
-            AutoFindEmailFields = Equality.Equals(FormTemplateContext.Properties("AutoFindEmailFields"), True)
+            ' Without these properties the list keeps its width and the fields are found.
+            If ContextPropertyExists(FormTemplateContext, "EmailFieldListWidth") Then
+                EmailFieldListWidth = Convert.ToInt32(FormTemplateContext.Properties("EmailFieldListWidth"))
+            End If
+            If ContextPropertyExists(FormTemplateContext, "AutoFindEmailFields") Then
+                AutoFindEmailFields = Equality.Equals(FormTemplateContext.Properties("AutoFindEmailFields"), True)
+            End If
             Dim arrInternalFields As String()
             If m_bAutoFindEmailFields Then
                 Dim entityInfo As EntityLevelMetaData
@@ -210,6 +213,9 @@ Partial Public Class EmailControl
             For Each item As ListItem In m_lstFields
                 Dim arrFields As Control() = Me.Controls.Find(item.Data.ToString, True)
                 For Each ctl As Control In arrFields
+                    ' The editor's value goes to the record first: a control may reload its value
+                    ' from the record when it is disabled (Mono refreshes it).
+                    DirectCast(ctl, IFormComponent).TransferDataToObject(False)
                     ctl.Enabled = False
                 Next
             Next

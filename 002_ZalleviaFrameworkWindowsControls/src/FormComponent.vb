@@ -603,6 +603,27 @@ Public Class FormComponent
         MyBase.Refresh()
     End Sub
 
+    ' The control's own click, double-click and focus events reach IFormComponent clients.
+    Protected Overrides Sub OnClick(ByVal e As EventArgs)
+        MyBase.OnClick(e)
+        RaiseClick(Me, e)
+    End Sub
+
+    Protected Overrides Sub OnDoubleClick(ByVal e As EventArgs)
+        MyBase.OnDoubleClick(e)
+        RaiseDoubleClick(Me, e)
+    End Sub
+
+    Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
+        MyBase.OnGotFocus(e)
+        RaiseGotFocus(Me, e)
+    End Sub
+
+    Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
+        MyBase.OnLostFocus(e)
+        RaiseLostFocus(Me, e)
+    End Sub
+
 #End Region
 
 

@@ -152,8 +152,8 @@ Public Class GroupedOptions
                     RadioButton.Text = Option_Renamed
                 End If
 
-                ' CheckedChanged also fires on the button losing its check, so the handler
-                ' runs for both sides of a switch.
+                ' CheckedChanged also fires on the button losing its check; the handler ignores that
+                ' side of a switch.
                 AddHandler RadioButton.CheckedChanged, AddressOf HandleRadioChecked
                 m_Options.Add(RadioButton)
             Next
@@ -269,6 +269,8 @@ Public Class GroupedOptions
     Private Sub HandleRadioChecked(ByVal Sender As Object, ByVal e As EventArgs)
         Try
             Dim RadioButton As RadioButton = TryCast(Sender, RadioButton)
+            ' The button that loses its check reports nothing; only the newly checked one does.
+            If RadioButton IsNot Nothing AndAlso Not RadioButton.Checked Then Return
             If RadioButton Is Nothing Then
                 OnOptionSelected(New OptionSelectedEventArgs())
             Else

@@ -42,6 +42,14 @@ Imports System.Windows.Forms
 
     End Sub
 
+    ''' <summary>
+    ''' A disabled tab is never selected, however the selection is asked for (keys such as Ctrl+Tab, code).
+    ''' </summary>
+    Protected Overrides Sub OnSelecting(ByVal e As TabControlCancelEventArgs)
+        If e.TabPage IsNot Nothing AndAlso Not e.TabPage.Enabled Then e.Cancel = True
+        MyBase.OnSelecting(e)
+    End Sub
+
     Protected Overrides Sub OnKeyDown(ByVal ke As System.Windows.Forms.KeyEventArgs)
         ' process arrow keys
         If Me.Focused Then
