@@ -213,9 +213,6 @@ Partial Public Class EmailControl
             For Each item As ListItem In m_lstFields
                 Dim arrFields As Control() = Me.Controls.Find(item.Data.ToString, True)
                 For Each ctl As Control In arrFields
-                    ' The editor's value goes to the record first: a control may reload its value
-                    ' from the record when it is disabled (Mono refreshes it).
-                    DirectCast(ctl, IFormComponent).TransferDataToObject(False)
                     ctl.Enabled = False
                 Next
             Next

@@ -306,6 +306,12 @@ Public Class ZalleviaDataFieldControlBase
        ''' Overrides the Refresh() method to call the SetControlMetaData() and SetValueFromGE methods
        ''' </summary>
        Public Overrides Sub Refresh()
+           ' A repaint asked for while the control is enabled or disabled (Mono repaints through
+           ' Refresh, also when a modal dialog disables the form) keeps what the user typed.
+           If m_bEnabledChanging Then
+               MyBase.Refresh()
+               Exit Sub
+           End If
            'call the set control meta data method to set its appearance and other
 		'meta data
 		SetControlMetaData()
@@ -877,6 +883,17 @@ Public Class ZalleviaDataFieldControlBase
 		End Set
 	End Property
 
+	Private m_bEnabledChanging As Boolean = False
+
+	Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
+		m_bEnabledChanging = True
+		Try
+			MyBase.OnEnabledChanged(e)
+		Finally
+			m_bEnabledChanging = False
+		End Try
+	End Sub
+
 	Private Sub BoundControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Label.Visible = ShowLabel
 	End Sub
@@ -1200,9 +1217,9 @@ Public Class ZalleviaDataFieldControlBase
 		Dim drResult As System.Windows.Forms.DialogResult
 		With dlgOd
 			.Filter = sFilter
-			.FileName = Space(255) & vbNullChar & vbNullChar
+			.FileName = ""
 			.Multiselect = False
-			.Title = sCaption & vbNullChar
+			.Title = sCaption
 			.InitialDirectory = sInitDir
 			.DefaultExt = sDefExt
 		End With

@@ -577,7 +577,14 @@ Partial Public Class ZalleviaTextBox
                 If Not (Value Is Nothing) AndAlso Len(CStr(Value)) > 0 AndAlso TryGetWebUri(CStr(Value), webUri) Then
                     procurl = New Process
                     Try
-                        procurl.StartInfo.FileName = webUri.AbsoluteUri
+                        ' Mono (6.6 on) no longer hands an address to the desktop's opener, so on Unix the
+                        ' opener (xdg-open) is started with it.
+                        If Environment.OSVersion.Platform = PlatformID.Unix Then
+                            procurl.StartInfo.FileName = "xdg-open"
+                            procurl.StartInfo.Arguments = webUri.AbsoluteUri
+                        Else
+                            procurl.StartInfo.FileName = webUri.AbsoluteUri
+                        End If
                         procurl.StartInfo.CreateNoWindow = False
                         procurl.Start()
                     Catch ex As Exception

@@ -552,6 +552,8 @@ Public Property SelectionIndent() As Integer
     ''' </summary>
     Private Sub FormatTextToolbar1_BoldClicked() Handles FormatTextToolbar1.BoldClicked
         Dim newFont As Font
+        ' A selection of mixed fonts (no SelectionFont) first takes the box's font.
+        If RichTextBox.SelectionFont Is Nothing Then RichTextBox.SelectionFont = RichTextBox.Font
         If RichTextBox.SelectionFont.Bold Then
             newFont = New Font(RichTextBox.SelectionFont, RichTextBox.SelectionFont.Style And Not FontStyle.Bold)
         Else
@@ -622,6 +624,8 @@ Public Property SelectionIndent() As Integer
 
     Private Sub FormatTextToolbar1_ItalicClicked() Handles FormatTextToolbar1.ItalicClicked
         Dim newFont As Font
+        ' A selection of mixed fonts (no SelectionFont) first takes the box's font.
+        If RichTextBox.SelectionFont Is Nothing Then RichTextBox.SelectionFont = RichTextBox.Font
         If RichTextBox.SelectionFont.Italic Then
             newFont = New Font(RichTextBox.SelectionFont, RichTextBox.SelectionFont.Style And Not FontStyle.Italic)
         Else
@@ -667,6 +671,8 @@ Public Property SelectionIndent() As Integer
 
     Private Sub FormatTextToolbar1_UnderlineClicked() Handles FormatTextToolbar1.UnderlineClicked
         Dim newFont As Font
+        ' A selection of mixed fonts (no SelectionFont) first takes the box's font.
+        If RichTextBox.SelectionFont Is Nothing Then RichTextBox.SelectionFont = RichTextBox.Font
         If RichTextBox.SelectionFont.Underline Then
             newFont = New Font(RichTextBox.SelectionFont, RichTextBox.SelectionFont.Style And Not FontStyle.Underline)
         Else

@@ -4,7 +4,8 @@ Namespace ApplicationFramework
     Public Class ZalleviaSelectDate
         Inherits Form
 
-        Private ReadOnly m_Calendar As New MonthCalendar With {.MaxSelectionCount = 1, .Location = New Point(8, 8)}
+        ' A whole point size: Mono's calendar leaves its days out at the default 8.25 points.
+        Private ReadOnly m_Calendar As New MonthCalendar With {.MaxSelectionCount = 1, .Location = New Point(8, 8), .Font = New Font(SystemFonts.DefaultFont.FontFamily, 8)}
 
         Public Sub New()
             Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
@@ -16,7 +17,7 @@ Namespace ApplicationFramework
             MaximizeBox = False
             ShowInTaskbar = False
             Controls.AddRange(New Control() {m_Calendar, ok, cancel})
-            ClientSize = New Size(m_Calendar.Width + 16, m_Calendar.Height + 48)
+            ClientSize = New Size(Math.Max(m_Calendar.Width, 164) + 16, m_Calendar.Height + 48)
             ok.SetBounds(ClientSize.Width - 164, ClientSize.Height - 32, 75, 25)
             cancel.SetBounds(ClientSize.Width - 83, ClientSize.Height - 32, 75, 25)
             AcceptButton = ok
