@@ -139,10 +139,10 @@ Public Class FieldControlTests
         type.SelectedIndex = 3
         type.TransferDataToObject(False)
         Assert.Equal("Partner", m_Contact.GetValue("ContactType"))
-        Call New DataAction(m_App.UserCredentials).ExecuteNonQuery("INSERT INTO EntityFieldValues (EntityFieldID, Sequence, Value) VALUES (57, 5, 'France')")
-        Dim country As ZalleviaComboBox = Host(New ZalleviaComboBox, m_Contact, "FieldName", "Country")
-        Assert.Equal({"", "USA", "Canada", "Germany", "United Kingdom", "France"}, Enumerable.Range(0, country.Count).Select(Function(i) country.Item(i).ToString()))
-        Assert.Equal("USA", country.Value)
+        Call New DataAction(m_App.UserCredentials).ExecuteNonQuery("INSERT INTO EntityFieldValues (EntityFieldID, Sequence, Value) VALUES (14008, 4, 'Memo')")
+        Dim category As ZalleviaComboBox = Host(New ZalleviaComboBox, m_App.GetEntityObject("Documents", 1), "FieldName", "Category")
+        Assert.Equal({"", "Letter", "Contract", "Invoice", "Memo"}, Enumerable.Range(0, category.Count).Select(Function(i) category.Item(i).ToString()))
+        Assert.Equal("Letter", category.Value)
     End Sub
 
     <Fact>

@@ -14,7 +14,7 @@ Public Class PostalCodeSelectForm
         Dim cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
         Text = "Select Postal Code"
         FormBorderStyle = FormBorderStyle.FixedDialog
-        StartPosition = FormStartPosition.CenterParent
+        StartPosition = FormStartPosition.CenterScreen
         MinimizeBox = False
         MaximizeBox = False
         ShowInTaskbar = False

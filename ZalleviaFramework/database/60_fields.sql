@@ -1,7 +1,7 @@
 -- Field controls: the countries and postal codes that the postal-code look-up reads (AddressInfo, ZalleviaPostalCode),
--- the extended types that make the contacts' address fields take the looked-up values, the contact's country as a
--- list of values read afresh each time (spGetEntFieldValByName), and a sample entity, Documents (140), whose fields
--- take a file, a folder, a repository object, a password and a rich text. Field IDs 14001-14099.
+-- the extended types that make the contacts' address fields take the looked-up values, and a sample entity, Documents
+-- (140), whose fields take a file, a folder, a repository object, a password, a category from a list of values read
+-- afresh each time (spGetEntFieldValByName) and a rich text. Field IDs 14001-14099.
 
 -- Name is how records write the country (as Contacts.Country); ISOCode its two-letter ISO 3166 code.
 CREATE TABLE Countries (ID int IDENTITY(1,1) PRIMARY KEY, Name nvarchar(50) NOT NULL, ISOCode nvarchar(2) NOT NULL)
@@ -34,7 +34,7 @@ UPDATE EntityFields SET ExtendedType = 'City' WHERE ID = 55
 GO
 UPDATE EntityFields SET ExtendedType = 'State' WHERE ID = 56
 GO
-UPDATE EntityFields SET ExtendedType = 'Country', ValueListType = 'DynamicFieldValues' WHERE ID = 57
+UPDATE EntityFields SET ExtendedType = 'Country' WHERE ID = 57
 GO
 UPDATE EntityFields SET ExtendedType = 'County' WHERE ID = 501
 GO
@@ -43,13 +43,10 @@ GO
 UPDATE EntityFields SET ExtendedType = 'AreaCode' WHERE ID = 503
 GO
 
-INSERT INTO EntityFieldValues (EntityFieldID, Sequence, Value, Description) VALUES
-  (57, 1, 'USA', 'United States of America'), (57, 2, 'Canada', 'Canada'), (57, 3, 'Germany', 'Germany'),
-  (57, 4, 'United Kingdom', 'United Kingdom')
-GO
 
 CREATE TABLE Documents (ID int IDENTITY(1,1) PRIMARY KEY, Title nvarchar(100) NOT NULL, FilePath nvarchar(260) NULL,
-  Folder nvarchar(260) NULL, Template nvarchar(200) NULL, OpenPassword nvarchar(50) NULL, Body nvarchar(MAX) NULL)
+  Folder nvarchar(260) NULL, Template nvarchar(200) NULL, OpenPassword nvarchar(50) NULL, Category nvarchar(50) NULL,
+  Body nvarchar(MAX) NULL)
 GO
 
 INSERT INTO Entities (ID, Name, DisplayName, BaseTable, BaseView, NameField, SequenceField, ParentID, FieldLevelSecurity, HelpObject, HelpUrl) VALUES
@@ -63,13 +60,40 @@ INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType
   (14004, 140, 3, 'Folder', 'Folder', 'nvarchar', 260, 0, 1, 'File Folder', 1, 'The folder that copies are saved to.'),
   (14005, 140, 4, 'Template', 'Template', 'nvarchar', 200, 0, 1, 'RepositoryObject', 1, 'The repository object the document was made from.'),
   (14006, 140, 5, 'OpenPassword', 'Password', 'nvarchar', 50, 0, 1, 'Password', 0, 'The password that opens the file.'),
-  (14007, 140, 6, 'Body', 'Text', 'nvarchar(MAX)', 0, 0, 1, NULL, 0, 'The document''s text, with its formatting.')
+  (14007, 140, 7, 'Body', 'Text', 'nvarchar(MAX)', 0, 0, 1, NULL, 0, 'The document''s text, with its formatting.')
+GO
+
+INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType, SQLFieldSize, ValueListType, HelpText) VALUES
+  (14008, 140, 6, 'Category', 'Category', 'nvarchar', 50, 'DynamicFieldValues', 'What kind of document it is.')
+GO
+
+INSERT INTO EntityFieldValues (EntityFieldID, Sequence, Value, Description) VALUES
+  (14008, 1, 'Letter', 'Letter'), (14008, 2, 'Contract', 'Contract'), (14008, 3, 'Invoice', 'Invoice')
 GO
 
 INSERT INTO EntityPermissions (EntityID, UserID, CanCreate, CanRead, CanEdit, CanDelete, AllowInPlaceEditing) VALUES (140, 0, 1, 1, 1, 1, 0)
 GO
 
-INSERT INTO Documents (ID, Title, FilePath, Folder, Template, OpenPassword, Body) VALUES
-  (1, 'Welcome letter', '/tmp/welcome-letter.rtf', '/tmp', 'ContactsHelp.htm', 'secret',
+INSERT INTO Documents (ID, Title, FilePath, Folder, Template, OpenPassword, Category, Body) VALUES
+  (1, 'Welcome letter', '/tmp/welcome-letter.rtf', '/tmp', 'ContactsHelp.htm', 'secret', 'Letter',
    '{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}\f0\fs20 Dear Ann,\par Welcome to {\b Northwind Traders}.\par}')
+GO
+
+-- The Documents record form (40_forms.sql): a text box for each field, the category in a combo box and the text in a
+-- rich text box.
+INSERT INTO FormTemplateComponents (ID, EntityID, Sequence, ParentID, Name, TypeName, X, Y, Width, Height) VALUES
+  (14001, 140, 1, 0, 'txtTitle', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 12, 420, 22),
+  (14002, 140, 2, 0, 'txtFilePath', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 38, 420, 22),
+  (14003, 140, 3, 0, 'txtFolder', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 64, 420, 22),
+  (14004, 140, 4, 0, 'txtTemplate', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 90, 420, 22),
+  (14005, 140, 5, 0, 'txtPassword', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 116, 420, 22),
+  (14006, 140, 6, 0, 'cboCategory', 'Zallevia.Framework.WindowsControls.ZalleviaComboBox', 8, 142, 320, 22),
+  (14007, 140, 7, 0, 'rtbBody', 'Zallevia.Framework.WindowsControls.ZalleviaRichTextBox', 8, 170, 620, 300)
+GO
+
+INSERT INTO FormTemplateProperties (ComponentID, Name, Value) VALUES
+  (14001, 'FieldName', 'Title'), (14001, 'LabelWidth', '80'), (14002, 'FieldName', 'FilePath'), (14002, 'LabelWidth', '80'),
+  (14003, 'FieldName', 'Folder'), (14003, 'LabelWidth', '80'), (14004, 'FieldName', 'Template'), (14004, 'LabelWidth', '80'),
+  (14005, 'FieldName', 'OpenPassword'), (14005, 'LabelWidth', '80'), (14006, 'FieldName', 'Category'), (14006, 'LabelWidth', '80'),
+  (14007, 'FieldName', 'Body'), (14007, 'LabelWidth', '80')
 GO
