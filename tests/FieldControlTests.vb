@@ -99,25 +99,27 @@ Public Class FieldControlTests
     End Sub
 
     <Fact>
-    Public Sub LeavingATypedPostalCodeFillsTheAddressAndAsksWhichPlaceWhenSeveralMatch()
-        m_Contact.SetValue("Country", Nothing)
-        Dim postal As ZalleviaTextBox = Field("PostalCode")
-        Dim city As ZalleviaTextBox = Field("City")
-        Dim country As ZalleviaTextBox = Field("Country")
-        Dim district As ZalleviaTextBox = Field("USCongress")
-        m_Form.Show()
-        OnDialog(Of PostalCodeSelectForm)(Sub(f)
-                                              f.Controls.OfType(Of ListView)().Single().Items(1).Selected = True
-                                              f.AcceptButton.PerformClick()
-                                          End Sub)
-        postal.txtInner.Focus()
-        postal.txtInner.Text = "10115"
-        city.txtInner.Focus()
-        Assert.Equal("New York", city.Value)
-        Assert.Equal("USA", country.Value)
-        Assert.Equal("NY-13", district.Value)
-        Assert.Equal("212", m_Contact.GetValue("PhoneAreaCode"))
-        Assert.Equal("10115", m_Contact.GetValue("PostalCode"))
+    Public Sub LeavingATypedPostalCodeOnTheRecordFormFillsTheAddressAndAsksWhichPlaceWhenSeveralMatch()
+        Using form As RecordForm = RecordForm.Create(m_App, "Contacts|OPEN:1")
+            form.Show()
+            Dim box As Func(Of String, ZalleviaTextBox) = Function(name) CType(form.Components(name), ZalleviaTextBox)
+            CType(form.Components("tabContact"), System.Windows.Forms.TabControl).SelectedIndex = 1
+            box("txtName").txtInner.Text = "Ann Jones"
+            box("txtCountry").txtInner.Focus()
+            box("txtCountry").txtInner.Text = ""
+            OnDialog(Of PostalCodeSelectForm)(Sub(f)
+                                                  f.Controls.OfType(Of ListView)().Single().Items(1).Selected = True
+                                                  f.AcceptButton.PerformClick()
+                                              End Sub)
+            box("txtPostalCode").txtInner.Focus()
+            box("txtPostalCode").txtInner.Text = "10115"
+            box("txtCity").txtInner.Focus()
+            Assert.Equal("New York", box("txtCity").Value)
+            Assert.Equal("USA", box("txtCountry").Value)
+            Assert.Equal("NY-13", box("txtUSCongress").Value)
+            Assert.Equal("212", box("txtAreaCode").Value)
+            Assert.Equal("Ann Jones", box("txtName").Value)
+        End Using
     End Sub
 
     <Fact>

@@ -306,9 +306,9 @@ Public Class ZalleviaDataFieldControlBase
        ''' Overrides the Refresh() method to call the SetControlMetaData() and SetValueFromGE methods
        ''' </summary>
        Public Overrides Sub Refresh()
-           ' A repaint asked for while the control is enabled or disabled (Mono repaints through
-           ' Refresh, also when a modal dialog disables the form) keeps what the user typed.
-           If m_bEnabledChanging Then
+           ' A repaint asked for while the control or its form is enabled or disabled keeps what
+           ' the user typed (see EnablingRepaint).
+           If EnablingRepaint() Then
                MyBase.Refresh()
                Exit Sub
            End If
@@ -884,6 +884,7 @@ Public Class ZalleviaDataFieldControlBase
 	End Property
 
 	Private m_bEnabledChanging As Boolean = False
+	Private m_bFormEnabled As Boolean = True
 
 	Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
 		m_bEnabledChanging = True
@@ -893,6 +894,20 @@ Public Class ZalleviaDataFieldControlBase
 			m_bEnabledChanging = False
 		End Try
 	End Sub
+
+	''' <summary>
+	''' Mono repaints a control through Refresh when it, or its form, is enabled or disabled; a modal dialog disables
+	''' its owner form, and the data control then refreshes its bound controls. True for such a repaint, which must
+	''' not reload the value from the record.
+	''' </summary>
+	Private Function EnablingRepaint() As Boolean
+		If m_bEnabledChanging Then Return True
+		Dim oForm As Form = FindForm()
+		Dim bFormEnabled As Boolean = oForm Is Nothing OrElse oForm.Enabled
+		If bFormEnabled = m_bFormEnabled Then Return False
+		m_bFormEnabled = bFormEnabled
+		Return True
+	End Function
 
 	Private Sub BoundControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Label.Visible = ShowLabel
