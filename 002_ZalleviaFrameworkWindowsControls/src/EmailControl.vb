@@ -107,12 +107,15 @@ Partial Public Class EmailControl
 
     Private Sub Configure(ByVal FormTemplateContext As ZalleviaFormTemplateContext)
         Try
-            ' A width property holding Nothing converts to 0.
             FieldString = Convert.ToString(FormTemplateContext.Properties("FieldString"))
 
-            EmailFieldListWidth = Convert.ToInt32(FormTemplateContext.Properties("EmailFieldListWidth"))
-
-            AutoFindEmailFields = Equality.Equals(FormTemplateContext.Properties("AutoFindEmailFields"), True)
+            ' Without these properties the list keeps its width and the fields are found.
+            If ContextPropertyExists(FormTemplateContext, "EmailFieldListWidth") Then
+                EmailFieldListWidth = Convert.ToInt32(FormTemplateContext.Properties("EmailFieldListWidth"))
+            End If
+            If ContextPropertyExists(FormTemplateContext, "AutoFindEmailFields") Then
+                AutoFindEmailFields = Equality.Equals(FormTemplateContext.Properties("AutoFindEmailFields"), True)
+            End If
             Dim arrInternalFields As String()
             If m_bAutoFindEmailFields Then
                 Dim entityInfo As EntityLevelMetaData

@@ -306,6 +306,12 @@ Public Class ZalleviaDataFieldControlBase
        ''' Overrides the Refresh() method to call the SetControlMetaData() and SetValueFromGE methods
        ''' </summary>
        Public Overrides Sub Refresh()
+           ' A repaint asked for while the control or its form is enabled or disabled keeps what
+           ' the user typed (see EnablingRepaint).
+           If EnablingRepaint() Then
+               MyBase.Refresh()
+               Exit Sub
+           End If
            'call the set control meta data method to set its appearance and other
 		'meta data
 		SetControlMetaData()
@@ -877,6 +883,32 @@ Public Class ZalleviaDataFieldControlBase
 		End Set
 	End Property
 
+	Private m_bEnabledChanging As Boolean = False
+	Private m_bFormEnabled As Boolean = True
+
+	Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
+		m_bEnabledChanging = True
+		Try
+			MyBase.OnEnabledChanged(e)
+		Finally
+			m_bEnabledChanging = False
+		End Try
+	End Sub
+
+	''' <summary>
+	''' Mono repaints a control through Refresh when it, or its form, is enabled or disabled; a modal dialog disables
+	''' its owner form, and the data control then refreshes its bound controls. True for such a repaint, which must
+	''' not reload the value from the record.
+	''' </summary>
+	Private Function EnablingRepaint() As Boolean
+		If m_bEnabledChanging Then Return True
+		Dim oForm As Form = FindForm()
+		Dim bFormEnabled As Boolean = oForm Is Nothing OrElse oForm.Enabled
+		If bFormEnabled = m_bFormEnabled Then Return False
+		m_bFormEnabled = bFormEnabled
+		Return True
+	End Function
+
 	Private Sub BoundControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Label.Visible = ShowLabel
 	End Sub
@@ -1200,9 +1232,9 @@ Public Class ZalleviaDataFieldControlBase
 		Dim drResult As System.Windows.Forms.DialogResult
 		With dlgOd
 			.Filter = sFilter
-			.FileName = Space(255) & vbNullChar & vbNullChar
+			.FileName = ""
 			.Multiselect = False
-			.Title = sCaption & vbNullChar
+			.Title = sCaption
 			.InitialDirectory = sInitDir
 			.DefaultExt = sDefExt
 		End With

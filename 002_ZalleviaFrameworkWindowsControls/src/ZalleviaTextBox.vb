@@ -352,9 +352,6 @@ Partial Public Class ZalleviaTextBox
                 txtInner.Clear()
             End If
         Finally
-            ' This is cleared on every exit, so the Value setter treats the next assignment as
-            ' one from code again.
-            m_bNewTypedValue = False
             m_bFormatting = False
         End Try
     End Sub
@@ -559,6 +556,8 @@ Partial Public Class ZalleviaTextBox
                         ExtendedType = ExtendedType.File
                     Case "FILE FOLDER"
                         ExtendedType = ExtendedType.FileFolder
+                    Case Else
+                        If ConvertExtendedType.StringToExtendedType(sExt) <> ExtendedType.Null Then ExtendedType = ConvertExtendedType.StringToExtendedType(sExt)
                 End Select
             Else
                 ExtendedType = ExtendedType.Null
@@ -578,7 +577,14 @@ Partial Public Class ZalleviaTextBox
                 If Not (Value Is Nothing) AndAlso Len(CStr(Value)) > 0 AndAlso TryGetWebUri(CStr(Value), webUri) Then
                     procurl = New Process
                     Try
-                        procurl.StartInfo.FileName = webUri.AbsoluteUri
+                        ' Mono (6.6 on) no longer hands an address to the desktop's opener, so on Unix the
+                        ' opener (xdg-open) is started with it.
+                        If Environment.OSVersion.Platform = PlatformID.Unix Then
+                            procurl.StartInfo.FileName = "xdg-open"
+                            procurl.StartInfo.Arguments = webUri.AbsoluteUri
+                        Else
+                            procurl.StartInfo.FileName = webUri.AbsoluteUri
+                        End If
                         procurl.StartInfo.CreateNoWindow = False
                         procurl.Start()
                     Catch ex As Exception
@@ -717,9 +723,11 @@ Partial Public Class ZalleviaTextBox
     End Sub
 
     Private Sub txtInner_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtInner.TextChanged
-        ' User edits go straight to MyBase.Value, while text written by formatting is skipped.
+        ' User edits go straight to MyBase.Value and mark the value as typed (for the postal-code
+        ' look-up on leaving), while text written by formatting is skipped.
         If Not m_bFormatting Then
             MyBase.Value = Value
+            m_bNewTypedValue = True
         End If
     End Sub
 
