@@ -322,7 +322,7 @@ Public Class ZalleviaAttachmentsControl
 
 #Region " Paint Event Handler "
 
-    Private Sub ZalleviaAttachmentsControl_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub ZalleviaAttachmentsControl_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint, tvwCategory.Paint
         ' The first visible paint with a loaded record triggers the initial load, and it
         ' happens only once. At design time there is no record to load.
         If Not Me.DesignMode AndAlso Not m_bPainted AndAlso Me.Visible AndAlso Not Me.FormTemplateContext.GE Is Nothing Then
@@ -736,12 +736,14 @@ Public Class ZalleviaAttachmentsControl
     End Sub
 
     ''' <summary>
-    ''' The bar is filled before the panel is hidden, so the next Begin starts from a reset
+    ''' The bar is filled before the panel is hidden, and the file count goes back to one for a
+    ''' single-file operation; the next Begin starts from a reset
     ''' value.
     ''' </summary>
     Private Sub EndStatusDisplay()
         Me.pbarStatus.Value = Me.pbarStatus.Maximum
         Me.pnlStatus.Visible = False
+        m_iFilesBeingProcessed = 1
     End Sub
 
 
@@ -856,9 +858,11 @@ Public Class ZalleviaAttachmentsControl
 
     ''' <summary>
     ''' Progress from the attachment store is per file, so with several files it is divided by
-    ''' the count. For example, 80 percent through one of 4 files shows as 80 \ 4 = 20 on the
-    ''' bar. Integer division rounds down. The bar's range is fixed at 0–100 by
-    ''' BeginStatusDisplay, and a value outside that range makes the ProgressBar throw.
+    ''' the count and added to the bar's value when the file began. For example, 80 percent
+    ''' through the second of 4 files shows as 25 + 80 \ 4 = 45 on the bar. Integer division
+    ''' rounds down. The bar's range is fixed at 0–100 by BeginStatusDisplay, and a value outside
+    ''' that range makes the ProgressBar throw. The panel is repainted at once, as the work
+    ''' runs on the user interface's thread.
     ''' </summary>
     Private Sub m_Attachments_StatusUpdate(ByVal Operation As AttachmentOperation, ByVal SubOperation As AttachmentSubOperation, ByVal PercentComplete As Integer) Handles m_Attachments.StatusUpdate
         If m_iFilesBeingProcessed > 1 Then
@@ -866,7 +870,10 @@ Public Class ZalleviaAttachmentsControl
         End If
         ' Progress events that arrive while no status panel is shown are ignored, so the bar
         ' only moves inside a Begin/EndStatusDisplay pair.
-        If Me.pnlStatus.Visible Then Me.pbarStatus.Value = PercentComplete
+        If Me.pnlStatus.Visible Then
+            Me.pbarStatus.Value = Math.Min(m_iPercentInProgress + PercentComplete, Me.pbarStatus.Maximum)
+            Me.pnlStatus.Refresh()
+        End If
     End Sub
 
 #End Region
@@ -1004,7 +1011,7 @@ Public Class ZalleviaAttachmentsControl
 
 #Region " List View Context Menu Events "
 
-    Private Sub lstMain_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstMain.ItemActivate
+    Private Sub lstMain_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstMain.ItemActivate, cMnuList.Popup
         Dim bEnable As Boolean = False
 
         If Me.lstMain.SelectedItems.Count > 0 Then
@@ -1021,6 +1028,7 @@ Public Class ZalleviaAttachmentsControl
             bEnable = False
         End If
         ' enable menu items as appropriate
+        Me.mnuNewAttachment.Visible = m_bCanCreateAttachments
         Me.mnuOpenAttachment.Visible = bEnable And m_bCanViewAttachments
         Me.mnuSaveAttachment.Visible = bEnable
         Me.mnuUpdateAttachment.Visible = bEnable And m_bCanEditAttachments

@@ -425,6 +425,7 @@ Public Class ZalleviaSubType
             Next
         End With
         Me.InnerControl.Redraw = True
+        Me.UpdateCountLabel()
         Cursor.Current = crPrev
     End Sub
     Private Function InnerShowSubtypeForm(ByVal iRow As Integer) As Boolean
@@ -1873,7 +1874,7 @@ Public Class ZalleviaSubType
         If Me.m_bInPlaceEditMode = ZalleviaSubType.STInPlaceEditMode.AllowEditMode Then
             Me.CommitPendingChanges(Me.InnerControl.Row)
         End If
-        If Me.tbarButtonInPlaceEdit.Pressed Then
+        If Me.tbarButtonInPlaceEdit.Checked Then
             Me.SetInPlaceEditMode(ZalleviaSubType.STInPlaceEditMode.AllowEditMode)
         Else
             Me.SetInPlaceEditMode(ZalleviaSubType.STInPlaceEditMode.NoEditMode)

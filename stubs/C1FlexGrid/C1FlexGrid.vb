@@ -287,7 +287,8 @@ Namespace C1.Win.C1FlexGrid
                 Return m_Grid.RowTemplate.Height
             End Get
             Set(ByVal value As Integer)
-                m_Grid.RowTemplate.Height = value
+                ' At least the font's height and the cell's margins: a cell too low for its text shows none (Mono).
+                m_Grid.RowTemplate.Height = Math.Max(value, m_Grid.Font.Height + 5)
             End Set
         End Property
 

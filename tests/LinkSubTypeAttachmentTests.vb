@@ -1,0 +1,111 @@
+Imports System.IO
+Imports System.Reflection
+Imports Xunit
+Imports Zallevia.Framework.Application
+Imports Zallevia.Framework.BusinessLogic.GenericEntity
+Imports Zallevia.Framework.DataServices
+Imports Zallevia.Framework.WindowsControls
+
+''' <summary>The link box (F8), the sub-type grid (F9) and the attachments control (F10) on a form, bound to sample records.</summary>
+Public Class LinkSubTypeAttachmentTests
+    Implements IDisposable
+
+    Private ReadOnly m_App As ZalleviaApplication
+    Private ReadOnly m_Form As New Form With {.ClientSize = New Size(640, 400)}
+
+    Public Sub New()
+        TestDatabase.Fresh()
+        m_App = New ZalleviaApplication(New UserCredentials With {.ZalleviaUserID = 1, .CultureID = 1033, .EntitiesDatabase = "Zallevia", .SQLLogin = "tester"})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Form.Dispose()
+    End Sub
+
+    ''' <summary>Puts the component on the form and configures it on the record with the template's properties (name, value, …).</summary>
+    Private Function Host(Of T As {Control, IFormComponent})(ByVal Component As T, ByVal GE As ZalleviaGenericEntityBase, ByVal ParamArray Properties() As String) As T
+        Component.Dock = DockStyle.Fill
+        m_Form.Controls.Add(Component)
+        Dim context As New ZalleviaFormTemplateContext(GE)
+        For i As Integer = 0 To Properties.Length - 1 Step 2
+            context.Properties.AddProperty(Properties(i), Properties(i + 1))
+        Next
+        Component.FormComponentConfig(context)
+        Return Component
+    End Function
+
+    ''' <summary>Shows the form and lets it paint until the condition holds.</summary>
+    Private Sub ShowUntil(ByVal Condition As Func(Of Boolean))
+        m_Form.Show()
+        Dim until As Date = Date.Now.AddSeconds(10)
+        Do Until Condition() OrElse Date.Now > until
+            System.Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+    Private Shared Function CallPrivate(ByVal Target As Object, ByVal Name As String, ByVal ParamArray Args() As Object) As Object
+        Return Target.GetType().GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, Args.Select(Function(a) a.GetType()).ToArray(), Nothing).Invoke(Target, Args)
+    End Function
+
+    Private Function Payments(ByVal GE As ZalleviaGenericEntityBase) As String
+        Return String.Join(",", GE.SubTypes("Contact Payments").Select(Function(p) p.GetValue("Sequence") & "=" & CStr(p.GetValue("Reference"))))
+    End Function
+
+    <Fact>
+    Public Sub SubTypeGridShowsMovesClonesEditsAndDeletesTheSubRecordsThatAreSavedWithTheRecord()
+        Dim ge As ZalleviaGenericEntityBase = m_App.GetEntityObject("Contacts", 1)
+        Dim grid As ZalleviaSubType = Host(New ZalleviaSubType, ge, "SubTypeName", "Contact Payments")
+        Dim flex As C1.Win.C1FlexGrid.C1FlexGrid = grid.flexSubType
+        ShowUntil(Function() flex.Rows.Count > 1)
+        Assert.Equal({"Reference", "PaidOn", "Amount"}, flex.Cols.Skip(1).Select(Function(c) c.Name))
+        Assert.Equal("INV-1001", flex(1, 1))
+        Assert.Equal("$#,##0.00", flex.Cols(3).Format)
+        ge.SetValue("CurrencyTypeID", 2)
+        Assert.Equal("#,##0.00 €", flex.Cols(3).Format)
+
+        flex.Row = 2
+        grid.mnuMoveToTop.PerformClick()
+        grid.mnuClone.PerformClick()
+        Assert.Equal("3 items", grid.sbarPanelCount.Text)
+        grid.InPlaceEditMode = ZalleviaSubType.STInPlaceEditMode.AllowEditMode
+        Assert.Equal(ZalleviaSubType.STInPlaceEditMode.AllowEditMode, grid.InPlaceEditMode)
+        flex.Select(3, 1)
+        flex.StartEditing()
+        flex.Controls.OfType(Of TextBox).Single().Text = "INV-1003"
+        flex.FinishEditing()
+        flex.Row = 2
+        grid.DoDelete(False)
+        grid.TransferDataToObject(False)
+        Assert.True(ge.Save(True))
+
+        Assert.Equal("1=INV-1002,2=INV-1003", Payments(m_App.GetEntityObject("Contacts", 1)))
+    End Sub
+
+    <Fact>
+    Public Sub AttachmentsShowTheRecordsFilesByCategoryAndTakeDroppedFilesIntoTheChosenCategory()
+        Dim control As ZalleviaAttachmentsControl = Host(New ZalleviaAttachmentsControl, m_App.GetEntityObject("Contacts", 1))
+        ShowUntil(Function() control.lstMain.Items.Count > 0)
+        Dim root As TreeNode = control.tvwCategory.Nodes(0)
+        Assert.Equal({"Contracts", "Correspondence"}, root.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Assert.Equal(2, control.lstMain.Items.Count)
+        control.tvwCategory.SelectedNode = root.Nodes(0)
+        Assert.Equal({"Agreement.txt"}, control.lstMain.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+
+        Dim file As String = Path.Combine(Path.GetTempPath(), "Offer " & Guid.NewGuid().ToString("N") & ".txt")
+        IO.File.WriteAllText(file, "Our offer")
+        Dim drop As New DataObject(DataFormats.FileDrop, New String() {file})
+        CallPrivate(control, "lstMain_DragDrop", control.lstMain, New DragEventArgs(drop, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+        IO.File.Delete(file)
+
+        Assert.Equal(2, control.lstMain.Items.Count)
+        Dim added As ListViewItem = control.lstMain.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = Path.GetFileName(file))
+        Dim attachments As New ZalleviaAttachments(m_App, "Contacts", 1)
+        Assert.Equal(1L, CLng(attachments.Attachments.Select("ID = " & CLng(added.Tag))(0)("CategoryID")))
+        Dim saved As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Assert.Equal(saved, attachments.GetAttachmentFile(CLng(added.Tag), saved))
+        Assert.Equal("Our offer", IO.File.ReadAllText(saved))
+        IO.File.Delete(saved)
+    End Sub
+
+End Class
