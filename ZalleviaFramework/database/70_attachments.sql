@@ -37,12 +37,10 @@ INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType
   (16002, 160, 1, 'Name', 'Name', 'nvarchar', 100, 1, NULL, 1, 1),
   (16003, 160, 2, 'Description', 'Description', 'nvarchar', 400, 0, '', 1, 1),
   (16004, 160, 3, 'TrackVersions', 'Keep Earlier Versions', 'bit', 1, 0, '0', 1, 1),
-  (16005, 160, 4, 'ParentID', 'Parent Category', 'int', 4, 0, '-1', 1, 0),
   (16101, 161, 0, 'ID', 'ID', 'int', 4, 0, NULL, 0, 0),
   (16102, 161, 1, 'Name', 'Name', 'nvarchar', 260, 1, NULL, 1, 1),
   (16103, 161, 2, 'LocalFileName', 'Local File Name', 'nvarchar', 400, 0, NULL, 1, 1),
   (16104, 161, 3, 'Description', 'Description', 'nvarchar', 400, 0, '', 1, 1),
-  (16112, 161, 11, 'CategoryID', 'Category', 'int', 4, 0, '-1', 1, 0),
   (16105, 161, 4, 'EntityID', 'Entity', 'int', 4, 1, NULL, 0, 0),
   (16106, 161, 5, 'RecordID', 'Record', 'int', 4, 1, NULL, 0, 0),
   (16107, 161, 6, 'BlobSize', 'File Size', 'int', 4, 0, NULL, 0, 1),
@@ -56,8 +54,11 @@ INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType
   (16205, 162, 4, 'PaidOn', 'Paid On', 'datetime', 8, 0, NULL, 1, 1)
 GO
 
-INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType, SQLFieldSize, IsRequired, DefaultInView, LinkedEntity, LinkedEntityField, LinkType, ParentLinkedValue) VALUES
-  (16202, 162, 1, 'ContactID', 'Contact', 'int', 4, 1, 0, 'Contacts', 'ID', 'NoLink', 'ID')
+-- Links: a category in a category or holding attachments cannot be deleted (ZalleviaApplication.DeleteEntityRecord).
+INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType, SQLFieldSize, IsRequired, DefaultValue, DefaultInView, LinkedEntity, LinkedEntityField, LinkType, ParentLinkedValue) VALUES
+  (16005, 160, 4, 'ParentID', 'Parent Category', 'int', 4, 0, '-1', 0, 'Attachment Categories', 'ID', 'NoLink', NULL),
+  (16112, 161, 11, 'CategoryID', 'Category', 'int', 4, 0, '-1', 0, 'Attachment Categories', 'ID', 'NoLink', NULL),
+  (16202, 162, 1, 'ContactID', 'Contact', 'int', 4, 1, NULL, 0, 'Contacts', 'ID', 'NoLink', 'ID')
 GO
 
 INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType, SQLFieldSize, SupportsMultipleCurrencies, CurrencyTypeField) VALUES

@@ -177,7 +177,12 @@ Namespace BusinessLogic.GenericEntity
                 Dim file As String = GetAttachmentFile(AttachmentID, Path.Combine(folder, CStr(row("Name"))))
                 If file = "" Then Return False
                 RaiseEvent StatusUpdate(AttachmentOperation.Open, AttachmentSubOperation.WriteFile, 100)
-                Process.Start(New ProcessStartInfo(file) With {.UseShellExecute = True})
+                ' Windows opens a document with the program registered for its type; the other systems' desktops with xdg-open.
+                If Environment.OSVersion.Platform = PlatformID.Unix Then
+                    Process.Start("xdg-open", """" & file & """")
+                Else
+                    Process.Start(New ProcessStartInfo(file) With {.UseShellExecute = True})
+                End If
                 Return True
             Catch ex As Exception
                 ExceptionManager.Publish(ex)
