@@ -45,12 +45,77 @@ Public Class LinkSubTypeAttachmentTests
     End Sub
 
     Private Shared Function CallPrivate(ByVal Target As Object, ByVal Name As String, ByVal ParamArray Args() As Object) As Object
-        Return Target.GetType().GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, Args.Select(Function(a) a.GetType()).ToArray(), Nothing).Invoke(Target, Args)
+        Return Target.GetType().GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, Args)
+    End Function
+
+    ''' <summary>The key pressed in the control.</summary>
+    Private Shared Sub Press(ByVal Target As Control, ByVal Key As Keys)
+        CallPrivate(Target, "OnKeyDown", New KeyEventArgs(Key))
+    End Sub
+
+    ''' <summary>Answers the next modal window (message box or dialog) as it shows, noting its title.</summary>
+    Private Function Answer(ByVal Action As Action(Of Form)) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim handler As EventHandler = Nothing
+        handler = Sub()
+                      Dim dialog As Form = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
+                      If dialog Is Nothing Then Return
+                      RemoveHandler System.Windows.Forms.Application.Idle, handler
+                      seen.Add(dialog.Text)
+                      Action(dialog)
+                  End Sub
+        AddHandler System.Windows.Forms.Application.Idle, handler
+        Return seen
     End Function
 
     Private Function Payments(ByVal GE As ZalleviaGenericEntityBase) As String
         Return String.Join(",", GE.SubTypes("Contact Payments").Select(Function(p) p.GetValue("Sequence") & "=" & CStr(p.GetValue("Reference"))))
     End Function
+
+    <Fact>
+    Public Sub LinkBoxClearsResolvesATypedIdThroughTheHiddenFilterAndFollowsTheLinkedRecord()
+        Dim ge As ZalleviaGenericEntityBase = m_App.GetEntityObject("Contacts", 1)
+        Dim link As ZalleviaLinkBox = Host(New ZalleviaLinkBox, ge, "FieldName", "CompanyID", "EntityName", "Companies", "HiddenFilter", "WebSite IS NOT NULL")
+        link.BoundControlConfig()
+        m_Form.Show()
+        Assert.Equal("Northwind Traders", link.txtLink.Text)
+        Press(link.txtLink, Keys.Delete)
+        Assert.Equal(-1L, link.RecordID)
+
+        link.txtLink.Text = "2"
+        Dim message As List(Of String) = Answer(Sub(f) f.Close())
+        Press(link.txtLink, Keys.Enter)
+        Assert.Equal({"No Record Found"}, message)
+        Assert.Equal(-1L, link.RecordID)
+        link.txtLink.Text = "1"
+        Press(link.txtLink, Keys.Enter)
+        Assert.Equal(1L, link.RecordID)
+
+        link.MenuItemOpen.PerformClick()
+        Dim opened As RecordForm = System.Windows.Forms.Application.OpenForms.OfType(Of RecordForm)().Single()
+        Dim company As ZalleviaGenericEntityBase = m_App.GetEntityObject("Companies", 1)
+        company.SetValue("Name", "Northwind Ltd")
+        Assert.True(company.Save(True))
+        opened.Dispose()
+        Assert.Equal("Northwind Ltd", link.txtLink.Text)
+        link.TransferDataToObject(False)
+        Assert.Equal("Northwind Ltd", ge.GetValue("CompanyID_Name"))
+    End Sub
+
+    <Fact>
+    Public Sub LinkBoxFindLinksTheRecordChosenInTheFindDialog()
+        Dim link As ZalleviaLinkBox = Host(New ZalleviaLinkBox, m_App.GetEntityObject("Contacts", 1), "FieldName", "CompanyID", "EntityName", "Companies")
+        link.BoundControlConfig()
+        m_Form.Show()
+        Dim listed As List(Of String) = Answer(Sub(f)
+                                                   Dim grid As DataGridView = f.Controls.OfType(Of DataGridView)().Single()
+                                                   grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("Name").Value) = "Contoso Ltd").Cells(0)
+                                                   f.DialogResult = DialogResult.OK
+                                               End Sub)
+        Press(link.txtLink, Keys.F3)
+        Assert.Equal(2L, link.RecordID)
+        Assert.Equal("Contoso Ltd", link.RecordName)
+    End Sub
 
     <Fact>
     Public Sub SubTypeGridShowsMovesClonesEditsAndDeletesTheSubRecordsThatAreSavedWithTheRecord()
@@ -106,6 +171,45 @@ Public Class LinkSubTypeAttachmentTests
         Assert.Equal(saved, attachments.GetAttachmentFile(CLng(added.Tag), saved))
         Assert.Equal("Our offer", IO.File.ReadAllText(saved))
         IO.File.Delete(saved)
+    End Sub
+
+    <Fact>
+    Public Sub NewCategoryFromTheRecordDialogIsSavedUnderTheSelectedCategory()
+        Dim control As ZalleviaAttachmentsControl = Host(New ZalleviaAttachmentsControl, m_App.GetEntityObject("Contacts", 1))
+        ShowUntil(Function() control.lstMain.Items.Count > 0)
+        control.tvwCategory.SelectedNode = control.tvwCategory.Nodes(0).Nodes(1)
+        Answer(Sub(f)
+                   Dim dialog As RecordForm = CType(f, RecordForm)
+                   CType(dialog.Components("txtName"), ZalleviaDataFieldControlBase).Value = "E-mails"
+                   CType(dialog.DataControl, ZalleviaDataControl).cmdOK.PerformClick()
+               End Sub)
+        control.mnuNewCat.PerformClick()
+        Assert.Equal({"Letters", "E-mails"}, control.tvwCategory.Nodes(0).Nodes(1).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
+        Dim saved As ZalleviaAttachmentCategory = New ZalleviaAttachments(m_App, "Contacts", 1).GetAllCategories()(1).Children(0)
+        Assert.Equal("E-mails", saved.Name)
+        Assert.Equal(2L, saved.ParentID)
+    End Sub
+
+    <Fact>
+    Public Sub UpdatingAnAttachmentOfACategoryThatTracksVersionsKeepsItsEarlierContent()
+        Dim attachments As New ZalleviaAttachments(m_App, "Contacts", 1)
+        Dim file As String = Path.GetTempFileName()
+        IO.File.WriteAllText(file, "Second version")
+        Assert.True(attachments.UpdateFile(1, file))
+        Assert.True(attachments.UpdateFile(2, file))
+        IO.File.Delete(file)
+        Dim versions As DataTable = New DataAction(m_App.UserCredentials).GetDataTable("SELECT AttachmentID, BlobSize FROM Zallevia..AttachmentVersions")
+        Assert.Equal({"1=52"}, versions.Rows.Cast(Of DataRow)().Select(Function(r) r(0) & "=" & r(1)))
+        Assert.Equal(14, CInt(attachments.Attachments.Select("ID = 1")(0)("BlobSize")))
+    End Sub
+
+    <Fact>
+    Public Sub UserWhoMayOnlyReadAttachmentsIsOfferedOnlyOpenAndSave()
+        Dim reader As New ZalleviaApplication(New UserCredentials With {.ZalleviaUserID = 2, .CultureID = 1033, .EntitiesDatabase = "Zallevia"})
+        Dim control As ZalleviaAttachmentsControl = Host(New ZalleviaAttachmentsControl, reader.GetEntityObject("Contacts", 1))
+        ShowUntil(Function() control.lstMain.Items.Count > 0)
+        CallPrivate(control.cMnuList, "OnPopup", EventArgs.Empty)
+        Assert.Equal({"Open Attachment", "Save Attachment"}, control.cMnuList.MenuItems.Cast(Of MenuItem)().Where(Function(m) m.Visible).Select(Function(m) m.Text))
     End Sub
 
 End Class

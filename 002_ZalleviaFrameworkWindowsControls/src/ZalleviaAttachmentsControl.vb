@@ -365,7 +365,7 @@ Public Class ZalleviaAttachmentsControl
             ' ID -1 asks for a new, unsaved category record.
             rec = Me.MyApplication.GetEntityObject("Attachment Categories", -1)
             rec.SetValue("ParentID", idParent)
-            If Not (Me.MyApplication.DisplayEntityRecordDialog(rec, False, Me.ParentForm) = DialogResult.OK) Then
+            If Not (Me.MyApplication.DisplayEntityRecordDialog(rec, True, Me.ParentForm) = DialogResult.OK) Then
                 Exit Sub
             Else
                 ' create tree node for the new record
@@ -403,7 +403,7 @@ Public Class ZalleviaAttachmentsControl
             ' Category -1 has no record to open.
             If idCategory <> -1 Then
                 rec = Me.MyApplication.GetEntityObject("Attachment Categories", idCategory)
-                If (Me.MyApplication.DisplayEntityRecordDialog(rec, False, Me.ParentForm) = DialogResult.OK) Then
+                If (Me.MyApplication.DisplayEntityRecordDialog(rec, True, Me.ParentForm) = DialogResult.OK) Then
                     ' edit category entry in tree view
                     node = Me.tvwCategory.SelectedNode
                     cat = CType(Me.tvwCategory.SelectedNode.Tag, ZalleviaAttachmentCategory)

@@ -255,11 +255,12 @@ Public Class ZalleviaLinkBox
             lblLink.TextAlign = ContentAlignment.TopRight
             lblNoAccess.SetBounds(txtLink.Left, txtLink.Top, Me.ClientRectangle.Width - txtLink.Left, Me.ClientRectangle.Height - txtLink.Top)
             ' When the no-access label shows, the buttons and link label hide and the inner
-            ' label takes their place.
-            lblLink.Visible = Not lblNoAccess.Visible
+            ' label takes their place. Without ShowLabel neither label shows, as the text box
+            ' starts where they would stand.
+            lblLink.Visible = ShowLabel AndAlso Not lblNoAccess.Visible
             cmdClear.Visible = Not lblNoAccess.Visible
             cmdFind.Visible = Not lblNoAccess.Visible
-            lblInner.Visible = lblNoAccess.Visible
+            lblInner.Visible = ShowLabel AndAlso lblNoAccess.Visible
             lblNoAccess.Height = txtLink.Height
             lblInner.SetBounds(lblLink.Left, lblLink.Top, lblLink.Width, lblLink.Height)
             ZalleviaDataFieldControlBase.LayoutLabelControls(0, Me, ShowLabel, lblInner, lblNoAccess, lblNoAccess, Me.ExtendedType, Nothing)

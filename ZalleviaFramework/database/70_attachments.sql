@@ -54,6 +54,11 @@ INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType
   (16205, 162, 4, 'PaidOn', 'Paid On', 'datetime', 8, 0, NULL, 1, 1)
 GO
 
+-- The parent category's name, shown by the category form's link to it.
+INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType, SQLFieldSize, Updateable, InTable, DefaultInView, VirtualFieldType, JoinForeignKey, JoinType, JoinedEntity, JoinedField) VALUES
+  (16006, 160, 5, 'ParentID_Name', 'Parent Category', 'nvarchar', 100, 0, 0, 0, 'Joined', 'ParentID', 'LEFT', 'Attachment Categories', 'Name')
+GO
+
 -- Links: a category in a category or holding attachments cannot be deleted (ZalleviaApplication.DeleteEntityRecord).
 INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType, SQLFieldSize, IsRequired, DefaultValue, DefaultInView, LinkedEntity, LinkedEntityField, LinkType, ParentLinkedValue) VALUES
   (16005, 160, 4, 'ParentID', 'Parent Category', 'int', 4, 0, '-1', 0, 'Attachment Categories', 'ID', 'NoLink', NULL),
@@ -83,4 +88,30 @@ GO
 
 INSERT INTO ContactPayments (ContactID, Sequence, Reference, PaidOn, Amount) VALUES
   (1, 1, 'INV-1001', '2024-02-10', 1250), (1, 2, 'INV-1002', '2024-03-12', 980.5), (2, 1, 'INV-2001', '2024-02-20', 300)
+GO
+
+-- Record forms (40_forms.sql): the category form, whose parent is a link to a top-level category; the payment form;
+-- and a Payments tab with the payments grid on the Contacts form.
+INSERT INTO FormTemplateComponents (ID, EntityID, Sequence, ParentID, Name, AssemblyName, TypeName, X, Y, Width, Height) VALUES
+  (490, 4, 90, 401, 'pagePayments', 'System.Windows.Forms, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089', 'System.Windows.Forms.TabPage', 0, 0, 0, 0)
+GO
+
+INSERT INTO FormTemplateComponents (ID, EntityID, Sequence, ParentID, Name, TypeName, X, Y, Width, Height) VALUES
+  (491, 4, 91, 490, 'subPayments', 'Zallevia.Framework.WindowsControls.ZalleviaSubType', 4, 4, 620, 380),
+  (16001, 160, 1, 0, 'txtName', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 12, 420, 22),
+  (16002, 160, 2, 0, 'txtDescription', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 38, 420, 22),
+  (16003, 160, 3, 0, 'lnkParent', 'Zallevia.Framework.WindowsControls.ZalleviaLinkBox', 8, 64, 420, 22),
+  (16004, 160, 4, 0, 'chkTrackVersions', 'Zallevia.Framework.WindowsControls.ZalleviaCheckBox', 118, 90, 300, 22),
+  (16201, 162, 1, 0, 'txtReference', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 12, 320, 22),
+  (16202, 162, 2, 0, 'txtPaidOn', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 38, 320, 22),
+  (16203, 162, 3, 0, 'txtAmount', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 64, 320, 22)
+GO
+
+INSERT INTO FormTemplateProperties (ComponentID, Name, Value) VALUES
+  (490, 'Text', 'Payments'), (491, 'SubTypeName', 'Contact Payments'), (491, 'AllowSort', 'True'),
+  (16001, 'FieldName', 'Name'), (16001, 'LabelWidth', '110'), (16002, 'FieldName', 'Description'), (16002, 'LabelWidth', '110'),
+  (16003, 'FieldName', 'ParentID'), (16003, 'EntityName', 'Attachment Categories'), (16003, 'HiddenFilter', 'ParentID = -1'),
+  (16003, 'LabelWidth', '110'), (16004, 'FieldName', 'TrackVersions'),
+  (16201, 'FieldName', 'Reference'), (16201, 'LabelWidth', '80'), (16202, 'FieldName', 'PaidOn'), (16202, 'LabelWidth', '80'),
+  (16203, 'FieldName', 'Amount'), (16203, 'LabelWidth', '80')
 GO
