@@ -115,3 +115,8 @@ INSERT INTO FormTemplateProperties (ComponentID, Name, Value) VALUES
   (16201, 'FieldName', 'Reference'), (16201, 'LabelWidth', '80'), (16202, 'FieldName', 'PaidOn'), (16202, 'LabelWidth', '80'),
   (16203, 'FieldName', 'Amount'), (16203, 'LabelWidth', '80')
 GO
+
+-- A report for the category's Print (50_toolbar.sql).
+INSERT INTO Reports (ID, EntityID, Name, Description, Fields) VALUES
+  (16001, 160, 'Category Sheet', 'The category''s name, description and versioning', 'Name|Description|TrackVersions')
+GO
