@@ -425,6 +425,7 @@ Public Class ZalleviaSubType
             Next
         End With
         Me.InnerControl.Redraw = True
+        Me.UpdateCountLabel()
         Cursor.Current = crPrev
     End Sub
     Private Function InnerShowSubtypeForm(ByVal iRow As Integer) As Boolean
@@ -1378,8 +1379,22 @@ Public Class ZalleviaSubType
     End Sub
 
     Public Overrides Sub Refresh()
-        SetSubType()
+        If Not m_bEnabledChanging Then SetSubType()
         MyBase.Refresh()
+    End Sub
+
+    ''' <summary>
+    ''' Set while Enabled changes (e.g. while the form is disabled under a modal dialog): Mono's
+    ''' Control.OnEnabledChanged repaints through Refresh, which must not reload the data then.
+    ''' </summary>
+    Private m_bEnabledChanging As Boolean = False
+    Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
+        m_bEnabledChanging = True
+        Try
+            MyBase.OnEnabledChanged(e)
+        Finally
+            m_bEnabledChanging = False
+        End Try
     End Sub
 
     Protected Overrides Sub DoFormComponentConfig(ByVal FormTemplateContext As ZalleviaFormTemplateContext)
@@ -1873,7 +1888,7 @@ Public Class ZalleviaSubType
         If Me.m_bInPlaceEditMode = ZalleviaSubType.STInPlaceEditMode.AllowEditMode Then
             Me.CommitPendingChanges(Me.InnerControl.Row)
         End If
-        If Me.tbarButtonInPlaceEdit.Pressed Then
+        If Me.tbarButtonInPlaceEdit.Checked Then
             Me.SetInPlaceEditMode(ZalleviaSubType.STInPlaceEditMode.AllowEditMode)
         Else
             Me.SetInPlaceEditMode(ZalleviaSubType.STInPlaceEditMode.NoEditMode)
