@@ -626,7 +626,7 @@ Partial Public Class ZalleviaDataControl
                 ' Help opens only when the repository returns non-blank text. With a blank
                 ' topic URL it opens without a topic.
                 If (Not sHelpObject Is Nothing) AndAlso (sHelpObject.Trim.Length > 0) Then
-                    If (sHelpURL.Trim.Length > 0) Then
+                    If (sHelpURL IsNot Nothing AndAlso sHelpURL.Trim.Length > 0) Then
                         Help.ShowHelp(Me.ParentForm, sHelpObject, sHelpURL)
                     Else
                         Help.ShowHelp(Me.ParentForm, sHelpObject)

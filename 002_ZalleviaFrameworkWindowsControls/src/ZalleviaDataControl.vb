@@ -39,6 +39,7 @@ Partial Public Class ZalleviaDataControl
     ''' </summary>
     Private Shared oDataSource As Object
     Private m_oFieldHelp As FieldHelp
+    Private m_bEnabledChanging As Boolean
 #End Region
 
 #Region "Windows Form Designer generated code "
@@ -407,22 +408,29 @@ Partial Public Class ZalleviaDataControl
 
 #Region "Methods"
     Public Overrides Sub Refresh()
-        ' ReadControl runs before the base Refresh, so the repaint happens after it.
-        ReadControl()
+        ' ReadControl runs before the base Refresh, so the repaint happens after it. A Refresh
+        ' that Mono's WinForms makes while a modal dialog disables or enables the form only
+        ' repaints, so edits not yet written to the GE stay in the controls.
+        If Not m_bEnabledChanging Then ReadControl()
         MyBase.Refresh()
+    End Sub
+
+    Protected Overrides Sub OnEnabledChanged(ByVal e As EventArgs)
+        m_bEnabledChanging = True
+        Try
+            MyBase.OnEnabledChanged(e)
+        Finally
+            m_bEnabledChanging = False
+        End Try
     End Sub
 
     Private Sub InitializeFormTemplateContext(ByVal Ge As ZalleviaGenericEntityBase)
         ' The control counts as initialized as soon as an entity is supplied, even if that
         ' entity is Nothing.
         m_bIsInitialized = True
-        If m_oFormTemplateContext Is Nothing Then
-            m_oFormTemplateContext = New ZalleviaFormTemplateContext(Ge)
-        Else
-            ' Reusing the existing context keeps any context created by an earlier getter
-            ' call, and the WithEvents handlers stay attached to it.
-            m_oFormTemplateContext.GE = Ge
-        End If
+        ' The entity goes in through the GE property of the existing (or a new) context, so
+        ' GEChanged is raised for the first entity too and its warnings are shown.
+        FormTemplateContext.GE = Ge
     End Sub
 
     ''' <summary>
