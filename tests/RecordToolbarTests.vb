@@ -150,6 +150,7 @@ Public Class RecordToolbarTests
         Assert.Equal("Ann Jones", Query("SELECT Value FROM Zallevia..PendingChangeValues WHERE FieldName = 'Name'").Rows(0)(0))
         Assert.Equal("Ann Smith", ContactName(1))
         Assert.False(m_DC.EntityObject.IsDirty)
+        Assert.True(m_Form.Enabled)
     End Sub
 
     <Fact>
@@ -231,6 +232,7 @@ Public Class RecordToolbarTests
         Answering(Sub() Raise(m_Name.txtInner, "OnKeyDown", New KeyEventArgs(Keys.F1 Or Keys.Shift)), "Open Help File")
         Assert.Equal("Zallevia Field Context Help: The contact's full name. Name Open Help File", m_Dialogs(0))
         Assert.EndsWith("ContactsHelp.htm::/contacts", Opened(log))
+        Assert.True(m_Form.Enabled)
     End Sub
 
     <Fact>

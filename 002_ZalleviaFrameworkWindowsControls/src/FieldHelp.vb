@@ -41,16 +41,17 @@ Public Class FieldHelp
         End Set
     End Property
     ''' <summary>
-    ''' Hiding rather than closing keeps the shared form alive for its next use.
+    ''' Ending the dialog with a result rather than closing it keeps the shared form alive for
+    ''' its next use, and lets Mono enable again the forms that the dialog disabled.
     ''' </summary>
     Private Sub lnkFullHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkFullHelp.Click
         m_bFullHelpClicked = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub DoClose()
         m_bFullHelpClicked = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     ''' <summary>

@@ -38,12 +38,6 @@ Public Class SaveAsPendingDialog
         End Get
     End Property
 
-    Private Sub SaveAsPendingDialog_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
-        ' Closing is cancelled and the form is only hidden, so the same instance can be shown
-        ' again.
-        e.Cancel = True
-        Me.Hide()
-    End Sub
     Private Sub SetupForm(ByVal bRefreshList As Boolean)
         ' Runs on every showing, so a stale date or an earlier OK does not carry over.
         Me.dtpScheduledDate.Value = Now
