@@ -428,8 +428,8 @@ Partial Public Class ZalleviaDataControl
         ' The control counts as initialized as soon as an entity is supplied, even if that
         ' entity is Nothing.
         m_bIsInitialized = True
-        ' The entity goes in through the GE property of the existing (or a new) context, so
-        ' GEChanged is raised for the first entity too and its warnings are shown.
+        ' Set through the property, so GEChanged attaches the warning handler to the first
+        ' entity too; an existing context is reused and keeps its WithEvents handlers.
         FormTemplateContext.GE = Ge
     End Sub
 
