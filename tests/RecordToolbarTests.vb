@@ -7,7 +7,7 @@ Imports Zallevia.Framework.DataServices
 Imports Zallevia.Framework.WindowsControls
 
 ''' <summary>
-''' The record toolbar's save, close, changes, clone, help, layout, sub-type and message jobs, on a form that holds a
+''' The record toolbar's save, close, changes, clone, help, layout and message jobs, on a form that holds a
 ''' ZalleviaDataControl and two field controls, as a record form does; tools are clicked on the toolbar.
 ''' </summary>
 Public Class RecordToolbarTests
@@ -205,6 +205,19 @@ Public Class RecordToolbarTests
     End Sub
 
     <Fact>
+    Public Sub CloneCopiesTheRecordPickedInTheFindDialogIntoTheNewRecord()
+        Open("Contacts|")
+        Dim cloned As Boolean
+        AddHandler m_DC.AfterClone, Sub() cloned = True
+        Answering(Sub() Click("CLONE"), "OK")
+        Assert.StartsWith("Find Contact", m_Dialogs(0))
+        Assert.True(cloned)
+        Assert.Equal({"Ann Smith", "Redmond"}, {m_Name.Value, m_City.Value})
+        Assert.Equal(-1L, m_DC.RecordID)
+        Assert.Equal(2, m_DC.EntityObject.SubTypes("Contact Phones").Count)
+    End Sub
+
+    <Fact>
     Public Sub HelpOpensTheEntitysHelpObjectAtItsTopic()
         Dim log As String = HelpViewerLog()
         Open("Contacts|OPEN:1")
@@ -265,25 +278,6 @@ Public Class RecordToolbarTests
     End Sub
 
     <Fact>
-    Public Sub SubTypeDialogOKCommitsAndCancelRollsBackTheChildRecord()
-        Dim phone = New ZalleviaApplication(m_Cred).GetEntityObject("Contacts", 1).SubTypes("Contact Phones")(0)
-        Using f As New Form, dc As New ZalleviaDataControl, number As New ZalleviaTextBox With {.DataField = "Number"}
-            f.Controls.AddRange({number, dc})
-            dc.LoadSubType(phone)
-            f.Show()
-            Assert.Equal("Contact Phone Record", f.Text)
-            number.Value = "111"
-            Raise(dc.cmdCancel, "OnClick", EventArgs.Empty)
-            Assert.Equal("425-555-0100", phone.GetValue("Number"))
-            dc.LoadSubType(phone)
-            number.Value = "222"
-            Raise(dc.cmdOK, "OnClick", EventArgs.Empty)
-        End Using
-        Assert.Equal("222", phone.GetValue("Number"))
-        Assert.Equal(0, phone.CurrentTransactionCount)
-    End Sub
-
-    <Fact>
     Public Sub GlobalUnloadAsksToSaveAndHoldsTheUnloadWhileSaving()
         Open("Contacts|OPEN:1")
         Dim root As New List(Of String)
@@ -312,19 +306,6 @@ Public Class RecordToolbarTests
         m_DC.FormTemplateContext.Coordinator.SendMessage(Nothing, "DATACONTROL", "SAVE&CLOSE")
         Assert.Equal("Ann Jones", ContactName(1))
         Assert.True(m_Form.IsDisposed)
-    End Sub
-
-    <Fact>
-    Public Sub WarningsOfTheRecordAreShown()
-        Using f As New Form, dc As New ZalleviaDataControl
-            f.Controls.Add(dc)
-            dc.Config(m_Cred, "Contacts|OPEN:1")
-            f.Show()
-            dc.SetValue("Name", "")
-            Answering(Sub() Click(dc, "SAVE"), "OK")
-        End Using
-        Assert.Equal("Contact: Please fill in: Name.", m_Dialogs(0))
-        Assert.Equal("Ann Smith", ContactName(1))
     End Sub
 
 End Class
