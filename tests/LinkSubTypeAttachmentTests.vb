@@ -148,6 +148,23 @@ Public Class LinkSubTypeAttachmentTests
     End Sub
 
     <Fact>
+    Public Sub PhonesGridEditsTheTypeInPlaceFromItsListButNotTheNumberThatFieldSecurityKeeps()
+        Dim ge As ZalleviaGenericEntityBase = m_App.GetEntityObject("Contacts", 1)
+        Dim grid As ZalleviaSubType = Host(New ZalleviaSubType, ge, "SubTypeName", "Contact Phones")
+        Dim flex As C1.Win.C1FlexGrid.C1FlexGrid = grid.flexSubType
+        ShowUntil(Function() flex.Rows.Count > 1)
+        Dim type As C1.Win.C1FlexGrid.Column = flex.Cols.Single(Function(c) c.Name = "PhoneType")
+        Assert.Equal("|Home|Work|Mobile", type.ComboList)
+        Assert.False(flex.Cols.Single(Function(c) c.Name = "Number").AllowEditing)
+        grid.tbarButtonInPlaceEdit.PerformClick()
+        flex.Select(1, type.Index)
+        flex.StartEditing()
+        flex.Controls.OfType(Of ComboBox)().Single().Text = "Home"
+        flex.Select(2, type.Index)
+        Assert.Equal("Home", ge.SubTypes("Contact Phones")(0).GetValue("PhoneType"))
+    End Sub
+
+    <Fact>
     Public Sub AttachmentsShowTheRecordsFilesByCategoryAndTakeDroppedFilesIntoTheChosenCategory()
         Dim control As ZalleviaAttachmentsControl = Host(New ZalleviaAttachmentsControl, m_App.GetEntityObject("Contacts", 1))
         ShowUntil(Function() control.lstMain.Items.Count > 0)

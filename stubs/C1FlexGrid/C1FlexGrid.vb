@@ -589,8 +589,11 @@ Namespace C1.Win.C1FlexGrid
             m_Editor = editor
             m_EditRow = r
             m_EditCol = c
+            ' Its own binding context: one taken from the form would rebind the grid (Mono), which moves the cursor.
+            editor.BindingContext = New BindingContext()
             Controls.Add(editor)
-            editor.Focus()
+            ' Focused once the event that started the edit is over: a mouse click's own handling focuses the grid last.
+            BeginInvoke(New MethodInvoker(Sub() If Not editor.IsDisposed Then editor.Focus()))
             AddHandler editor.Leave, Sub() EndEditing(False)
             AddHandler editor.KeyDown, AddressOf Editor_KeyDown
         End Sub
