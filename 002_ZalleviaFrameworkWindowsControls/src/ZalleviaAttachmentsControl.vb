@@ -751,8 +751,7 @@ Public Class ZalleviaAttachmentsControl
 
     ''' <summary>
     ''' The bar is filled before the panel is hidden, and the file count goes back to one for a
-    ''' single-file operation; the next Begin starts from a reset
-    ''' value.
+    ''' single-file operation; the next Begin starts from a reset value.
     ''' </summary>
     Private Sub EndStatusDisplay()
         Me.pbarStatus.Value = Me.pbarStatus.Maximum
