@@ -141,7 +141,7 @@ Public Class RecordToolbarTests
     <Fact>
     Public Sub SaveAsPendingStoresTheEditsForTheChosenDateInsteadOfSaving()
         Open("Contacts|OPEN:1")
-        m_DC("Name") = "Ann Jones"
+        m_Name.Value = "Ann Jones"
         Answering(Sub() Click("SAVE_AS_PENDING"), "OK")
         Assert.StartsWith("Save As Pending Change Dialog", m_Dialogs(0))
         Dim change As DataRow = Query("SELECT ID, EntityID, RecordID, ScheduledDate FROM Zallevia..PendingChanges").Rows(0)

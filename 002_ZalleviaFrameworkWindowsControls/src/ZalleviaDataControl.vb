@@ -39,7 +39,6 @@ Partial Public Class ZalleviaDataControl
     ''' </summary>
     Private Shared oDataSource As Object
     Private m_oFieldHelp As FieldHelp
-    Private m_bEnabledChanging As Boolean
 #End Region
 
 #Region "Windows Form Designer generated code "
@@ -408,20 +407,9 @@ Partial Public Class ZalleviaDataControl
 
 #Region "Methods"
     Public Overrides Sub Refresh()
-        ' ReadControl runs before the base Refresh, so the repaint happens after it. A Refresh
-        ' that Mono's WinForms makes while a modal dialog disables or enables the form only
-        ' repaints, so edits not yet written to the GE stay in the controls.
-        If Not m_bEnabledChanging Then ReadControl()
+        ' ReadControl runs before the base Refresh, so the repaint happens after it.
+        ReadControl()
         MyBase.Refresh()
-    End Sub
-
-    Protected Overrides Sub OnEnabledChanged(ByVal e As EventArgs)
-        m_bEnabledChanging = True
-        Try
-            MyBase.OnEnabledChanged(e)
-        Finally
-            m_bEnabledChanging = False
-        End Try
     End Sub
 
     Private Sub InitializeFormTemplateContext(ByVal Ge As ZalleviaGenericEntityBase)
