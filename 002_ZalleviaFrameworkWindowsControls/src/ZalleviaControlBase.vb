@@ -850,7 +850,7 @@ Public Class ZalleviaControlBase
                 If Not sObject Is Nothing AndAlso sObject.Trim.Length > 0 Then
                     ' With a non-empty topic the help opens at that topic; otherwise it opens
                     ' at the object's default page.
-                    If sTopic.Trim.Length > 0 Then
+                    If sTopic IsNot Nothing AndAlso sTopic.Trim.Length > 0 Then
                         Help.ShowHelp(ParentForm, sObject, sTopic)
                     Else
                         Help.ShowHelp(ParentForm, sObject)

@@ -30,7 +30,7 @@ INSERT INTO EntityFields (ID, EntityID, Sequence, Name, DisplayName, SQLDataType
   (11901, 4, 18, 'Comments', 'Comments', 'ntext', 0, 0, 'Notes on the contact, with formatting.')
 GO
 
-UPDATE Contacts SET Comments = 'Prefers e-mail. Met at the spring fair.' WHERE ID = 1
+UPDATE Contacts SET Comments = '{\rtf1\ansi Prefers e-mail. Met at the spring fair.\par}' WHERE ID = 1
 GO
 
 -- Contacts (entity 4): tabs General, Address, Phones, Comments, Attachments and a disabled Archive tab.

@@ -123,6 +123,7 @@ Namespace Application
             Next
             ClientSize = New Size(extent.Width, extent.Height + If(m_Dialog, DataControl.Height, 0))
             OnEvent(dc, "RefreshDisplay", AddressOf RefreshComponents)
+            OnEvent(dc, "AfterClone", AddressOf RefreshComponents)
             OnEvent(context, "GEChanged", Sub()
                                               m_GE = dc.FormTemplateContext.GE
                                               For Each componentContext As Object In m_Contexts
