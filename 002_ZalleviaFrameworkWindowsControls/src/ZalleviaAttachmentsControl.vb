@@ -312,25 +312,12 @@ Public Class ZalleviaAttachmentsControl
     ''' load. After that, Refresh reloads permissions and categories.
     ''' </summary>
     Public Overrides Sub Refresh()
-        If Me.m_bPainted AndAlso Not m_bEnabledChanging Then
+        If Me.m_bPainted AndAlso Not EnabledChanging Then
             FormComponentShow(True)
         End If
         MyBase.Refresh()
     End Sub
 
-    ''' <summary>
-    ''' Set while Enabled changes (e.g. while the form is disabled under a modal dialog): Mono's
-    ''' Control.OnEnabledChanged repaints through Refresh, which must not reload the data then.
-    ''' </summary>
-    Private m_bEnabledChanging As Boolean = False
-    Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
-        m_bEnabledChanging = True
-        Try
-            MyBase.OnEnabledChanged(e)
-        Finally
-            m_bEnabledChanging = False
-        End Try
-    End Sub
 
 #End Region
 

@@ -371,6 +371,21 @@ Public Class ZalleviaControlBase
     End Sub
 
     ''' <summary>
+    ''' True while Enabled changes (e.g. while the form is disabled under a modal dialog): Mono's
+    ''' Control.OnEnabledChanged repaints through Refresh, which must not reload the data then.
+    ''' </summary>
+    Protected ReadOnly Property EnabledChanging As Boolean
+
+    Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
+        _EnabledChanging = True
+        Try
+            MyBase.OnEnabledChanged(e)
+        Finally
+            _EnabledChanging = False
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' This returns the wrapper itself, not InternalControl.
     ''' </summary>
     Public ReadOnly Property Control() As Control Implements IFormComponent.Control

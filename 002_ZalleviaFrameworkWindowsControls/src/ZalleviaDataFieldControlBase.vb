@@ -883,17 +883,7 @@ Public Class ZalleviaDataFieldControlBase
 		End Set
 	End Property
 
-	Private m_bEnabledChanging As Boolean = False
 	Private m_bFormEnabled As Boolean = True
-
-	Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
-		m_bEnabledChanging = True
-		Try
-			MyBase.OnEnabledChanged(e)
-		Finally
-			m_bEnabledChanging = False
-		End Try
-	End Sub
 
 	''' <summary>
 	''' Mono repaints a control through Refresh when it, or its form, is enabled or disabled; a modal dialog disables
@@ -901,7 +891,7 @@ Public Class ZalleviaDataFieldControlBase
 	''' not reload the value from the record.
 	''' </summary>
 	Private Function EnablingRepaint() As Boolean
-		If m_bEnabledChanging Then Return True
+		If EnabledChanging Then Return True
 		Dim oForm As Form = FindForm()
 		Dim bFormEnabled As Boolean = oForm Is Nothing OrElse oForm.Enabled
 		If bFormEnabled = m_bFormEnabled Then Return False

@@ -1379,23 +1379,10 @@ Public Class ZalleviaSubType
     End Sub
 
     Public Overrides Sub Refresh()
-        If Not m_bEnabledChanging Then SetSubType()
+        If Not EnabledChanging Then SetSubType()
         MyBase.Refresh()
     End Sub
 
-    ''' <summary>
-    ''' Set while Enabled changes (e.g. while the form is disabled under a modal dialog): Mono's
-    ''' Control.OnEnabledChanged repaints through Refresh, which must not reload the data then.
-    ''' </summary>
-    Private m_bEnabledChanging As Boolean = False
-    Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
-        m_bEnabledChanging = True
-        Try
-            MyBase.OnEnabledChanged(e)
-        Finally
-            m_bEnabledChanging = False
-        End Try
-    End Sub
 
     Protected Overrides Sub DoFormComponentConfig(ByVal FormTemplateContext As ZalleviaFormTemplateContext)
         ' A SubTypeName already set on the control wins over the template property.
