@@ -53,21 +53,6 @@ Public Class LinkSubTypeAttachmentTests
         CallPrivate(Target, "OnKeyDown", New KeyEventArgs(Key))
     End Sub
 
-    ''' <summary>Answers the next modal window (message box or dialog) as it shows, noting its title.</summary>
-    Private Function Answer(ByVal Action As Action(Of Form)) As List(Of String)
-        Dim seen As New List(Of String)
-        Dim handler As EventHandler = Nothing
-        handler = Sub()
-                      Dim dialog As Form = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
-                      If dialog Is Nothing Then Return
-                      RemoveHandler System.Windows.Forms.Application.Idle, handler
-                      seen.Add(dialog.Text)
-                      Action(dialog)
-                  End Sub
-        AddHandler System.Windows.Forms.Application.Idle, handler
-        Return seen
-    End Function
-
     Private Function Payments(ByVal GE As ZalleviaGenericEntityBase) As String
         Return String.Join(",", GE.SubTypes("Contact Payments").Select(Function(p) p.GetValue("Sequence") & "=" & CStr(p.GetValue("Reference"))))
     End Function

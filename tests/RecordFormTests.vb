@@ -6,10 +6,9 @@ Imports Zallevia.Framework.WindowsControls
 Public Class RecordFormTests
 
     Private m_App As ZalleviaApplication
-    Private Shared s_Answer As EventHandler
 
     Public Sub New()
-        RemoveHandler System.Windows.Forms.Application.Idle, s_Answer
+        StopAnswering()
         TestDatabase.Fresh()
         m_App = New ZalleviaApplication(New UserCredentials With {.ZalleviaUserID = 1, .CultureID = 1033, .EntitiesDatabase = "Zallevia"})
     End Sub
@@ -32,21 +31,6 @@ Public Class RecordFormTests
 
     Private Shared Sub Send(ByVal Form As RecordForm, ByVal Command As String)
         DC(Form).FormTemplateContext.Coordinator.SendMessage(Nothing, "DATACONTROL", Command)
-    End Sub
-
-    ''' <summary>Answers the next modal windows (message boxes, dialogs), one action each in order, as they show.</summary>
-    Private Shared Sub Answer(ByVal ParamArray Actions() As Action(Of Form))
-        Dim answered As New HashSet(Of Form)
-        Dim handler As EventHandler = Nothing
-        handler = Sub(s, e)
-                      Dim dialog As Form = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible AndAlso Not answered.Contains(f))
-                      If dialog Is Nothing Then Return
-                      answered.Add(dialog)
-                      Actions(answered.Count - 1)(dialog)
-                      If answered.Count = Actions.Length Then RemoveHandler System.Windows.Forms.Application.Idle, handler
-                  End Sub
-        AddHandler System.Windows.Forms.Application.Idle, handler
-        s_Answer = handler
     End Sub
 
     Private Shared Function Reply(ByVal Result As DialogResult) As Action(Of Form)
