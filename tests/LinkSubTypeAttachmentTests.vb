@@ -193,6 +193,25 @@ Public Class LinkSubTypeAttachmentTests
     End Sub
 
     <Fact>
+    Public Sub DeletePromptOnTheRecordFormDeletesTheAttachmentThatWasChosen()
+        Using form As RecordForm = RecordForm.Create(m_App, "Contacts|OPEN:1")
+            form.Show()
+            CType(form.Components("tabContact"), System.Windows.Forms.TabControl).SelectedTab = CType(form.Components("pageAttachments"), TabPage)
+            Dim control As ZalleviaAttachmentsControl = CType(form.Components("attContact"), ZalleviaAttachmentsControl)
+            Dim until As Date = Date.Now.AddSeconds(10)
+            Do Until control.lstMain.Items.Count > 1 OrElse Date.Now > until
+                System.Windows.Forms.Application.DoEvents()
+            Loop
+            For Each item As ListViewItem In control.lstMain.Items
+                item.Selected = (item.Text = "Thank you.txt")
+            Next
+            Answer(Sub(f) f.DialogResult = DialogResult.Yes)
+            control.mnuDeleteAttachment.PerformClick()
+        End Using
+        Assert.Equal({"Agreement.txt"}, New ZalleviaAttachments(m_App, "Contacts", 1).Attachments.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Name"))))
+    End Sub
+
+    <Fact>
     Public Sub UpdatingAnAttachmentOfACategoryThatTracksVersionsKeepsItsEarlierContent()
         Dim attachments As New ZalleviaAttachments(m_App, "Contacts", 1)
         Dim file As String = Path.GetTempFileName()

@@ -213,4 +213,18 @@ Public Class RecordFormTests
         Assert.Equal("111", phone.GetValue("Number"))
     End Sub
 
+    <Fact>
+    Public Sub RichTextKeepsItsStoredFormattingOnTheRecordFormAndWhenSaved()
+        Using form As RecordForm = Open("Documents|OPEN:1")
+            Dim box As RichTextBox = CType(form.Components("rtbBody"), ZalleviaRichTextBox).RichTextBox
+            box.Select(box.Text.IndexOf("Northwind"), 9)
+            Assert.True(box.SelectionFont.Bold)
+            Field(form, "txtTitle").Value = "Welcome"
+            Assert.True(DC(form).Save())
+        End Using
+        Dim body As String = CStr(m_App.GetEntityObject("Documents", 1).GetValue("Body"))
+        Assert.Contains(New FontFamily("Arial").Name, body)
+        Assert.Contains("\b", body)
+    End Sub
+
 End Class

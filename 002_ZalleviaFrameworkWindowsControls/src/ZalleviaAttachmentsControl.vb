@@ -312,7 +312,7 @@ Public Class ZalleviaAttachmentsControl
     ''' load. After that, Refresh reloads permissions and categories.
     ''' </summary>
     Public Overrides Sub Refresh()
-        If Me.m_bPainted AndAlso Not EnabledChanging Then
+        If Not EnablingRepaint() AndAlso Me.m_bPainted Then
             FormComponentShow(True)
         End If
         MyBase.Refresh()
@@ -352,7 +352,7 @@ Public Class ZalleviaAttachmentsControl
             ' ID -1 asks for a new, unsaved category record.
             rec = Me.MyApplication.GetEntityObject("Attachment Categories", -1)
             rec.SetValue("ParentID", idParent)
-            If Not (Me.MyApplication.DisplayEntityRecordDialog(rec, True, Me.ParentForm) = DialogResult.OK) Then
+            If Not (Me.MyApplication.DisplayEntityRecordDialog(rec, False, Me.ParentForm) = DialogResult.OK) Then
                 Exit Sub
             Else
                 ' create tree node for the new record
@@ -390,7 +390,7 @@ Public Class ZalleviaAttachmentsControl
             ' Category -1 has no record to open.
             If idCategory <> -1 Then
                 rec = Me.MyApplication.GetEntityObject("Attachment Categories", idCategory)
-                If (Me.MyApplication.DisplayEntityRecordDialog(rec, True, Me.ParentForm) = DialogResult.OK) Then
+                If (Me.MyApplication.DisplayEntityRecordDialog(rec, False, Me.ParentForm) = DialogResult.OK) Then
                     ' edit category entry in tree view
                     node = Me.tvwCategory.SelectedNode
                     cat = CType(Me.tvwCategory.SelectedNode.Tag, ZalleviaAttachmentCategory)

@@ -370,18 +370,29 @@ Public Class ZalleviaControlBase
 
     End Sub
 
+    Private m_bEnabledChanging As Boolean
+    Private m_bFormEnabled As Boolean = True
+
     ''' <summary>
-    ''' True while Enabled changes (e.g. while the form is disabled under a modal dialog): Mono's
-    ''' Control.OnEnabledChanged repaints through Refresh, which must not reload the data then.
+    ''' Mono repaints a control through Refresh when it, or its form, is enabled or disabled; a modal dialog disables
+    ''' its owner form, and the data control then refreshes its bound controls. True for such a repaint, which must
+    ''' not reload the data: a component's own dialog reads its selection only after the dialog closes.
     ''' </summary>
-    Protected ReadOnly Property EnabledChanging As Boolean
+    Protected Function EnablingRepaint() As Boolean
+        If m_bEnabledChanging Then Return True
+        Dim oForm As Form = FindForm()
+        Dim bFormEnabled As Boolean = oForm Is Nothing OrElse oForm.Enabled
+        If bFormEnabled = m_bFormEnabled Then Return False
+        m_bFormEnabled = bFormEnabled
+        Return True
+    End Function
 
     Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
-        _EnabledChanging = True
+        m_bEnabledChanging = True
         Try
             MyBase.OnEnabledChanged(e)
         Finally
-            _EnabledChanging = False
+            m_bEnabledChanging = False
         End Try
     End Sub
 

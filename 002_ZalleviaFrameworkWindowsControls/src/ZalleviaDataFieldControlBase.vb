@@ -883,22 +883,6 @@ Public Class ZalleviaDataFieldControlBase
 		End Set
 	End Property
 
-	Private m_bFormEnabled As Boolean = True
-
-	''' <summary>
-	''' Mono repaints a control through Refresh when it, or its form, is enabled or disabled; a modal dialog disables
-	''' its owner form, and the data control then refreshes its bound controls. True for such a repaint, which must
-	''' not reload the value from the record.
-	''' </summary>
-	Private Function EnablingRepaint() As Boolean
-		If EnabledChanging Then Return True
-		Dim oForm As Form = FindForm()
-		Dim bFormEnabled As Boolean = oForm Is Nothing OrElse oForm.Enabled
-		If bFormEnabled = m_bFormEnabled Then Return False
-		m_bFormEnabled = bFormEnabled
-		Return True
-	End Function
-
 	Private Sub BoundControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Label.Visible = ShowLabel
 	End Sub

@@ -1379,7 +1379,7 @@ Public Class ZalleviaSubType
     End Sub
 
     Public Overrides Sub Refresh()
-        If Not EnabledChanging Then SetSubType()
+        If Not EnablingRepaint() Then SetSubType()
         MyBase.Refresh()
     End Sub
 

@@ -105,6 +105,7 @@ Namespace Application
                     For Each p As DataRow In properties.Rows
                         CType(componentContext, ZalleviaContext).Properties.AddProperty(CStr(p("Name")), p("Value"))
                     Next
+                    CreateWindows(c)
                     Try
                         component.GetMethod("FormComponentConfig").Invoke(c, {componentContext})
                     Catch ex As TargetInvocationException
@@ -140,6 +141,17 @@ Namespace Application
             Dim info As EventInfo = Source.GetType().GetEvent(EventName)
             Dim args() As ParameterExpression = info.EventHandlerType.GetMethod("Invoke").GetParameters().Select(Function(p) Expression.Parameter(p.ParameterType)).ToArray()
             info.AddEventHandler(Source, Expression.Lambda(info.EventHandlerType, Expression.Invoke(Expression.Constant(Handler)), args).Compile())
+        End Sub
+
+        ''' <summary>
+        ''' Creates the windows of a component and of its controls before the record's values reach them, also on tab pages
+        ''' not shown yet: Mono's RichTextBox drops the formatting of rich text that it is given before it has its window.
+        ''' </summary>
+        Private Shared Sub CreateWindows(ByVal Component As Control)
+            Dim handle As IntPtr = Component.Handle
+            For Each child As Control In Component.Controls
+                CreateWindows(child)
+            Next
         End Sub
 
         Private Sub RefreshComponents()

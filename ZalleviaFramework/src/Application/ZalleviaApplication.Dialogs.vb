@@ -16,9 +16,12 @@ Namespace Application
             RecordForm.Create(Me, EntityName & "|" & ParameterString)?.Show()
         End Sub
 
-        ''' <summary>Shows the record form of the record as a dialog: OK keeps the changes (and saves the record when SaveOnOK), Cancel undoes them.</summary>
-        Public Function DisplayEntityRecordDialog(ByVal GE As ZalleviaGenericEntityBase, ByVal SaveOnOK As Boolean, ByVal Owner As IWin32Window) As DialogResult
-            Using form As RecordForm = RecordForm.CreateDialog(Me, GE, SaveOnOK)
+        ''' <summary>
+        ''' Shows the record form of the record as a dialog: OK keeps the changes, Cancel undoes them. OK also saves a record
+        ''' of its own; a sub-type record (SubType) is saved with its parent record.
+        ''' </summary>
+        Public Function DisplayEntityRecordDialog(ByVal GE As ZalleviaGenericEntityBase, ByVal SubType As Boolean, ByVal Owner As IWin32Window) As DialogResult
+            Using form As RecordForm = RecordForm.CreateDialog(Me, GE, Not SubType)
                 Return If(form Is Nothing, DialogResult.Cancel, form.ShowDialog(Owner))
             End Using
         End Function
