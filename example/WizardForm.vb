@@ -15,6 +15,7 @@ Public Class WizardForm
     Private ReadOnly m_oWizard As Wizard
     Private ReadOnly m_oGE As ZalleviaGenericEntityBase
     Private m_oPage As WizardPage
+    Private m_bCancelRefused As Boolean
     Private ReadOnly lblTitle As New Label With {.Dock = DockStyle.Top, .Height = 28, .Font = New Font(SystemFonts.DefaultFont.FontFamily, 12, FontStyle.Bold)}
     Private ReadOnly lblDescription As New Label With {.Dock = DockStyle.Top, .Height = 36}
     Private ReadOnly pnlFields As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True}
@@ -24,6 +25,10 @@ Public Class WizardForm
         m_oApp = App
         m_oProcessor.Application = App
         m_oWizard = m_oProcessor.MetadataCache(WizardID)
+        If m_oWizard Is Nothing Then
+            MessageBox.Show("There is no wizard with the ID " & WizardID & ".", "Wizard", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Environment.Exit(1)
+        End If
         Dim da As New DataAction(App.UserCredentials)
         Dim entity As Object = da.GetDataTableParametrized("SELECT EntityName FROM Wizards WHERE ID = @ID", CommandType.Text, {da.GetDataParameter("@ID", SqlDbType.BigInt, WizardID)}).Rows(0)(0)
         m_oGE = App.GetEntityObject(CStr(entity), -1)
@@ -51,6 +56,9 @@ Public Class WizardForm
         Dim row As DataRow = da.GetDataTableParametrized("SELECT Description, Fields FROM WizardPages WHERE ID = @ID", CommandType.Text, {da.GetDataParameter("@ID", SqlDbType.BigInt, Page.ID)}).Rows(0)
         lblTitle.Text = Page.Name
         lblDescription.Text = Convert.ToString(row("Description"))
+        For i As Integer = pnlFields.Controls.Count - 1 To 0 Step -1
+            pnlFields.Controls(i).Dispose()
+        Next
         pnlFields.Controls.Clear()
         For Each field As String In Convert.ToString(row("Fields")).Split({","c}, StringSplitOptions.RemoveEmptyEntries)
             pnlFields.Controls.Add(New Label With {.Text = field, .AutoSize = True})
@@ -64,8 +72,9 @@ Public Class WizardForm
             m_oGE.SetValue(box.Name, box.Text)
         Next
         Dim result As WizardPageResult = Nothing
+        m_bCancelRefused = False
         Dim nextPage As WizardPage = m_oProcessor.HandlePageChange(m_oPage, m_oGE, Type, result)
-        If result Is Nothing Then Return
+        If result Is Nothing OrElse m_bCancelRefused Then Return
         Select Case result.Result
             Case ResultCode.ContinueToSpecifiedPage
                 If nextPage IsNot Nothing Then ShowPage(nextPage)
@@ -80,6 +89,7 @@ Public Class WizardForm
     Private Sub m_oProcessor_ProcessGUIEvent(ByVal EventType As WizardPage.PageMovementType, ByRef Result As Boolean) Handles m_oProcessor.ProcessGUIEvent
         If EventType = WizardPage.PageMovementType.Cancel Then
             Result = MessageBox.Show(Me, "Cancel the wizard?", Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes
+            m_bCancelRefused = Not Result
         End If
     End Sub
 

@@ -4,6 +4,7 @@ Imports Zallevia.Framework.BusinessLogic.GenericEntity
 Imports Zallevia.Framework.BusinessLogic.ProcessPipeline
 Imports Zallevia.Framework.DataServices
 Imports Zallevia.Framework.GenericWizard
+Imports Zallevia.Example
 
 Public Class WizardTests
 
@@ -53,6 +54,44 @@ Public Class WizardTests
         Dim first As WizardPage = WizardMetadataCache.Instance(m_App)(1).Pages(0)
         Assert.Null(m_Processor.HandlePageChange(first, ge, WizardPage.PageMovementType.Cancel, result))
         Assert.Equal(ResultCode.CancelWizard, result.Result)
+    End Sub
+
+    <Fact>
+    Public Sub CancelAnsweredNoKeepsTheWizardWindowOnItsPage()
+        Using form As New WizardForm(m_App, 1)
+            form.Show()
+            Dim page As WizardPage = form.CurrentPage
+            Answer(AddressOf AnswerNo, AddressOf AnswerYes)
+            form.MovePage(WizardPage.PageMovementType.Cancel)
+            Assert.True(form.Visible)
+            Assert.Same(page, form.CurrentPage)
+            form.MovePage(WizardPage.PageMovementType.Cancel)
+            Assert.Equal(DialogResult.Cancel, form.DialogResult)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnUnknownWizardIsNothing()
+        Assert.Null(m_Processor.MetadataCache(99))
+    End Sub
+
+    <Fact>
+    Public Sub SavingAWizardsRecordReloadsTheCache()
+        Assert.Equal("New Contact Wizard", m_Processor.MetadataCache(1).Name)
+        Dim ge As ZalleviaGenericEntityBase = m_App.GetEntityObject("Wizards", 1)
+        ge.SetValue("Name", "Add a Contact")
+        Assert.True(ge.Save(True))
+        Assert.Equal("Add a Contact", m_Processor.MetadataCache(1).Name)
+    End Sub
+
+    ''' <summary>Answers a message box No.</summary>
+    Private Shared Sub AnswerNo(ByVal Dialog As Form)
+        Dialog.DialogResult = DialogResult.No
+    End Sub
+
+    ''' <summary>Answers a message box Yes.</summary>
+    Private Shared Sub AnswerYes(ByVal Dialog As Form)
+        Dialog.DialogResult = DialogResult.Yes
     End Sub
 
     <Fact>

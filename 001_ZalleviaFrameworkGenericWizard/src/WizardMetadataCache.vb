@@ -156,7 +156,7 @@ Public Class WizardMetadataCache
         End SyncLock
     End Sub
 
-    Private Function LoadWizard(ByVal WizardID As Long) As Wizard
+    Private Function LoadWizard(ByVal WizardID As Long, Optional ByVal Reloaded As Boolean = False) As Wizard
         Try
             SyncLock m_gate
                 ' Find relies on the primary key set in LoadWizardData.
@@ -167,8 +167,10 @@ Public Class WizardMetadataCache
                     Me.m_colWizards.Add(WizardID, newWizard)
                     Return newWizard
                 End If
-                ' A missing row forces a database reload and a retry.
-                Return Wizards(WizardID, True)
+                ' A missing row forces one database reload and a retry; still missing, it gives Nothing.
+                If Reloaded Then Return Nothing
+                LoadWizardData()
+                Return LoadWizard(WizardID, True)
             End SyncLock
         Catch ex As Exception
             ExceptionManager.Publish(ex)

@@ -459,7 +459,7 @@ Namespace BusinessLogic.GenericEntity
             Return True
         End Function
 
-        ''' <summary>Records a top-level record's change in RecordHistory, and notes the message that tells of it.</summary>
+        ''' <summary>Records a top-level record's change in RecordHistory, and notes the messages that tell of it: by entity and by table.</summary>
         Private Sub Recorded(ByVal da As DataAction, ByVal Messages As List(Of String()), ByVal Action As String, ByVal Changes As String)
             If SubTypeLevel = 0 Then
                 Query(da, "INSERT INTO " & UserCredentials.EntitiesDatabase & "..RecordHistory (EntityID, RecordID, UserID, ChangeDate, Action, ChangeText) " &
@@ -467,6 +467,7 @@ Namespace BusinessLogic.GenericEntity
                       "@EntityID", EntityID, "@RecordID", RecordID, "@UserID", UserCredentials.ZalleviaUserID, "@Date", Date.Now, "@Action", Action, "@Changes", If(Changes, ""))
             End If
             Messages.Add({"ENTITY|" & EntityName.ToUpperInvariant(), Action & "|" & RecordID & "|" & RecordName})
+            Messages.Add({Meta.BaseTable, Meta.BaseDatabase & ";" & RecordID & ";"})
         End Sub
 
         Private Sub OnWarning(ByVal Message As String)
