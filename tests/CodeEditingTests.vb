@@ -104,16 +104,11 @@ Public Class CodeEditingTests
         Dim editor As ZalleviaUnboundCodeEditor = component.ZalleviaCodeEditor.CodeEditorControl
         editor.Select(0, 0)
         Type(editor, "Dim o = ")
-        Dim pick As New Timer With {.Interval = 50}
-        AddHandler pick.Tick, Sub()
-                                  Dim dialog As InformationForm = Application.OpenForms.OfType(Of InformationForm)().FirstOrDefault()
-                                  If dialog Is Nothing OrElse Not dialog.Visible Then Return
-                                  pick.Stop()
-                                  Dim grid = dialog.grdInformation
-                                  grid.Row = Enumerable.Range(1, grid.Rows.Count - 1).First(Function(r) CStr(grid(r, "Data")) = "Record")
-                                  Raise(grid, "OnDoubleClick", EventArgs.Empty)
-                              End Sub
-        pick.Start()
+        Answer(Sub(f)
+                   Dim grid = CType(f, InformationForm).grdInformation
+                   grid.Row = Enumerable.Range(1, grid.Rows.Count - 1).First(Function(r) CStr(grid(r, "Data")) = "Record")
+                   Raise(grid, "OnDoubleClick", EventArgs.Empty)
+               End Sub)
         Raise(component.ScriptButtons.tbMain, "OnButtonClick", New ToolBarButtonClickEventArgs(component.ScriptButtons.tbObjects))
         Type(editor, vbLf)
         Assert.StartsWith("Dim o = Record" & vbLf & "'Keep", component.Text)

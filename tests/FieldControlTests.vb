@@ -45,18 +45,6 @@ Public Class FieldControlTests
         Return Host(New ZalleviaTextBox, m_Contact, {"FieldName", Name}.Concat(Properties).ToArray())
     End Function
 
-    ''' <summary>Answers the next dialog of that type from a timer, so that the modal loop does not wait for a user.</summary>
-    Private Shared Sub OnDialog(Of TForm As Form)(ByVal Answer As Action(Of TForm))
-        Dim timer As New Timer With {.Interval = 50}
-        AddHandler timer.Tick, Sub()
-                                   Dim dialog As TForm = System.Windows.Forms.Application.OpenForms.OfType(Of TForm)().FirstOrDefault(Function(f) f.Visible)
-                                   If dialog Is Nothing Then Return
-                                   timer.Dispose()
-                                   Answer(dialog)
-                               End Sub
-        timer.Start()
-    End Sub
-
     ''' <summary>Does what Windows Forms does on that mouse event (a click, the pointer entering or leaving).</summary>
     Private Shared Sub Mouse(ByVal Target As Control, ByVal EventName As String)
         GetType(Control).GetMethod("On" & EventName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {EventArgs.Empty})
@@ -86,10 +74,10 @@ Public Class FieldControlTests
         Dim password As ZalleviaTextBox = Field("Name", "ExtendedType", "Password")
         m_Form.Show()
         Assert.Equal("*"c, password.PasswordChar)
-        OnDialog(Of ZalleviaSelectDate)(Sub(d)
-                                            d.TheDate = New Date(1981, 5, 3)
-                                            d.AcceptButton.PerformClick()
-                                        End Sub)
+        Answer(Sub(f)
+                   CType(f, ZalleviaSelectDate).TheDate = New Date(1981, 5, 3)
+                   f.AcceptButton.PerformClick()
+               End Sub)
         birthday.cmdExt.PerformClick()
         Assert.Equal(New Date(1981, 5, 3).ToShortDateString(), birthday.Value)
         email.cmdExt.PerformClick()
@@ -107,10 +95,10 @@ Public Class FieldControlTests
             box("txtName").txtInner.Text = "Ann Jones"
             box("txtCountry").txtInner.Focus()
             box("txtCountry").txtInner.Text = ""
-            OnDialog(Of PostalCodeSelectForm)(Sub(f)
-                                                  f.Controls.OfType(Of ListView)().Single().Items(1).Selected = True
-                                                  f.AcceptButton.PerformClick()
-                                              End Sub)
+            Answer(Sub(f)
+                       f.Controls.OfType(Of ListView)().Single().Items(1).Selected = True
+                       f.AcceptButton.PerformClick()
+                   End Sub)
             box("txtPostalCode").txtInner.Focus()
             box("txtPostalCode").txtInner.Text = "10115"
             box("txtCity").txtInner.Focus()

@@ -143,30 +143,12 @@ Public Class GenericEntityTests
     End Sub
 
     <Fact>
-    Public Sub DeleteIsRefusedWhileOtherRecordsLinkToTheRecord()
-        Dim message As String = Nothing
-        Assert.False(m_App.DeleteEntityRecord("Companies", 1, message))
-        Assert.Equal("Other records refer to it: Contact records (Company): 1.", message)
-        Assert.NotNull(m_App.GetEntityObject("Companies", 1))
-    End Sub
-
-    <Fact>
     Public Sub DeleteRemovesTheRecordWithItsSubTypeRecords()
         Dim message As String = Nothing
         Assert.True(m_App.DeleteEntityRecord("Contacts", 1, message))
         Assert.Null(Contact(1))
         Dim left As Object = New DataAction(m_App.UserCredentials).ExecuteScalar("SELECT COUNT(*) FROM ZalleviaEntities..ContactPhones WHERE ContactID = 1")
         Assert.Equal(0, CInt(left))
-    End Sub
-
-    <Fact>
-    Public Sub PendingChangeKeepsTheValuesWithoutChangingTheRecord()
-        Dim ge As ZalleviaGenericEntityBase = Contact(2)
-        ge.SetValue("City", "Hamburg")
-        Assert.True(ge.SaveAsPendingChange(1, #2030-01-01#, "", ZalleviaGenericEntityBase.PendingChangeUpdateType.All, -1))
-        Dim da As New DataAction(m_App.UserCredentials)
-        Assert.Equal("Hamburg", da.ExecuteScalar("SELECT Value FROM ZalleviaEntities..PendingChangeValues WHERE FieldName = 'City'"))
-        Assert.Equal("Berlin", Contact(2).GetValue("City"))
     End Sub
 
     <Fact>

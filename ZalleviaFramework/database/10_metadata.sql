@@ -69,7 +69,7 @@ CREATE TABLE ContactPhones (ID int IDENTITY(1,1) PRIMARY KEY, ContactID int NOT 
   PhoneType nvarchar(20) NULL, Number nvarchar(30) NOT NULL)
 GO
 
--- Entity IDs: 1-49 framework and samples of this file; later issues take their own ranges.
+-- Entity IDs: 1-49 framework and samples of this file; the other files take their own ranges.
 INSERT INTO Entities (ID, Name, DisplayName, BaseTable, BaseView, NameField, SequenceField, ParentID, FieldLevelSecurity, HelpObject, HelpUrl) VALUES
   (1, 'Entities', 'Entity', 'Entities', 'vwEntities', 'Name', NULL, 0, 0, NULL, NULL),
   (2, 'EntityFields', 'Entity Field', 'EntityFields', 'EntityFields', 'Name', 'Sequence', 0, 0, NULL, NULL),

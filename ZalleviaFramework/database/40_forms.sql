@@ -3,7 +3,7 @@
 -- edit. Entity IDs 100-119; fields added to existing entities take IDs 11901-11999.
 -- A component row: its class (assembly and type name), its Name, the component it sits in (ParentID, 0 for the form;
 -- a tab page sits in a tab control), and its place (X, Y, Width, Height) below the record toolbar. Component IDs are
--- EntityID * 100 + n; n 1-49 are this file's, other issues take 50-99. A component that is a form component is
+-- EntityID * 100 + n. A component that is a form component is
 -- configured with its properties; any other control takes them as its own properties (e.g. a tab page's Text).
 
 CREATE TABLE FormTemplateComponents (ID int IDENTITY(1,1) PRIMARY KEY, EntityID int NOT NULL, Sequence int NOT NULL DEFAULT 0,

@@ -1,4 +1,4 @@
--- Attachments of records (issue 13): attachment categories (a tree, shared by all records) and the files attached to a
+-- Attachments of records: attachment categories (a tree, shared by all records) and the files attached to a
 -- record, with their contents as base64 text; earlier contents are kept for categories that track versions. Also a
 -- payments sub-type of contacts whose amount is money in the contact's currency (the sub-type grid's currency
 -- format). Entities 160-179; field IDs 16001… .

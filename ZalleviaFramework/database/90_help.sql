@@ -1,4 +1,4 @@
--- Record toolbar (save, close, help, layout): the default help object that the data control and the field controls
+-- Record forms' help: the default help object that the data control and the field controls
 -- open for an entity without a help object of its own. Per-user toolbar layouts go to UserValues (00_core.sql).
 
 INSERT INTO RepositoryObjects (Name, FileName, Description, IsBinary, Content) VALUES
