@@ -4,26 +4,12 @@ Namespace ApplicationFramework
     Public Class ZalleviaSelectDate
         Inherits Form
 
+#Region " Private Variables "
         ' A whole point size: Mono's calendar leaves its days out at the default 8.25 points.
         Private ReadOnly m_Calendar As New MonthCalendar With {.MaxSelectionCount = 1, .Location = New Point(8, 8), .Font = New Font(SystemFonts.DefaultFont.FontFamily, 8)}
+#End Region
 
-        Public Sub New()
-            Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
-            Dim cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
-            Text = "Select Date"
-            FormBorderStyle = FormBorderStyle.FixedDialog
-            StartPosition = FormStartPosition.CenterParent
-            MinimizeBox = False
-            MaximizeBox = False
-            ShowInTaskbar = False
-            Controls.AddRange(New Control() {m_Calendar, ok, cancel})
-            ClientSize = New Size(Math.Max(m_Calendar.Width, 164) + 16, m_Calendar.Height + 48)
-            ok.SetBounds(ClientSize.Width - 164, ClientSize.Height - 32, 75, 25)
-            cancel.SetBounds(ClientSize.Width - 83, ClientSize.Height - 32, 75, 25)
-            AcceptButton = ok
-            CancelButton = cancel
-        End Sub
-
+#Region " Properties "
         ''' <summary>The date shown and chosen in the calendar (today until set).</summary>
         Public Property TheDate As Date
             Get
@@ -40,6 +26,26 @@ Namespace ApplicationFramework
                 Return TheDate.ToShortDateString()
             End Get
         End Property
+#End Region
+
+#Region " Constructor "
+        Public Sub New()
+            Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
+            Dim cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
+            Text = "Select Date"
+            FormBorderStyle = FormBorderStyle.FixedDialog
+            StartPosition = FormStartPosition.CenterParent
+            MinimizeBox = False
+            MaximizeBox = False
+            ShowInTaskbar = False
+            Controls.AddRange(New Control() {m_Calendar, ok, cancel})
+            ClientSize = New Size(Math.Max(m_Calendar.Width, 164) + 16, m_Calendar.Height + 48)
+            ok.SetBounds(ClientSize.Width - 164, ClientSize.Height - 32, 75, 25)
+            cancel.SetBounds(ClientSize.Width - 83, ClientSize.Height - 32, 75, 25)
+            AcceptButton = ok
+            CancelButton = cancel
+        End Sub
+#End Region
 
     End Class
 

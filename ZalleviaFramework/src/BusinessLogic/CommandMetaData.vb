@@ -5,27 +5,53 @@ Namespace BusinessLogic
 
     ''' <summary>A command of the user interface (a row of Commands), e.g. DATACONTROL_SAVE, with its culture strings.</summary>
     Public Class CommandMetaData
-        ''' <summary>The culture string of the command's caption; 0 for none.</summary>
-        Public ReadOnly Property CultureStringID As Long
-        ''' <summary>The culture string of the command's tooltip; 0 for none.</summary>
-        Public ReadOnly Property ToolTipCultureStringID As Long
 
+#Region " Private Variables "
+        Private ReadOnly m_CultureStringID As Long
+        Private ReadOnly m_ToolTipCultureStringID As Long
+#End Region
+
+#Region " Properties "
+        ''' <summary>The culture string of the command's caption; 0 for none.</summary>
+        Public ReadOnly Property CultureStringID() As Long
+            Get
+                Return m_CultureStringID
+            End Get
+        End Property
+
+        ''' <summary>The culture string of the command's tooltip; 0 for none.</summary>
+        Public ReadOnly Property ToolTipCultureStringID() As Long
+            Get
+                Return m_ToolTipCultureStringID
+            End Get
+        End Property
+#End Region
+
+#Region " Constructor "
         Friend Sub New(ByVal Row As DataRow)
-            CultureStringID = Number(Row("CultureStringID"))
-            ToolTipCultureStringID = Number(Row("ToolTipCultureStringID"))
+            m_CultureStringID = Number(Row("CultureStringID"))
+            m_ToolTipCultureStringID = Number(Row("ToolTipCultureStringID"))
         End Sub
+#End Region
+
     End Class
 
     ''' <summary>The commands of a database, read once and shared by every application of that database.</summary>
     Public NotInheritable Class CommandMetadataCache
-        Private Shared ReadOnly s_Caches As New MetadataStore(Of CommandMetadataCache)(Function(c) New CommandMetadataCache(c))
+
+#Region " Private Variables "
+        Private Shared ReadOnly s_Caches As New MetadataStore(Of CommandMetadataCache)(AddressOf CreateCache)
         Private ReadOnly m_Credentials As UserCredentials
         Private m_Commands As Dictionary(Of String, CommandMetaData)
+#End Region
 
+#Region " Constructor "
         Private Sub New(ByVal Credentials As UserCredentials)
             m_Credentials = Credentials
         End Sub
+#End Region
 
+#Region " Public Methods "
         Public Shared Function Instance(ByVal App As ZalleviaApplication) As CommandMetadataCache
             Return s_Caches.Get(App.UserCredentials)
         End Function
@@ -46,6 +72,15 @@ Namespace BusinessLogic
                 Return command
             End SyncLock
         End Function
+#End Region
+
+#Region " Private Methods "
+        ''' <summary>A new cache of the commands of the user's database (MetadataStore keeps one per database).</summary>
+        Private Shared Function CreateCache(ByVal Credentials As UserCredentials) As CommandMetadataCache
+            Return New CommandMetadataCache(Credentials)
+        End Function
+#End Region
+
     End Class
 
 End Namespace

@@ -5,16 +5,20 @@ Namespace BusinessLogic
 
     ''' <summary>An entity as one user sees it: its metadata and the user's permissions on it.</summary>
     Public Class EntityInfo
+
+#Region " Private Variables "
         Private ReadOnly m_Credentials As UserCredentials
         Private m_Permissions As EntityPermissions
         Private m_FieldPermissions As EntityFieldPermissions
+        Private ReadOnly m_EntityMetaData As EntityLevelMetaData
+#End Region
 
-        Public Sub New(ByVal MetaData As EntityLevelMetaData, ByVal Credentials As UserCredentials)
-            EntityMetaData = MetaData
-            m_Credentials = Credentials
-        End Sub
-
-        Public ReadOnly Property EntityMetaData As EntityLevelMetaData
+#Region " Properties "
+        Public ReadOnly Property EntityMetaData() As EntityLevelMetaData
+            Get
+                Return m_EntityMetaData
+            End Get
+        End Property
 
         Public ReadOnly Property DisplayName As String
             Get
@@ -39,7 +43,16 @@ Namespace BusinessLogic
                 Return EntityMetaData.spAddToList
             End Get
         End Property
+#End Region
 
+#Region " Constructor "
+        Public Sub New(ByVal MetaData As EntityLevelMetaData, ByVal Credentials As UserCredentials)
+            m_EntityMetaData = MetaData
+            m_Credentials = Credentials
+        End Sub
+#End Region
+
+#Region " Public Methods "
         ''' <summary>The user's permissions on the entity, read once.</summary>
         Public Function GetPermissions() As EntityPermissions
             If m_Permissions Is Nothing Then m_Permissions = EntityPermissions.Load(m_Credentials, EntityMetaData.ID)
@@ -51,20 +64,48 @@ Namespace BusinessLogic
             If m_FieldPermissions Is Nothing Then m_FieldPermissions = EntityFieldPermissions.Load(m_Credentials, EntityMetaData.ID)
             Return m_FieldPermissions
         End Function
+#End Region
+
     End Class
 
     ''' <summary>What a user may do with one field of an entity with field-level security.</summary>
     Public Class EntityFieldPermission
-        Public ReadOnly Property Read As EntityPermissionType
-        Public ReadOnly Property Edit As EntityPermissionType
-        ''' <summary>Whether the field may be edited in a grid of sub-type records.</summary>
-        Public ReadOnly Property InPlaceEdit As EntityPermissionType
 
+#Region " Private Variables "
+        Private ReadOnly m_Read As EntityPermissionType
+        Private ReadOnly m_Edit As EntityPermissionType
+        Private ReadOnly m_InPlaceEdit As EntityPermissionType
+#End Region
+
+#Region " Properties "
+        Public ReadOnly Property Read() As EntityPermissionType
+            Get
+                Return m_Read
+            End Get
+        End Property
+
+        Public ReadOnly Property Edit() As EntityPermissionType
+            Get
+                Return m_Edit
+            End Get
+        End Property
+
+        ''' <summary>Whether the field may be edited in a grid of sub-type records.</summary>
+        Public ReadOnly Property InPlaceEdit() As EntityPermissionType
+            Get
+                Return m_InPlaceEdit
+            End Get
+        End Property
+#End Region
+
+#Region " Constructor "
         Friend Sub New(ByVal Read As Boolean, ByVal Edit As Boolean, ByVal InPlaceEdit As Boolean)
-            Me.Read = If(Read, EntityPermissionType.Allow, EntityPermissionType.Deny)
-            Me.Edit = If(Edit, EntityPermissionType.Allow, EntityPermissionType.Deny)
-            Me.InPlaceEdit = If(InPlaceEdit, EntityPermissionType.Allow, EntityPermissionType.Deny)
+            m_Read = If(Read, EntityPermissionType.Allow, EntityPermissionType.Deny)
+            m_Edit = If(Edit, EntityPermissionType.Allow, EntityPermissionType.Deny)
+            m_InPlaceEdit = If(InPlaceEdit, EntityPermissionType.Allow, EntityPermissionType.Deny)
         End Sub
+#End Region
+
     End Class
 
     ''' <summary>
@@ -72,8 +113,12 @@ Namespace BusinessLogic
     ''' every user (UserID 0); a field without a row is allowed everything.
     ''' </summary>
     Public Class EntityFieldPermissions
-        Private ReadOnly m_Fields As New Dictionary(Of String, EntityFieldPermission)(StringComparer.OrdinalIgnoreCase)
 
+#Region " Private Variables "
+        Private ReadOnly m_Fields As New Dictionary(Of String, EntityFieldPermission)(StringComparer.OrdinalIgnoreCase)
+#End Region
+
+#Region " Properties "
         Default Public ReadOnly Property Item(ByVal FieldName As String) As EntityFieldPermission
             Get
                 Dim permission As EntityFieldPermission = Nothing
@@ -81,7 +126,9 @@ Namespace BusinessLogic
                 Return New EntityFieldPermission(True, True, True)
             End Get
         End Property
+#End Region
 
+#Region " Friend Methods "
         Friend Shared Function Load(ByVal Credentials As UserCredentials, ByVal EntityID As Long) As EntityFieldPermissions
             Dim result As New EntityFieldPermissions
             Dim rows As DataTable = EntityPermissions.ReadRows(Credentials, EntityID, "FieldName, UserID, CanRead, CanEdit, InPlaceEdit", "EntityFieldPermissions")
@@ -90,6 +137,8 @@ Namespace BusinessLogic
             Next
             Return result
         End Function
+#End Region
+
     End Class
 
 End Namespace

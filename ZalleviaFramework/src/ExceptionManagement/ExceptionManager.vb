@@ -3,9 +3,12 @@ Namespace ExceptionManagement
     ''' <summary>Publishes (logs) exceptions, and shows them to the user where asked.</summary>
     Public NotInheritable Class ExceptionManager
 
+#Region " Constructor "
         Private Sub New()
         End Sub
+#End Region
 
+#Region " Public Methods "
         ''' <summary>Writes the exception to the trace log; never throws.</summary>
         Public Shared Sub Publish(ByVal ex As Exception)
             Try
@@ -22,10 +25,15 @@ Namespace ExceptionManagement
 
         ''' <summary>The caption for message boxes: the owner's form text, else the program's name.</summary>
         Public Shared Function MessageBoxCaption(ByVal Owner As Object) As String
-            Dim f As Form = If(TryCast(Owner, Form), TryCast(Owner, Control)?.FindForm())
+            Dim f As Form = TryCast(Owner, Form)
+            If f Is Nothing Then
+                Dim c As Control = TryCast(Owner, Control)
+                If c IsNot Nothing Then f = c.FindForm()
+            End If
             If f IsNot Nothing AndAlso f.Text <> "" Then Return f.Text
             Return System.Windows.Forms.Application.ProductName
         End Function
+#End Region
 
     End Class
 
@@ -34,9 +42,20 @@ Namespace ExceptionManagement
     Public Class BaseApplicationException
         Inherits Exception
 
-        ''' <summary>Named details that go with the exception when it is published.</summary>
-        Public ReadOnly Property AdditionalInformation As New Specialized.NameValueCollection()
+#Region " Private Variables "
+        Private ReadOnly m_AdditionalInformation As New Specialized.NameValueCollection()
+#End Region
 
+#Region " Properties "
+        ''' <summary>Named details that go with the exception when it is published.</summary>
+        Public ReadOnly Property AdditionalInformation() As Specialized.NameValueCollection
+            Get
+                Return m_AdditionalInformation
+            End Get
+        End Property
+#End Region
+
+#Region " Constructor "
         Public Sub New()
         End Sub
 
@@ -51,6 +70,7 @@ Namespace ExceptionManagement
         Protected Sub New(ByVal info As Runtime.Serialization.SerializationInfo, ByVal context As Runtime.Serialization.StreamingContext)
             MyBase.New(info, context)
         End Sub
+#End Region
 
     End Class
 

@@ -8,15 +8,25 @@ Namespace ObjectRepository
     ''' entities database. An object is used through a copy in a local cache folder.
     ''' </summary>
     Public Class ZalleviaObjectRepository
-        Private ReadOnly m_Credentials As UserCredentials
 
+#Region " Private Variables "
+        Private ReadOnly m_Credentials As UserCredentials
+#End Region
+
+#Region " Constructor "
         Public Sub New(ByVal Credentials As UserCredentials)
             m_Credentials = Credentials
         End Sub
+#End Region
+
+#Region " Properties "
 
         ''' <summary>The folder that retrieved objects are copied to.</summary>
         Public Shared ReadOnly Property CacheFolder As String = Path.Combine(Path.GetTempPath(), "Zallevia", "ObjectRepository")
 
+#End Region
+
+#Region " Public Methods "
         ''' <summary>
         ''' Copies the named object to the cache folder (under its file name) and returns the copy's path; Nothing when
         ''' there is no such object. A copy that is in use (an open help file, a loaded assembly) is kept as it is.
@@ -67,7 +77,7 @@ Namespace ObjectRepository
                 cancel.SetBounds(237, 266, 75, 25)
                 dialog.AcceptButton = ok
                 dialog.CancelButton = cancel
-                AddHandler list.DoubleClick, Sub() dialog.DialogResult = DialogResult.OK
+                AddHandler list.DoubleClick, AddressOf SelectionList_DoubleClick
                 dialog.Controls.AddRange(New Control() {list, ok, cancel})
                 If dialog.ShowDialog() = DialogResult.OK AndAlso list.SelectedItem IsNot Nothing Then
                     ObjectID = CStr(list.SelectedItem)
@@ -76,6 +86,14 @@ Namespace ObjectRepository
             End Using
             Return False
         End Function
+#End Region
+
+#Region " Events "
+        ''' <summary>A double-click on an object of the selection list closes its dialog with OK.</summary>
+        Private Sub SelectionList_DoubleClick(ByVal sender As Object, ByVal e As EventArgs)
+            CType(sender, Control).FindForm().DialogResult = DialogResult.OK
+        End Sub
+#End Region
 
     End Class
 

@@ -11,12 +11,18 @@ Namespace BusinessLogic.Address
 
     ''' <summary>Countries of the application's database (table Countries).</summary>
     Public Class AddressInfo
-        Private ReadOnly m_App As ZalleviaApplication
 
+#Region " Private Variables "
+        Private ReadOnly m_App As ZalleviaApplication
+#End Region
+
+#Region " Constructor "
         Public Sub New(ByVal App As ZalleviaApplication)
             m_App = App
         End Sub
+#End Region
 
+#Region " Public Methods "
         ''' <summary>The two-letter ISO code of the country named (or coded) so; "" for an unknown country.</summary>
         Public Function GetISOCode(ByVal Country As String) As String
             Dim da As New DataAction(m_App.UserCredentials)
@@ -24,16 +30,24 @@ Namespace BusinessLogic.Address
                                                                CommandType.Text, {da.GetDataParameter("@Country", SqlDbType.NVarChar, Country)})
             Return If(dt.Rows.Count = 0, "", Convert.ToString(dt.Rows(0)("ISOCode")))
         End Function
+#End Region
+
     End Class
 
     ''' <summary>Looks postal codes up in the PostalCodes table.</summary>
     Public Class ZalleviaPostalCode
-        Private ReadOnly m_Credentials As UserCredentials
 
+#Region " Private Variables "
+        Private ReadOnly m_Credentials As UserCredentials
+#End Region
+
+#Region " Constructor "
         Public Sub New(ByVal Credentials As UserCredentials)
             m_Credentials = Credentials
         End Sub
+#End Region
 
+#Region " Public Methods "
         ''' <summary>
         ''' Fills the place of the postal code (in the country of ISOCode, or any country when it is ""), and PostalCode
         ''' as the table writes it. Several matches are shown in SelectGUI when ShowSelection is set; False when nothing
@@ -66,24 +80,24 @@ Namespace BusinessLogic.Address
                 If chosen < 0 Then Return False
             End If
             Dim row As DataRow = matches.Rows(chosen)
-            Dim text As Func(Of String, String) = Function(column) Convert.ToString(row(column))
-            PostalCode = text("PostalCode")
-            City = text("City")
-            State = text("State")
-            AreaCode = text("AreaCode")
-            StateName = text("StateName")
-            County = text("County")
-            CountyFIPS = text("CountyFIPS")
-            StateFIPS = text("StateFIPS")
-            Latitude = text("Latitude")
-            Longitude = text("Longitude")
-            TimeZone = text("TimeZone")
-            DaylightSaving = text("DaylightSaving")
-            Elevation = text("Elevation")
-            USCongress = text("USCongress")
-            Country = text("CountryName")
+            PostalCode = Convert.ToString(row("PostalCode"))
+            City = Convert.ToString(row("City"))
+            State = Convert.ToString(row("State"))
+            AreaCode = Convert.ToString(row("AreaCode"))
+            StateName = Convert.ToString(row("StateName"))
+            County = Convert.ToString(row("County"))
+            CountyFIPS = Convert.ToString(row("CountyFIPS"))
+            StateFIPS = Convert.ToString(row("StateFIPS"))
+            Latitude = Convert.ToString(row("Latitude"))
+            Longitude = Convert.ToString(row("Longitude"))
+            TimeZone = Convert.ToString(row("TimeZone"))
+            DaylightSaving = Convert.ToString(row("DaylightSaving"))
+            Elevation = Convert.ToString(row("Elevation"))
+            USCongress = Convert.ToString(row("USCongress"))
+            Country = Convert.ToString(row("CountryName"))
             Return True
         End Function
+#End Region
 
     End Class
 

@@ -6,19 +6,14 @@ Namespace BusinessLogic.Alerts
     ''' <summary>The active alerts linked to one record (table Alerts), newest first.</summary>
     Public Class AlertManager
 
+#Region " Private Variables "
         Private ReadOnly m_App As ZalleviaApplication
         Private ReadOnly m_lEntityID As Long
         Private ReadOnly m_lRecordID As Long
         Private m_Alerts As DataTable
+#End Region
 
-        ''' <summary>Load reads the alerts now; otherwise they are read when first asked for.</summary>
-        Public Sub New(ByVal App As ZalleviaApplication, ByVal Load As Boolean, ByVal EntityID As Long, ByVal RecordID As Long)
-            m_App = App
-            m_lEntityID = EntityID
-            m_lRecordID = RecordID
-            If Load Then m_Alerts = ReadAlerts()
-        End Sub
-
+#Region " Properties "
         Private ReadOnly Property Alerts As DataTable
             Get
                 If m_Alerts Is Nothing Then m_Alerts = ReadAlerts()
@@ -26,19 +21,24 @@ Namespace BusinessLogic.Alerts
             End Get
         End Property
 
-        Private Function ReadAlerts() As DataTable
-            Dim da As New DataAction(m_App.UserCredentials)
-            Return da.GetDataTableParametrized("SELECT AlertDate, Subject, Message FROM " & m_App.UserCredentials.EntitiesDatabase & "..Alerts " &
-                                               "WHERE EntityID = @EntityID AND RecordID = @RecordID AND Active = 1 ORDER BY AlertDate DESC", CommandType.Text,
-                                               {da.GetDataParameter("@EntityID", SqlDbType.BigInt, m_lEntityID), da.GetDataParameter("@RecordID", SqlDbType.BigInt, m_lRecordID)})
-        End Function
-
         Public ReadOnly Property AlertCount As Integer
             Get
                 Return Alerts.Rows.Count
             End Get
         End Property
+#End Region
 
+#Region " Constructor "
+        ''' <summary>Load reads the alerts now; otherwise they are read when first asked for.</summary>
+        Public Sub New(ByVal App As ZalleviaApplication, ByVal Load As Boolean, ByVal EntityID As Long, ByVal RecordID As Long)
+            m_App = App
+            m_lEntityID = EntityID
+            m_lRecordID = RecordID
+            If Load Then m_Alerts = ReadAlerts()
+        End Sub
+#End Region
+
+#Region " Public Methods "
         ''' <summary>Shows the alerts in a list (date, subject, message) until the user closes it.</summary>
         Public Sub ShowListDialog()
             Using dlg As New Form With {.Text = "Zallevia Alerts", .ClientSize = New Size(620, 240), .StartPosition = FormStartPosition.CenterParent,
@@ -56,6 +56,16 @@ Namespace BusinessLogic.Alerts
                 dlg.ShowDialog()
             End Using
         End Sub
+#End Region
+
+#Region " Private Methods "
+        Private Function ReadAlerts() As DataTable
+            Dim da As New DataAction(m_App.UserCredentials)
+            Return da.GetDataTableParametrized("SELECT AlertDate, Subject, Message FROM " & m_App.UserCredentials.EntitiesDatabase & "..Alerts " &
+                                               "WHERE EntityID = @EntityID AND RecordID = @RecordID AND Active = 1 ORDER BY AlertDate DESC", CommandType.Text,
+                                               {da.GetDataParameter("@EntityID", SqlDbType.BigInt, m_lEntityID), da.GetDataParameter("@RecordID", SqlDbType.BigInt, m_lRecordID)})
+        End Function
+#End Region
 
     End Class
 

@@ -5,10 +5,14 @@ Imports Zallevia.Framework.ExceptionManagement
 Namespace BusinessLogic.ProcessPipeline
 
     Public Module ProcessPipelineConstants
+
+#Region " Constants "
         ''' <summary>What a step's Run returns when it did its work.</summary>
         Public Const CONST_STR_SUCCESS As String = "SUCCESS"
         ''' <summary>What a step's Run returns when it could not.</summary>
         Public Const CONST_STR_FAILURE As String = "FAILURE"
+#End Region
+
     End Module
 
     ''' <summary>One step of a process flow, created by assembly and type name from the flow's metadata.</summary>
@@ -20,11 +24,53 @@ Namespace BusinessLogic.ProcessPipeline
     End Interface
 
     Public Class ProcessFlowResult
-        Public Property IsSuccess As Boolean
+
+#Region " Private Variables "
+        Private m_IsSuccess As Boolean
+        Private m_ResultCode As String
+        Private m_ErrorMessage As String
+        Private m_UserErrorMessage As String
+#End Region
+
+#Region " Properties "
+        Public Property IsSuccess() As Boolean
+            Get
+                Return m_IsSuccess
+            End Get
+            Set(ByVal Value As Boolean)
+                m_IsSuccess = Value
+            End Set
+        End Property
+
         ''' <summary>The result code of the step that ended the flow.</summary>
-        Public Property ResultCode As String
-        Public Property ErrorMessage As String
-        Public Property UserErrorMessage As String
+        Public Property ResultCode() As String
+            Get
+                Return m_ResultCode
+            End Get
+            Set(ByVal Value As String)
+                m_ResultCode = Value
+            End Set
+        End Property
+
+        Public Property ErrorMessage() As String
+            Get
+                Return m_ErrorMessage
+            End Get
+            Set(ByVal Value As String)
+                m_ErrorMessage = Value
+            End Set
+        End Property
+
+        Public Property UserErrorMessage() As String
+            Get
+                Return m_UserErrorMessage
+            End Get
+            Set(ByVal Value As String)
+                m_UserErrorMessage = Value
+            End Set
+        End Property
+#End Region
+
     End Class
 
     ''' <summary>
@@ -35,9 +81,12 @@ Namespace BusinessLogic.ProcessPipeline
     ''' </summary>
     Public NotInheritable Class ProcessFlowEngine
 
+#Region " Constructor "
         Private Sub New()
         End Sub
+#End Region
 
+#Region " Public Methods "
         Public Shared Function ExecuteProcessFlow(ByVal App As ZalleviaApplication, ByVal ProcessFlowID As Long, ByVal Properties As ZalleviaProperties, ByVal Context As ZalleviaContext, ByVal PublishErrors As Boolean) As ProcessFlowResult
             Dim result As New ProcessFlowResult With {.IsSuccess = True, .ResultCode = CONST_STR_SUCCESS}
             Dim db As String = App.UserCredentials.EntitiesDatabase
@@ -51,7 +100,9 @@ Namespace BusinessLogic.ProcessPipeline
                 Try
                     Dim component As IProcessComponent = CType(InstanceCreator.CreateInstance(CStr(stepRow("AssemblyName")), CStr(stepRow("TypeName"))), IProcessComponent)
                     component.Config(App)
-                    CopyProperties(Context?.Properties, component.Properties)
+                    Dim contextProperties As ZalleviaProperties = Nothing
+                    If Context IsNot Nothing Then contextProperties = Context.Properties
+                    CopyProperties(contextProperties, component.Properties)
                     CopyProperties(Properties, component.Properties)
                     For Each p As DataRow In da.GetDataTableParametrized("SELECT Name, Value FROM " & db & "..ProcessFlowStepProperties WHERE StepID = @ID", CommandType.Text, {da.GetDataParameter("@ID", SqlDbType.BigInt, stepID)}).Rows
                         component.Properties.AddProperty(CStr(p("Name")), p("Value"))
@@ -67,7 +118,7 @@ Namespace BusinessLogic.ProcessPipeline
                 If nextStep.Rows.Count > 0 Then
                     Dim nextSequence As Integer = CInt(nextStep.Rows(0)(0))
                     If nextSequence = 0 Then Exit While
-                    i = Array.FindIndex(steps.Select(), Function(r) CInt(r("Sequence")) = nextSequence)
+                    i = IndexOfSequence(steps, nextSequence)
                     If i < 0 Then Exit While
                 ElseIf code = CONST_STR_SUCCESS Then
                     i += 1
@@ -78,13 +129,25 @@ Namespace BusinessLogic.ProcessPipeline
             End While
             Return result
         End Function
+#End Region
 
+#Region " Private Methods "
         Private Shared Sub CopyProperties(ByVal Source As ZalleviaProperties, ByVal Target As ZalleviaProperties)
             If Source Is Nothing Then Return
             For i As Integer = 0 To Source.Count - 1
                 Target.AddProperty(Source.GetName(i), Source.Item(i))
             Next
         End Sub
+
+        ''' <summary>The index of the step with that Sequence among the steps (as DataTable.Select gives them), or -1.</summary>
+        Private Shared Function IndexOfSequence(ByVal Steps As DataTable, ByVal Sequence As Integer) As Integer
+            Dim rows As DataRow() = Steps.Select()
+            For i As Integer = 0 To rows.Length - 1
+                If CInt(rows(i)("Sequence")) = Sequence Then Return i
+            Next
+            Return -1
+        End Function
+#End Region
 
     End Class
 
