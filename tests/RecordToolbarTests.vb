@@ -222,7 +222,9 @@ Public Class RecordToolbarTests
         Dim log As String = HelpViewerLog()
         Open("Contacts|OPEN:1")
         Click("HELP")
-        Assert.Equal(Path.Combine(Zallevia.Framework.ObjectRepository.ZalleviaObjectRepository.CacheFolder, "ContactsHelp.htm") & "::/contacts", Opened(log))
+        Dim help As String = Opened(log)
+        Assert.EndsWith(Path.DirectorySeparatorChar & "ContactsHelp.htm::/contacts", help)
+        Assert.Contains("<html>", File.ReadAllText(help.Substring(0, help.IndexOf("::"))))
     End Sub
 
     <Fact>
@@ -234,7 +236,7 @@ Public Class RecordToolbarTests
             f.Show()
             Click(dc, "HELP")
         End Using
-        Assert.Equal(Path.Combine(Zallevia.Framework.ObjectRepository.ZalleviaObjectRepository.CacheFolder, "ZalleviaHelp.htm"), Opened(log))
+        Assert.Contains("Zallevia Help", File.ReadAllText(Opened(log)))
     End Sub
 
     <Fact>

@@ -11,19 +11,14 @@ Namespace ObjectRepository
 
 #Region " Private Variables "
         Private ReadOnly m_Credentials As UserCredentials
+        ''' <summary>The folder that retrieved objects are copied to.</summary>
+        Private Shared ReadOnly m_CacheFolder As String = Path.Combine(Path.GetTempPath(), "Zallevia", "ObjectRepository")
 #End Region
 
 #Region " Constructor "
         Public Sub New(ByVal Credentials As UserCredentials)
             m_Credentials = Credentials
         End Sub
-#End Region
-
-#Region " Properties "
-
-        ''' <summary>The folder that retrieved objects are copied to.</summary>
-        Public Shared ReadOnly Property CacheFolder As String = Path.Combine(Path.GetTempPath(), "Zallevia", "ObjectRepository")
-
 #End Region
 
 #Region " Public Methods "
@@ -39,9 +34,9 @@ Namespace ObjectRepository
             If dt.Rows.Count = 0 Then Return Nothing
             Dim row As DataRow = dt.Rows(0)
             Dim fileName As String = If(IsDBNull(row("FileName")) OrElse CStr(row("FileName")).Trim() = "", CStr(row("Name")), CStr(row("FileName")))
-            Dim target As String = Path.Combine(CacheFolder, Path.GetFileName(fileName.Trim()))
+            Dim target As String = Path.Combine(m_CacheFolder, Path.GetFileName(fileName.Trim()))
             Dim content As String = If(IsDBNull(row("Content")), "", CStr(row("Content")))
-            Directory.CreateDirectory(CacheFolder)
+            Directory.CreateDirectory(m_CacheFolder)
             Try
                 If Not IsDBNull(row("IsBinary")) AndAlso CBool(row("IsBinary")) Then
                     File.WriteAllBytes(target, Convert.FromBase64String(content))
