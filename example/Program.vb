@@ -9,6 +9,7 @@ Imports Zallevia.Framework.LoginServices
 ''' </summary>
 Public Module Program
 
+#Region " Public Methods "
     Public Sub Main(ByVal Args As String())
         System.Windows.Forms.Application.EnableVisualStyles()
         Dim credentials As UserCredentials = New ZalleviaLogin().Login()
@@ -21,5 +22,6 @@ Public Module Program
             If form IsNot Nothing Then System.Windows.Forms.Application.Run(form)
         End If
     End Sub
+#End Region
 
 End Module

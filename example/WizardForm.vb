@@ -10,6 +10,7 @@ Imports Zallevia.Framework.GenericWizard
 Public Class WizardForm
     Inherits Form
 
+#Region " Private Variables "
     Private ReadOnly m_oApp As ZalleviaApplication
     Private WithEvents m_oProcessor As New WizardProcessor()
     Private ReadOnly m_oWizard As Wizard
@@ -20,7 +21,9 @@ Public Class WizardForm
     Private ReadOnly lblDescription As New Label With {.Dock = DockStyle.Top, .Height = 36}
     Private ReadOnly pnlFields As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True}
     Private ReadOnly pnlButtons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 36, .FlowDirection = FlowDirection.RightToLeft}
+#End Region
 
+#Region " Constructor "
     Public Sub New(ByVal App As ZalleviaApplication, ByVal WizardID As Long)
         m_oApp = App
         m_oProcessor.Application = App
@@ -36,40 +39,28 @@ Public Class WizardForm
         ClientSize = New Size(460, 260)
         For Each t As WizardPage.PageMovementType In {WizardPage.PageMovementType.Cancel, WizardPage.PageMovementType.Finish, WizardPage.PageMovementType.Next, WizardPage.PageMovementType.Back, WizardPage.PageMovementType.Help}
             Dim b As New Button With {.Text = t.ToString(), .Tag = t}
-            AddHandler b.Click, Sub(s, e) MovePage(CType(CType(s, Button).Tag, WizardPage.PageMovementType))
+            AddHandler b.Click, AddressOf MoveButton_Click
             pnlButtons.Controls.Add(b)
         Next
         Controls.AddRange({pnlFields, lblDescription, lblTitle, pnlButtons})
         ShowPage(m_oWizard.Pages(0))
     End Sub
+#End Region
 
+#Region " Properties "
     ''' <summary>The page on show.</summary>
     Public ReadOnly Property CurrentPage As WizardPage
         Get
             Return m_oPage
         End Get
     End Property
+#End Region
 
-    Private Sub ShowPage(ByVal Page As WizardPage)
-        m_oPage = Page
-        Dim da As New DataAction(m_oApp.UserCredentials)
-        Dim row As DataRow = da.GetDataTableParametrized("SELECT Description, Fields FROM WizardPages WHERE ID = @ID", CommandType.Text, {da.GetDataParameter("@ID", SqlDbType.BigInt, Page.ID)}).Rows(0)
-        lblTitle.Text = Page.Name
-        lblDescription.Text = Convert.ToString(row("Description"))
-        For i As Integer = pnlFields.Controls.Count - 1 To 0 Step -1
-            pnlFields.Controls(i).Dispose()
-        Next
-        pnlFields.Controls.Clear()
-        For Each field As String In Convert.ToString(row("Fields")).Split({","c}, StringSplitOptions.RemoveEmptyEntries)
-            pnlFields.Controls.Add(New Label With {.Text = field, .AutoSize = True})
-            pnlFields.Controls.Add(New TextBox With {.Name = field, .Width = 250, .Text = Convert.ToString(m_oGE.GetValue(field))})
-        Next
-    End Sub
-
+#Region " Public Methods "
     ''' <summary>Writes the page's fields to the record and hands the button to the wizard processor.</summary>
     Public Sub MovePage(ByVal Type As WizardPage.PageMovementType)
-        For Each box As TextBox In pnlFields.Controls.OfType(Of TextBox)()
-            m_oGE.SetValue(box.Name, box.Text)
+        For Each ctl As Control In pnlFields.Controls
+            If TypeOf ctl Is TextBox Then m_oGE.SetValue(ctl.Name, ctl.Text)
         Next
         Dim result As WizardPageResult = Nothing
         m_bCancelRefused = False
@@ -85,6 +76,31 @@ Public Class WizardForm
                 MessageBox.Show(Me, result.UserMessage, Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Select
     End Sub
+#End Region
+
+#Region " Private Methods "
+    Private Sub ShowPage(ByVal Page As WizardPage)
+        m_oPage = Page
+        Dim da As New DataAction(m_oApp.UserCredentials)
+        Dim row As DataRow = da.GetDataTableParametrized("SELECT Description, Fields FROM WizardPages WHERE ID = @ID", CommandType.Text, {da.GetDataParameter("@ID", SqlDbType.BigInt, Page.ID)}).Rows(0)
+        lblTitle.Text = Page.Name
+        lblDescription.Text = Convert.ToString(row("Description"))
+        For i As Integer = pnlFields.Controls.Count - 1 To 0 Step -1
+            pnlFields.Controls(i).Dispose()
+        Next
+        pnlFields.Controls.Clear()
+        For Each field As String In Convert.ToString(row("Fields")).Split({","c}, StringSplitOptions.RemoveEmptyEntries)
+            pnlFields.Controls.Add(New Label With {.Text = field, .AutoSize = True})
+            pnlFields.Controls.Add(New TextBox With {.Name = field, .Width = 250, .Text = Convert.ToString(m_oGE.GetValue(field))})
+        Next
+    End Sub
+#End Region
+
+#Region " Events "
+    ''' <summary>Each button hands its movement type, kept in its Tag, to MovePage.</summary>
+    Private Sub MoveButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        MovePage(CType(CType(sender, Button).Tag, WizardPage.PageMovementType))
+    End Sub
 
     Private Sub m_oProcessor_ProcessGUIEvent(ByVal EventType As WizardPage.PageMovementType, ByRef Result As Boolean) Handles m_oProcessor.ProcessGUIEvent
         If EventType = WizardPage.PageMovementType.Cancel Then
@@ -92,5 +108,6 @@ Public Class WizardForm
             m_bCancelRefused = Not Result
         End If
     End Sub
+#End Region
 
 End Class

@@ -6,12 +6,15 @@ Imports ActiproSoftware.SyntaxEditor
 Public Class SemanticCssParser
     Inherits SemanticDefaultParser
 
+#Region " Public Properties "
     Public Overrides ReadOnly Property AutomaticOutliningSupportType() As AutomaticOutliningSupportType
         Get
             Return AutomaticOutliningSupportType.Full
         End Get
     End Property
+#End Region
 
+#Region " Public Methods "
     Public Overrides Sub GetTokenOutliningAction(ByVal tokenStream As TokenStream, ByRef outliningKey As String, ByRef tokenAction As OutliningNodeAction)
         Select Case tokenStream.Peek().Key
             Case "OpenCurlyBraceToken"
@@ -33,4 +36,5 @@ Public Class SemanticCssParser
         Dim tokens As TokenCollection = node.Document.Tokens
         If tokens(tokens.IndexOf(node.StartOffset)).Key = "MultiLineCommentStartToken" Then node.CollapsedText = "/**/"
     End Sub
+#End Region
 End Class

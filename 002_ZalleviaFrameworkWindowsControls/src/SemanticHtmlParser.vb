@@ -7,14 +7,19 @@ Imports ActiproSoftware.SyntaxEditor
 Public Class SemanticHtmlParser
     Inherits SemanticDefaultParser
 
+#Region " Private Variables "
     Private Shared ReadOnly EmptyElements As String() = {"area", "base", "br", "col", "hr", "img", "input", "link", "meta", "param"}
+#End Region
 
+#Region " Public Properties "
     Public Overrides ReadOnly Property AutomaticOutliningSupportType() As AutomaticOutliningSupportType
         Get
             Return AutomaticOutliningSupportType.Full
         End Get
     End Property
+#End Region
 
+#Region " Public Methods "
     Public Overrides Sub GetTokenOutliningAction(ByVal tokenStream As TokenStream, ByRef outliningKey As String, ByRef tokenAction As OutliningNodeAction)
         Dim key As String = tokenStream.Read().Key
         Select Case key
@@ -40,4 +45,5 @@ Public Class SemanticHtmlParser
         Dim tokens As TokenCollection = node.Document.Tokens
         If tokens(tokens.IndexOf(node.StartOffset)).Key = "CommentStartToken" Then node.CollapsedText = "<!---->"
     End Sub
+#End Region
 End Class

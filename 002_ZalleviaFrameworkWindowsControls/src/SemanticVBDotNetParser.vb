@@ -10,16 +10,21 @@ Imports System.ComponentModel
 Public Class SemanticVBDotNetParser
     Inherits ZalleviaSemanticDefaultParser
 
+#Region " Private Variables "
     Private Shared ReadOnly BlockWords As String() = {"Namespace", "Class", "Module", "Structure", "Interface", "Enum", "Sub", "Function"}
     ' A block word after one of these starts no block (End Sub, Exit Function, Declare Function, As Class ...).
     Private Shared ReadOnly NoBlockBefore As String() = {"End", "Exit", "Declare", "Delegate", "MustOverride", "As", "Auto", "Ansi", "Unicode"}
+#End Region
 
+#Region " Public Properties "
     Public Overrides ReadOnly Property AutomaticOutliningSupportType() As AutomaticOutliningSupportType
         Get
             Return AutomaticOutliningSupportType.Full
         End Get
     End Property
+#End Region
 
+#Region " Public Methods "
     Public Overrides Sub GetTokenOutliningAction(ByVal tokenStream As TokenStream, ByRef outliningKey As String, ByRef tokenAction As OutliningNodeAction)
         Dim token As Token = tokenStream.Peek()
         Select Case token.Key
@@ -40,7 +45,7 @@ Public Class SemanticVBDotNetParser
                     End If
                 ElseIf Find(BlockWords, word) IsNot Nothing Then
                     ' A block starts at the start of a line or after modifiers such as Public or Shared; after an
-                    ' operator or a comma the word is a lambda (Function(x) ...), which has no node.
+                    ' operator or a comma the word starts a lambda, which has no node.
                     Dim before As String = Neighbour(tokenStream, -1)
                     If before = "" OrElse (Char.IsLetter(before(0)) AndAlso Find(NoBlockBefore, before) Is Nothing) Then
                         outliningKey = Find(BlockWords, word)
@@ -49,23 +54,6 @@ Public Class SemanticVBDotNetParser
                 End If
         End Select
     End Sub
-
-    Private Shared Function Find(ByVal words As String(), ByVal word As String) As String
-        Return Array.Find(words, Function(w) String.Equals(w, word, StringComparison.OrdinalIgnoreCase))
-    End Function
-
-    ''' <summary>The text of the nearest token in the direction (1 or -1) that is not white space, or "" where the
-    ''' line ends first.</summary>
-    Private Shared Function Neighbour(ByVal tokenStream As TokenStream, ByVal direction As Integer) As String
-        Do
-            tokenStream.Position += direction
-            Dim token As Token = tokenStream.Peek()
-            If token Is Nothing Then Return ""
-            Dim text As String = tokenStream.Document.GetTokenText(token)
-            If text.Contains(ControlChars.Lf) Then Return ""
-            If Not token.IsWhitespace Then Return text
-        Loop
-    End Function
 
     Public Overrides Sub PostParse(ByVal document As Document, ByVal modification As DocumentModification)
         If modification.HasFlag(DocumentModificationFlags.OutliningCollapsed) Then
@@ -116,4 +104,27 @@ Public Class SemanticVBDotNetParser
         If da IsNot Nothing AndAlso da.Description.Length > 0 Then sReturn &= "<br/><br/>" & da.Description
         Return sReturn
     End Function
+#End Region
+
+#Region " Private Methods "
+    Private Shared Function Find(ByVal words As String(), ByVal word As String) As String
+        For Each w As String In words
+            If String.Equals(w, word, StringComparison.OrdinalIgnoreCase) Then Return w
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The text of the nearest token in the direction (1 or -1) that is not white space, or "" where the
+    ''' line ends first.</summary>
+    Private Shared Function Neighbour(ByVal tokenStream As TokenStream, ByVal direction As Integer) As String
+        Do
+            tokenStream.Position += direction
+            Dim token As Token = tokenStream.Peek()
+            If token Is Nothing Then Return ""
+            Dim text As String = tokenStream.Document.GetTokenText(token)
+            If text.Contains(ControlChars.Lf) Then Return ""
+            If Not token.IsWhitespace Then Return text
+        Loop
+    End Function
+#End Region
 End Class

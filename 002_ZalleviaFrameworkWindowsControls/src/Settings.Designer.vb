@@ -2,5 +2,15 @@
 Partial Friend NotInheritable Class Settings
     Inherits Global.System.Configuration.ApplicationSettingsBase
 
-    Public Shared ReadOnly Property [Default] As Settings = CType(Synchronized(New Settings()), Settings)
+#Region " Private Variables "
+    Private Shared m_Default As Settings = CType(Synchronized(New Settings()), Settings)
+#End Region
+
+#Region " Properties "
+    Public Shared ReadOnly Property [Default]() As Settings
+        Get
+            Return m_Default
+        End Get
+    End Property
+#End Region
 End Class

@@ -13,6 +13,7 @@ Namespace BusinessLogic.Reporting
         Inherits Form
         Implements IReportWizard
 
+#Region " Private Variables "
         Private ReadOnly lstReports As New ListBox With {.Dock = DockStyle.Left, .Width = 150, .IntegralHeight = False}
         Private ReadOnly pnlPreview As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True, .FlowDirection = FlowDirection.TopDown,
                                                                  .WrapContents = False, .BackColor = Color.DimGray}
@@ -26,7 +27,9 @@ Namespace BusinessLogic.Reporting
         Private m_Record As DataRow
         ''' <summary>The next report line to print.</summary>
         Private m_iLine As Integer
+#End Region
 
+#Region " Constructor "
         Public Sub New()
             Text = "Print"
             ClientSize = New Size(960, 680)
@@ -42,7 +45,9 @@ Namespace BusinessLogic.Reporting
             AddHandler btnPrint.Click, AddressOf PrintReport
             AddHandler lstReports.SelectedIndexChanged, AddressOf ShowPreview
         End Sub
+#End Region
 
+#Region " IReportWizard Methods "
         ''' <summary>SQL selects the record; ReportID above 0 offers only that report. ReportCategoryID is not used.</summary>
         Public Sub Config(ByVal App As ZalleviaApplication, ByVal ReportID As Long, ByVal ReportCategoryID As Long, ByVal SQL As String, ByVal EntityID As Long, ByVal Title As String, ByVal CacheSetting As IZalleviaDataAction.DSLCacheSetting) Implements IReportWizard.Config
             m_App = App
@@ -73,7 +78,9 @@ Namespace BusinessLogic.Reporting
             lstReports.SelectedIndex = 0
             Return ShowDialog(Owner)
         End Function
+#End Region
 
+#Region " Report Lines "
         Private ReadOnly Property Report As DataRow
             Get
                 Return CType(CType(lstReports.SelectedItem, ListItem).Data, DataRow)
@@ -93,7 +100,9 @@ Namespace BusinessLogic.Reporting
             If TypeOf Value Is Decimal Then Return CDec(Value).ToString("N2")
             Return Convert.ToString(Value)
         End Function
+#End Region
 
+#Region " Events "
         Private Sub m_Document_BeginPrint(ByVal sender As Object, ByVal e As PrintEventArgs) Handles m_Document.BeginPrint
             m_iLine = 0
         End Sub
@@ -129,7 +138,11 @@ Namespace BusinessLogic.Reporting
 
         ''' <summary>Shows the selected report's pages: Letter size with one-inch margins drawn by PrintPage at 90 dots an inch.</summary>
         Private Sub ShowPreview(ByVal sender As Object, ByVal e As EventArgs)
-            For Each old As PictureBox In pnlPreview.Controls.OfType(Of PictureBox)().ToList()
+            Dim oldPages As New List(Of PictureBox)
+            For Each ctl As Control In pnlPreview.Controls
+                If TypeOf ctl Is PictureBox Then oldPages.Add(CType(ctl, PictureBox))
+            Next
+            For Each old As PictureBox In oldPages
                 old.Image.Dispose()
                 old.Dispose()
             Next
@@ -158,11 +171,14 @@ Namespace BusinessLogic.Reporting
                 ExceptionManager.PublishAndDisplayException(Me, ex)
             End Try
         End Sub
+#End Region
 
+#Region " Protected Methods "
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             If disposing Then m_Document.Dispose()
             MyBase.Dispose(disposing)
         End Sub
+#End Region
 
     End Class
 
