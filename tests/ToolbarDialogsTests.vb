@@ -61,6 +61,11 @@ Public Class ToolbarDialogsTests
         Return Nothing
     End Function
 
+    ''' <summary>The caption and value of each line that the report wizard's selected report prints.</summary>
+    Private Shared Function ReportLines(ByVal Wizard As Form) As List(Of String())
+        Return CType(GetType(ReportWizardForm).GetMethod("ReportLines", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Wizard, Nothing), List(Of String()))
+    End Function
+
     Private Function Query(ByVal SQL As String) As DataTable
         Return New DataAction(m_Credentials).GetDataTable(SQL)
     End Function
@@ -70,7 +75,7 @@ Public Class ToolbarDialogsTests
         Dim lines As List(Of String()) = Nothing
         WithDialogs(Sub() m_DC.Config(m_Credentials, "Contacts|PRINT:2"),
                     Sub(f)
-                        lines = CType(f, ReportWizardForm).ReportLines()
+                        lines = ReportLines(f)
                         f.Close()
                     End Sub)
         Assert.Contains(lines, Function(l) l(0) = "E-mail" AndAlso l(1) = "bruno@example.com")
@@ -82,7 +87,7 @@ Public Class ToolbarDialogsTests
                         Dim reports As ListBox = Find(Of ListBox)(f)
                         Assert.Equal({"Contact Details", "Contact Summary"}, reports.Items.Cast(Of Object)().Select(Function(i) i.ToString()))
                         reports.SelectedIndex = 1
-                        lines = CType(f, ReportWizardForm).ReportLines()
+                        lines = ReportLines(f)
                         Assert.NotNull(Find(Of PictureBox)(f).Image)
                         f.Close()
                     End Sub)

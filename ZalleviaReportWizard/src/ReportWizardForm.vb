@@ -88,11 +88,25 @@ Namespace BusinessLogic.Reporting
         End Property
 
         ''' <summary>What the selected report prints: a caption (the field's display name) and a value per column.</summary>
-        Friend Function ReportLines() As List(Of String())
+        Private Function ReportLines() As List(Of String())
             Dim fields As String = Convert.ToString(Report("Fields"))
-            Dim columns As IEnumerable(Of String) = If(fields = "", m_Record.Table.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName), fields.Split("|"c))
+            Dim columns As New List(Of String)
+            If fields = "" Then
+                For Each column As DataColumn In m_Record.Table.Columns
+                    columns.Add(column.ColumnName)
+                Next
+            Else
+                columns.AddRange(fields.Split("|"c))
+            End If
             Dim meta As BusinessLogic.EntityFieldMetaDataList = m_App.Entity(m_lEntityID).EntityMetaData.Fields
-            Return columns.Where(Function(c) m_Record.Table.Columns.Contains(c)).Select(Function(c) {If(meta(c)?.DisplayName, c), FormatValue(m_Record(c))}).ToList()
+            Dim lines As New List(Of String())
+            For Each column As String In columns
+                If Not m_Record.Table.Columns.Contains(column) Then Continue For
+                Dim caption As String = column
+                If meta(column) IsNot Nothing Then caption = meta(column).DisplayName
+                lines.Add(New String() {caption, FormatValue(m_Record(column))})
+            Next
+            Return lines
         End Function
 
         Private Shared Function FormatValue(ByVal Value As Object) As String
