@@ -19,8 +19,16 @@ Namespace RecordTemplate
     Public Class TemplateDialog
         Implements ITemplateDialog
 
+#Region " Private Variables "
         Private m_App As ZalleviaApplication
+        ''' <summary>The template list and its description of the pick dialog on show.</summary>
+        Private m_lstTemplates As ListBox
+        Private m_lblDescription As Label
+        ''' <summary>The template name of the save dialog on show.</summary>
+        Private m_txtName As TextBox
+#End Region
 
+#Region " Public Methods "
         Public Sub Config(ByVal App As ZalleviaApplication) Implements ITemplateDialog.Config
             m_App = App
         End Sub
@@ -37,8 +45,10 @@ Namespace RecordTemplate
                 For Each row As DataRow In templates.Rows
                     list.Items.Add(New ListItem(CStr(row("Name")), row))
                 Next
-                AddHandler list.SelectedIndexChanged, Sub() description.Text = If(TryCast(CType(list.SelectedItem, ListItem)?.Data, DataRow)?("Description").ToString(), "")
-                AddHandler list.DoubleClick, Sub() If list.SelectedItem IsNot Nothing Then dlg.DialogResult = DialogResult.OK
+                m_lstTemplates = list
+                m_lblDescription = description
+                AddHandler list.SelectedIndexChanged, AddressOf lstTemplates_SelectedIndexChanged
+                AddHandler list.DoubleClick, AddressOf lstTemplates_DoubleClick
                 dlg.Controls.AddRange({list, description, New Label With {.Dock = DockStyle.Top, .Text = If(Prompt <> "", Prompt, "Choose a template for the new record:")}})
                 description.BringToFront()
                 list.BringToFront()
@@ -56,18 +66,16 @@ Namespace RecordTemplate
                 Dim description As New TextBox With {.Dock = DockStyle.Top, .Name = "txtDescription"}
                 Dim offer As New CheckBox With {.Dock = DockStyle.Top, .Text = "Offer it to all users", .Checked = True, .Visible = AllowProperties}
                 dlg.Controls.AddRange({offer, description, New Label With {.Dock = DockStyle.Top, .Text = "Description:"}, name, New Label With {.Dock = DockStyle.Top, .Text = "Template name:"}})
-                AddHandler dlg.FormClosing, Sub(sender As Object, e As FormClosingEventArgs)
-                                                If dlg.DialogResult = DialogResult.OK AndAlso name.Text.Trim() = "" Then
-                                                    MsgBox("Please enter a name for the template.", MsgBoxStyle.Exclamation, dlg.Text)
-                                                    e.Cancel = True
-                                                End If
-                                            End Sub
+                m_txtName = name
+                AddHandler dlg.FormClosing, AddressOf dlgSave_FormClosing
                 If dlg.ShowDialog() <> DialogResult.OK Then Return False
                 TemplateID = SaveTemplate(EntityID, GE, name.Text.Trim(), description.Text.Trim(), offer.Checked)
                 Return True
             End Using
         End Function
+#End Region
 
+#Region " Private Methods "
         ''' <summary>Stores the values of the record's table columns (the key and empty ones excepted) as a new template.</summary>
         Private Function SaveTemplate(ByVal EntityID As Long, ByVal GE As ZalleviaGenericEntityBase, ByVal Name As String, ByVal Description As String, ByVal IsGlobal As Boolean) As Long
             Dim db As String = m_App.UserCredentials.EntitiesDatabase & ".."
@@ -105,14 +113,46 @@ Namespace RecordTemplate
             dlg.CancelButton = cancel
             Return dlg
         End Function
+#End Region
+
+#Region " Events "
+        ''' <summary>Shows the description of the template picked.</summary>
+        Private Sub lstTemplates_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+            Dim item As ListItem = CType(m_lstTemplates.SelectedItem, ListItem)
+            Dim row As DataRow = Nothing
+            If item IsNot Nothing Then row = TryCast(item.Data, DataRow)
+            If row Is Nothing Then
+                m_lblDescription.Text = ""
+            Else
+                m_lblDescription.Text = row("Description").ToString()
+            End If
+        End Sub
+
+        ''' <summary>A double click on a template picks it.</summary>
+        Private Sub lstTemplates_DoubleClick(ByVal sender As Object, ByVal e As EventArgs)
+            If m_lstTemplates.SelectedItem IsNot Nothing Then m_lstTemplates.FindForm().DialogResult = DialogResult.OK
+        End Sub
+
+        ''' <summary>The save dialog closes with OK only when the template has a name.</summary>
+        Private Sub dlgSave_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
+            Dim dlg As Form = CType(sender, Form)
+            If dlg.DialogResult = DialogResult.OK AndAlso m_txtName.Text.Trim() = "" Then
+                MsgBox("Please enter a name for the template.", MsgBoxStyle.Exclamation, dlg.Text)
+                e.Cancel = True
+            End If
+        End Sub
+#End Region
 
     End Class
 
     ''' <summary>Fills a record with a template's values.</summary>
     Public Class TemplateObject
 
+#Region " Private Variables "
         Private m_App As ZalleviaApplication
+#End Region
 
+#Region " Public Methods "
         Public Sub Config(ByVal App As ZalleviaApplication)
             m_App = App
         End Sub
@@ -127,6 +167,7 @@ Namespace RecordTemplate
             Next
             Return values.Rows.Count > 0
         End Function
+#End Region
 
     End Class
 

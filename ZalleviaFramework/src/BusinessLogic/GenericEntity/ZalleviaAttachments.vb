@@ -24,22 +24,75 @@ Namespace BusinessLogic.GenericEntity
 
     ''' <summary>A category of attachments (a row of the "Attachment Categories" entity) with its sub-categories.</summary>
     Public Class ZalleviaAttachmentCategory
+
+#Region "Private Variables"
+        Private ReadOnly m_lID As Long
+        Private ReadOnly m_lParentID As Long
+        Private m_sName As String
+        Private m_sDescription As String
+        Private m_bTrackVersions As Boolean
+        Private ReadOnly m_Children As New ZalleviaAttachmentCategories
+#End Region
+
+#Region "Constructor"
         Public Sub New(ByVal ID As Long, ByVal ParentID As Long, ByVal Name As String, ByVal Description As String, ByVal TrackVersions As Boolean)
-            Me.ID = ID
-            Me.ParentID = ParentID
+            m_lID = ID
+            m_lParentID = ParentID
             Me.Name = Name
             Me.Description = Description
             Me.TrackVersions = TrackVersions
         End Sub
+#End Region
 
-        Public ReadOnly Property ID As Long
+#Region "Properties"
+        Public ReadOnly Property ID() As Long
+            Get
+                Return m_lID
+            End Get
+        End Property
+
         ''' <summary>The category it is in; -1 for a top-level category.</summary>
-        Public ReadOnly Property ParentID As Long
-        Public Property Name As String
-        Public Property Description As String
+        Public ReadOnly Property ParentID() As Long
+            Get
+                Return m_lParentID
+            End Get
+        End Property
+
+        Public Property Name() As String
+            Get
+                Return m_sName
+            End Get
+            Set(ByVal Value As String)
+                m_sName = Value
+            End Set
+        End Property
+
+        Public Property Description() As String
+            Get
+                Return m_sDescription
+            End Get
+            Set(ByVal Value As String)
+                m_sDescription = Value
+            End Set
+        End Property
+
         ''' <summary>Whether updating an attachment of the category keeps its earlier content.</summary>
-        Public Property TrackVersions As Boolean
-        Public ReadOnly Property Children As New ZalleviaAttachmentCategories
+        Public Property TrackVersions() As Boolean
+            Get
+                Return m_bTrackVersions
+            End Get
+            Set(ByVal Value As Boolean)
+                m_bTrackVersions = Value
+            End Set
+        End Property
+
+        Public ReadOnly Property Children() As ZalleviaAttachmentCategories
+            Get
+                Return m_Children
+            End Get
+        End Property
+#End Region
+
     End Class
 
     Public Class ZalleviaAttachmentCategories
@@ -53,24 +106,43 @@ Namespace BusinessLogic.GenericEntity
     ''' </summary>
     Public Class ZalleviaAttachments
 
+#Region "Events"
         ''' <summary>Raised as an operation on one file goes on; PercentComplete runs from 0 to 100.</summary>
         Public Event StatusUpdate(ByVal Operation As AttachmentOperation, ByVal SubOperation As AttachmentSubOperation, ByVal PercentComplete As Integer)
+#End Region
 
+#Region "Private Variables"
         Private Const ChunkSize As Integer = 65536
         Private ReadOnly m_App As ZalleviaApplication
         Private ReadOnly m_lEntityID As Long
         Private ReadOnly m_lRecordID As Long
         Private m_Attachments As DataTable
+        Private m_lCategoryFilter As Long = -1
+        ''' <summary>The arguments of the operation that Run is doing, for its Write method.</summary>
+        Private m_sFilePath As String
+        Private m_sDescription As String
+        Private m_lAttachmentID As Long
+#End Region
 
+#Region "Constructor"
         Public Sub New(ByVal App As ZalleviaApplication, ByVal EntityName As String, ByVal RecordID As Long)
             m_App = App
             m_lEntityID = App.GetEntityID(EntityName)
             m_lRecordID = RecordID
             Refresh()
         End Sub
+#End Region
 
+#Region "Properties"
         ''' <summary>The category that new attachments go into; -1 for none.</summary>
-        Public Property CategoryFilter As Long = -1
+        Public Property CategoryFilter() As Long
+            Get
+                Return m_lCategoryFilter
+            End Get
+            Set(ByVal Value As Long)
+                m_lCategoryFilter = Value
+            End Set
+        End Property
 
         ''' <summary>The record's attachments (without their contents), by name.</summary>
         Public ReadOnly Property Attachments As DataTable
@@ -78,7 +150,9 @@ Namespace BusinessLogic.GenericEntity
                 Return m_Attachments
             End Get
         End Property
+#End Region
 
+#Region "Public Methods"
         ''' <summary>Reads the record's attachments again.</summary>
         Public Sub Refresh()
             m_Attachments = Query("SELECT ID, CategoryID, Name, Description, LocalFileName, BlobSize, DateCreated, WhoCreated, DateUpdated, WhoUpdated FROM " &
@@ -112,41 +186,22 @@ Namespace BusinessLogic.GenericEntity
 
         ''' <summary>Attaches a file to the record, in the category of CategoryFilter; False when it failed.</summary>
         Public Function AddAttachment(ByVal FilePath As String, ByVal Description As String) As Boolean
-            Return Run(AttachmentOperation.Add, Sub(da)
-                                                     Dim size As Integer
-                                                     Dim content As String = ReadFile(AttachmentOperation.Add, FilePath, size)
-                                                     Dim now As Date = Date.Now
-                                                     ZalleviaGenericEntityBase.Query(da, "INSERT INTO " & ZalleviaGenericEntityBase.Target(Meta("Attachments")) &
-                                                         " (EntityID, RecordID, CategoryID, Name, Description, LocalFileName, BlobSize, Content, DateCreated, WhoCreated, DateUpdated, WhoUpdated)" &
-                                                         " VALUES (@EntityID, @RecordID, @CategoryID, @Name, @Description, @File, @Size, @Content, @Now, @Who, @Now, @Who)",
-                                                         "@EntityID", m_lEntityID, "@RecordID", m_lRecordID, "@CategoryID", CategoryFilter, "@Name", GetFileNameFromFile(FilePath),
-                                                         "@Description", If(Description, ""), "@File", FilePath, "@Size", size, "@Content", content, "@Now", now, "@Who", Who)
-                                                 End Sub)
+            m_sFilePath = FilePath
+            m_sDescription = Description
+            Return Run(AttachmentOperation.Add, AddressOf WriteNewAttachment)
         End Function
 
         ''' <summary>Replaces the attachment's content by the file's; a category that tracks versions keeps the earlier content.</summary>
         Public Function UpdateFile(ByVal AttachmentID As Long, ByVal FilePath As String) As Boolean
-            Return Run(AttachmentOperation.Update, Sub(da)
-                                                        Dim size As Integer
-                                                        Dim content As String = ReadFile(AttachmentOperation.Update, FilePath, size)
-                                                        Dim old As DataRow = ReadAttachment(da, AttachmentID)
-                                                        Dim category As DataTable = ZalleviaGenericEntityBase.Query(da, "SELECT TrackVersions FROM " & ZalleviaGenericEntityBase.Source(Meta("Attachment Categories")) & " WHERE ID = @ID", "@ID", CLng(old("CategoryID")))
-                                                        If category.Rows.Count > 0 AndAlso CBool(category.Rows(0)(0)) Then
-                                                            ZalleviaGenericEntityBase.Query(da, "INSERT INTO " & Database & "AttachmentVersions (AttachmentID, BlobSize, Content, DateUpdated, WhoUpdated) VALUES (@ID, @Size, @Content, @Date, @Who)",
-                                                                "@ID", AttachmentID, "@Size", old("BlobSize"), "@Content", old("Content"), "@Date", old("DateUpdated"), "@Who", old("WhoUpdated"))
-                                                        End If
-                                                        ZalleviaGenericEntityBase.Query(da, "UPDATE " & ZalleviaGenericEntityBase.Target(Meta("Attachments")) &
-                                                            " SET Content = @Content, BlobSize = @Size, LocalFileName = @File, DateUpdated = @Now, WhoUpdated = @Who WHERE ID = @ID",
-                                                            "@Content", content, "@Size", size, "@File", FilePath, "@Now", Date.Now, "@Who", Who, "@ID", AttachmentID)
-                                                    End Sub)
+            m_lAttachmentID = AttachmentID
+            m_sFilePath = FilePath
+            Return Run(AttachmentOperation.Update, AddressOf WriteUpdatedFile)
         End Function
 
         ''' <summary>Deletes the attachment with its earlier versions.</summary>
         Public Function DeleteAttachment(ByVal AttachmentID As Long) As Boolean
-            Return Run(AttachmentOperation.Delete, Sub(da)
-                                                        ZalleviaGenericEntityBase.Query(da, "DELETE FROM " & Database & "AttachmentVersions WHERE AttachmentID = @ID; DELETE FROM " &
-                                                            ZalleviaGenericEntityBase.Target(Meta("Attachments")) & " WHERE ID = @ID", "@ID", AttachmentID)
-                                                    End Sub)
+            m_lAttachmentID = AttachmentID
+            Return Run(AttachmentOperation.Delete, AddressOf WriteDeletion)
         End Function
 
         ''' <summary>Writes the attachment's content to the file; the path written, or "" when it failed.</summary>
@@ -170,8 +225,9 @@ Namespace BusinessLogic.GenericEntity
         ''' <summary>Saves the attachment in a temporary folder and opens it with the program the system has for it.</summary>
         Public Function OpenAttachment(ByVal AttachmentID As Long) As Boolean
             Try
-                Dim row As DataRow = m_Attachments.Select("ID = " & AttachmentID).FirstOrDefault()
-                If row Is Nothing Then Return False
+                Dim rows() As DataRow = m_Attachments.Select("ID = " & AttachmentID)
+                If rows.Length = 0 Then Return False
+                Dim row As DataRow = rows(0)
                 Dim folder As String = Path.Combine(Path.GetTempPath(), "Zallevia Attachments", AttachmentID.ToString())
                 Directory.CreateDirectory(folder)
                 Dim file As String = GetAttachmentFile(AttachmentID, Path.Combine(folder, CStr(row("Name"))))
@@ -189,6 +245,7 @@ Namespace BusinessLogic.GenericEntity
                 Return False
             End Try
         End Function
+#End Region
 
 #Region "Helpers"
 
@@ -251,6 +308,43 @@ Namespace BusinessLogic.GenericEntity
             RaiseEvent StatusUpdate(Operation, AttachmentSubOperation.WriteDatabase, 100)
             Return True
         End Function
+
+        ''' <summary>The writes of AddAttachment: the file of m_sFilePath, with m_sDescription, in the category of CategoryFilter.</summary>
+        Private Sub WriteNewAttachment(ByVal da As DataAction)
+            Dim filePath As String = m_sFilePath
+            Dim description As String = m_sDescription
+            Dim size As Integer
+            Dim content As String = ReadFile(AttachmentOperation.Add, filePath, size)
+            Dim now As Date = Date.Now
+            ZalleviaGenericEntityBase.Query(da, "INSERT INTO " & ZalleviaGenericEntityBase.Target(Meta("Attachments")) &
+                " (EntityID, RecordID, CategoryID, Name, Description, LocalFileName, BlobSize, Content, DateCreated, WhoCreated, DateUpdated, WhoUpdated)" &
+                " VALUES (@EntityID, @RecordID, @CategoryID, @Name, @Description, @File, @Size, @Content, @Now, @Who, @Now, @Who)",
+                "@EntityID", m_lEntityID, "@RecordID", m_lRecordID, "@CategoryID", CategoryFilter, "@Name", GetFileNameFromFile(filePath),
+                "@Description", If(description, ""), "@File", filePath, "@Size", size, "@Content", content, "@Now", now, "@Who", Who)
+        End Sub
+
+        ''' <summary>The writes of UpdateFile: the content of m_sFilePath for the attachment m_lAttachmentID.</summary>
+        Private Sub WriteUpdatedFile(ByVal da As DataAction)
+            Dim attachmentID As Long = m_lAttachmentID
+            Dim filePath As String = m_sFilePath
+            Dim size As Integer
+            Dim content As String = ReadFile(AttachmentOperation.Update, filePath, size)
+            Dim old As DataRow = ReadAttachment(da, attachmentID)
+            Dim category As DataTable = ZalleviaGenericEntityBase.Query(da, "SELECT TrackVersions FROM " & ZalleviaGenericEntityBase.Source(Meta("Attachment Categories")) & " WHERE ID = @ID", "@ID", CLng(old("CategoryID")))
+            If category.Rows.Count > 0 AndAlso CBool(category.Rows(0)(0)) Then
+                ZalleviaGenericEntityBase.Query(da, "INSERT INTO " & Database & "AttachmentVersions (AttachmentID, BlobSize, Content, DateUpdated, WhoUpdated) VALUES (@ID, @Size, @Content, @Date, @Who)",
+                    "@ID", attachmentID, "@Size", old("BlobSize"), "@Content", old("Content"), "@Date", old("DateUpdated"), "@Who", old("WhoUpdated"))
+            End If
+            ZalleviaGenericEntityBase.Query(da, "UPDATE " & ZalleviaGenericEntityBase.Target(Meta("Attachments")) &
+                " SET Content = @Content, BlobSize = @Size, LocalFileName = @File, DateUpdated = @Now, WhoUpdated = @Who WHERE ID = @ID",
+                "@Content", content, "@Size", size, "@File", filePath, "@Now", Date.Now, "@Who", Who, "@ID", attachmentID)
+        End Sub
+
+        ''' <summary>The writes of DeleteAttachment: the attachment m_lAttachmentID with its earlier versions.</summary>
+        Private Sub WriteDeletion(ByVal da As DataAction)
+            ZalleviaGenericEntityBase.Query(da, "DELETE FROM " & Database & "AttachmentVersions WHERE AttachmentID = @ID; DELETE FROM " &
+                ZalleviaGenericEntityBase.Target(Meta("Attachments")) & " WHERE ID = @ID", "@ID", m_lAttachmentID)
+        End Sub
 
 #End Region
 

@@ -18,9 +18,12 @@ Namespace BusinessLogic.GenericEntity
             AfterValueChanged = 2
         End Enum
 
+#Region "Events"
         Public Event RequestForLatestValue(ByVal sender As ZalleviaDataFieldBase, ByVal e As RequestForLatestValueArgs)
         Public Event AfterValueChanged(ByVal sender As ZalleviaDataFieldBase, ByVal e As AfterValueChangedEventArgs)
+#End Region
 
+#Region "Private Variables"
         ''' <summary>The type of the values; Nothing for a field added by SetAddValue, which takes any value.</summary>
         Private ReadOnly m_Type As Type
         Private ReadOnly m_DefaultValue As Object
@@ -28,76 +31,228 @@ Namespace BusinessLogic.GenericEntity
         Private m_Value As Object
         Private m_Original As Object
         Private m_Embedded As ZalleviaGenericEntityBase
+        Private ReadOnly m_ParentGE As ZalleviaGenericEntityBase
+        Private ReadOnly m_Name As String
+        Private ReadOnly m_DisplayName As String
+        Private ReadOnly m_Description As String = ""
+        Private ReadOnly m_HelpText As String = ""
+        Private ReadOnly m_SQLDataType As String = ""
+        Private ReadOnly m_SQLFieldSize As Integer
+        Private ReadOnly m_ExtendedType As String = ""
+        Private ReadOnly m_IsRequired As Boolean
+        Private ReadOnly m_InTable As Boolean
+        Private ReadOnly m_Updateable As Boolean = True
+        Private ReadOnly m_LinkType As FieldLinkType
+        Private ReadOnly m_LinkedEntity As String = ""
+        Private ReadOnly m_LinkedEntityField As String = ""
+        Private ReadOnly m_VirtualFieldType As String = ""
+        Private ReadOnly m_JoinForeignKey As String = ""
+        Private ReadOnly m_JoinedEntity As String = ""
+        Private ReadOnly m_JoinedField As String = ""
+        Private ReadOnly m_ParentLinkedValue As String = ""
+        Private ReadOnly m_SupportsMultipleCurrencies As Boolean
+        Private ReadOnly m_UserCanRead As Boolean = True
+        Private ReadOnly m_UserCanEdit As Boolean = True
+        Private m_EventsToFire As ZalleviaDataFieldEvents
+        Private m_NeedToRefreshLinkedFields As Boolean
+#End Region
 
+#Region "Constructor"
         ''' <summary>A field that the entity does not have, added to the record only.</summary>
         Friend Sub New(ByVal ParentGE As ZalleviaGenericEntityBase, ByVal Name As String)
-            Me.ParentGE = ParentGE
-            Me.Name = Name
-            DisplayName = Name
+            m_ParentGE = ParentGE
+            m_Name = Name
+            m_DisplayName = Name
         End Sub
 
         ''' <summary>A field of the entity; Permission is Nothing when the entity has no field-level security.</summary>
         Friend Sub New(ByVal ParentGE As ZalleviaGenericEntityBase, ByVal Meta As EntityFieldMetaData, ByVal Permission As EntityFieldPermission)
             Me.New(ParentGE, Meta.Name)
-            DisplayName = Meta.DisplayName
-            Description = Meta.Description
-            HelpText = Meta.HelpText
-            SQLDataType = Meta.SQLDataType
-            SQLFieldSize = Meta.SQLFieldSize
-            ExtendedType = Meta.ExtendedType
-            IsRequired = Meta.IsRequired
-            InTable = Meta.InTable
-            Updateable = Meta.Updateable
-            LinkType = Meta.LinkType
-            LinkedEntity = Meta.LinkedEntity
-            LinkedEntityField = Meta.LinkedEntityField
-            VirtualFieldType = Meta.VirtualFieldType
-            JoinForeignKey = Meta.JoinForeignKey
-            JoinedEntity = Meta.JoinedEntity
-            JoinedField = Meta.JoinedField
-            ParentLinkedValue = Meta.ParentLinkedValue
-            SupportsMultipleCurrencies = Meta.SupportsMultipleCurrencies
+            m_DisplayName = Meta.DisplayName
+            m_Description = Meta.Description
+            m_HelpText = Meta.HelpText
+            m_SQLDataType = Meta.SQLDataType
+            m_SQLFieldSize = Meta.SQLFieldSize
+            m_ExtendedType = Meta.ExtendedType
+            m_IsRequired = Meta.IsRequired
+            m_InTable = Meta.InTable
+            m_Updateable = Meta.Updateable
+            m_LinkType = Meta.LinkType
+            m_LinkedEntity = Meta.LinkedEntity
+            m_LinkedEntityField = Meta.LinkedEntityField
+            m_VirtualFieldType = Meta.VirtualFieldType
+            m_JoinForeignKey = Meta.JoinForeignKey
+            m_JoinedEntity = Meta.JoinedEntity
+            m_JoinedField = Meta.JoinedField
+            m_ParentLinkedValue = Meta.ParentLinkedValue
+            m_SupportsMultipleCurrencies = Meta.SupportsMultipleCurrencies
             m_CurrencyTypeField = Meta.CurrencyTypeField
             If Permission IsNot Nothing Then
-                UserCanRead = Permission.Read = EntityPermissionType.Allow
-                UserCanEdit = Permission.Edit = EntityPermissionType.Allow
+                m_UserCanRead = Permission.Read = EntityPermissionType.Allow
+                m_UserCanEdit = Permission.Edit = EntityPermissionType.Allow
             End If
             m_Type = ValueType(SQLDataType)
             m_DefaultValue = Meta.DefaultValue
         End Sub
+#End Region
 
 #Region "Properties"
-
         ''' <summary>The record the field belongs to.</summary>
-        Public ReadOnly Property ParentGE As ZalleviaGenericEntityBase
-        Public ReadOnly Property Name As String
-        Public ReadOnly Property DisplayName As String
-        Public ReadOnly Property Description As String = ""
-        Public ReadOnly Property HelpText As String = ""
+        Public ReadOnly Property ParentGE() As ZalleviaGenericEntityBase
+            Get
+                Return m_ParentGE
+            End Get
+        End Property
+
+        Public ReadOnly Property Name() As String
+            Get
+                Return m_Name
+            End Get
+        End Property
+
+        Public ReadOnly Property DisplayName() As String
+            Get
+                Return m_DisplayName
+            End Get
+        End Property
+
+        Public ReadOnly Property Description() As String
+            Get
+                Return m_Description
+            End Get
+        End Property
+
+        Public ReadOnly Property HelpText() As String
+            Get
+                Return m_HelpText
+            End Get
+        End Property
+
         ''' <summary>The SQL type without its size, e.g. "nvarchar", "int", "money"; "" for an added field.</summary>
-        Public ReadOnly Property SQLDataType As String = ""
-        Public ReadOnly Property SQLFieldSize As Integer
-        Public ReadOnly Property ExtendedType As String = ""
-        Public ReadOnly Property IsRequired As Boolean
+        Public ReadOnly Property SQLDataType() As String
+            Get
+                Return m_SQLDataType
+            End Get
+        End Property
+
+        Public ReadOnly Property SQLFieldSize() As Integer
+            Get
+                Return m_SQLFieldSize
+            End Get
+        End Property
+
+        Public ReadOnly Property ExtendedType() As String
+            Get
+                Return m_ExtendedType
+            End Get
+        End Property
+
+        Public ReadOnly Property IsRequired() As Boolean
+            Get
+                Return m_IsRequired
+            End Get
+        End Property
+
         ''' <summary>True for a column of the entity's table; only those are saved.</summary>
-        Public ReadOnly Property InTable As Boolean
-        Public ReadOnly Property Updateable As Boolean = True
-        Public ReadOnly Property LinkType As FieldLinkType
-        Public ReadOnly Property LinkedEntity As String = ""
-        Public ReadOnly Property LinkedEntityField As String = ""
-        Public ReadOnly Property VirtualFieldType As String = ""
-        Public ReadOnly Property JoinForeignKey As String = ""
-        Public ReadOnly Property JoinedEntity As String = ""
-        Public ReadOnly Property JoinedField As String = ""
+        Public ReadOnly Property InTable() As Boolean
+            Get
+                Return m_InTable
+            End Get
+        End Property
+
+        Public ReadOnly Property Updateable() As Boolean
+            Get
+                Return m_Updateable
+            End Get
+        End Property
+
+        Public ReadOnly Property LinkType() As FieldLinkType
+            Get
+                Return m_LinkType
+            End Get
+        End Property
+
+        Public ReadOnly Property LinkedEntity() As String
+            Get
+                Return m_LinkedEntity
+            End Get
+        End Property
+
+        Public ReadOnly Property LinkedEntityField() As String
+            Get
+                Return m_LinkedEntityField
+            End Get
+        End Property
+
+        Public ReadOnly Property VirtualFieldType() As String
+            Get
+                Return m_VirtualFieldType
+            End Get
+        End Property
+
+        Public ReadOnly Property JoinForeignKey() As String
+            Get
+                Return m_JoinForeignKey
+            End Get
+        End Property
+
+        Public ReadOnly Property JoinedEntity() As String
+            Get
+                Return m_JoinedEntity
+            End Get
+        End Property
+
+        Public ReadOnly Property JoinedField() As String
+            Get
+                Return m_JoinedField
+            End Get
+        End Property
+
         ''' <summary>In a sub-type record, the parent's field whose value this field takes.</summary>
-        Friend ReadOnly Property ParentLinkedValue As String = ""
-        Public ReadOnly Property SupportsMultipleCurrencies As Boolean
-        Public ReadOnly Property UserCanRead As Boolean = True
-        Public ReadOnly Property UserCanEdit As Boolean = True
+        Friend ReadOnly Property ParentLinkedValue() As String
+            Get
+                Return m_ParentLinkedValue
+            End Get
+        End Property
+
+        Public ReadOnly Property SupportsMultipleCurrencies() As Boolean
+            Get
+                Return m_SupportsMultipleCurrencies
+            End Get
+        End Property
+
+        Public ReadOnly Property UserCanRead() As Boolean
+            Get
+                Return m_UserCanRead
+            End Get
+        End Property
+
+        Public ReadOnly Property UserCanEdit() As Boolean
+            Get
+                Return m_UserCanEdit
+            End Get
+        End Property
+
         ''' <summary>The events that the field raises.</summary>
-        Public Property EventsToFire As ZalleviaDataFieldEvents
+        Public Property EventsToFire() As ZalleviaDataFieldEvents
+            Get
+                Return m_EventsToFire
+            End Get
+            Set(ByVal Value As ZalleviaDataFieldEvents)
+                m_EventsToFire = Value
+            End Set
+        End Property
+
         ''' <summary>Set when the value changes (or the linked record is renamed): the joined fields that show the linked record are out of date.</summary>
-        Public Property NeedToRefreshLinkedFields As Boolean
+        Public Property NeedToRefreshLinkedFields() As Boolean
+            Get
+                Return m_NeedToRefreshLinkedFields
+            End Get
+            Set(ByVal Value As Boolean)
+                m_NeedToRefreshLinkedFields = Value
+            End Set
+        End Property
+
         ''' <summary>The value last loaded or saved.</summary>
         Friend ReadOnly Property Original As Object
             Get
@@ -141,10 +296,6 @@ Namespace BusinessLogic.GenericEntity
             End Set
         End Property
 
-        Public Sub SetValue(ByVal Value As Object)
-            Me.Value = Value
-        End Sub
-
         Friend ReadOnly Property IsDirty As Boolean
             Get
                 Return Not Object.Equals(m_Value, m_Original)
@@ -183,9 +334,15 @@ Namespace BusinessLogic.GenericEntity
                 Return Nothing
             End Get
         End Property
-
 #End Region
 
+#Region "Public Methods"
+        Public Sub SetValue(ByVal Value As Object)
+            Me.Value = Value
+        End Sub
+#End Region
+
+#Region "Friend Methods"
         ''' <summary>Asks the control that shows the value for its latest one (when DataValueChanged is in EventsToFire).</summary>
         Friend Sub RequestLatestValue()
             If (EventsToFire And ZalleviaDataFieldEvents.DataValueChanged) <> 0 Then RaiseEvent RequestForLatestValue(Me, New RequestForLatestValueArgs())
@@ -208,7 +365,9 @@ Namespace BusinessLogic.GenericEntity
             m_Original = State(1)
             m_Embedded = DirectCast(State(2), ZalleviaGenericEntityBase)
         End Sub
+#End Region
 
+#Region "Private Methods"
         ''' <summary>The value in the field's type ("" or a NULL: "" for text, Nothing for others); a value that does not convert is kept as it is.</summary>
         Private Function Normalize(ByVal Value As Object) As Object
             If m_Type Is Nothing Then Return Value
@@ -239,6 +398,7 @@ Namespace BusinessLogic.GenericEntity
                 Case Else : Return GetType(String)
             End Select
         End Function
+#End Region
 
     End Class
 
@@ -246,16 +406,24 @@ Namespace BusinessLogic.GenericEntity
     Public Class ZalleviaDataFieldsBase
         Inherits List(Of ZalleviaDataFieldBase)
 
+#Region "Properties"
         Default Public Overloads ReadOnly Property Item(ByVal FieldName As String) As ZalleviaDataFieldBase
             Get
                 Dim i As Integer = IndexOf(FieldName)
                 Return If(i < 0, Nothing, Me(i))
             End Get
         End Property
+#End Region
 
+#Region "Public Methods"
         Public Overloads Function IndexOf(ByVal FieldName As String) As Integer
-            Return FindIndex(Function(f) String.Equals(f.Name, FieldName, StringComparison.OrdinalIgnoreCase))
+            For i As Integer = 0 To Count - 1
+                If String.Equals(Me(i).Name, FieldName, StringComparison.OrdinalIgnoreCase) Then Return i
+            Next
+            Return -1
         End Function
+#End Region
+
     End Class
 
     Public Class RequestForLatestValueArgs

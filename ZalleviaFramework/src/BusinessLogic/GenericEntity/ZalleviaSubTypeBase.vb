@@ -27,16 +27,26 @@ Namespace BusinessLogic.GenericEntity
     Public Class ZalleviaSubTypeBase
         Implements IEnumerable(Of ZalleviaGenericEntityBase)
 
+#Region "Private Variables"
+        Private ReadOnly m_ParentGE As ZalleviaGenericEntityBase
         Private ReadOnly m_Info As EntityInfo
         Private m_Records As New List(Of ZalleviaGenericEntityBase)
         Private m_Removed As New List(Of ZalleviaGenericEntityBase)
+#End Region
 
+#Region "Constructor"
         Friend Sub New(ByVal ParentGE As ZalleviaGenericEntityBase, ByVal Info As EntityInfo)
-            Me.ParentGE = ParentGE
+            m_ParentGE = ParentGE
             m_Info = Info
         End Sub
+#End Region
 
-        Public ReadOnly Property ParentGE As ZalleviaGenericEntityBase
+#Region "Properties"
+        Public ReadOnly Property ParentGE() As ZalleviaGenericEntityBase
+            Get
+                Return m_ParentGE
+            End Get
+        End Property
 
         ''' <summary>The sub-type's entity name.</summary>
         Public ReadOnly Property Name As String
@@ -63,7 +73,9 @@ Namespace BusinessLogic.GenericEntity
                 Return m_Records(Index)
             End Get
         End Property
+#End Region
 
+#Region "Public Methods"
         Public Function GetValue(ByVal Index As Integer, ByVal FieldName As String) As Object
             Return m_Records(Index).GetValue(FieldName)
         End Function
@@ -99,18 +111,27 @@ Namespace BusinessLogic.GenericEntity
 
         ''' <summary>Orders the records by a field (empty values first when ascending).</summary>
         Public Sub Sort(ByVal FieldName As String, ByVal Direction As ZalleviaSortDirection)
-            Dim order As Comparer(Of Object) = Comparer(Of Object).Create(AddressOf CompareValues)
-            m_Records = If(Direction = ZalleviaSortDirection.Descending,
-                           m_Records.OrderByDescending(Function(r) r.GetValue(FieldName), order),
-                           m_Records.OrderBy(Function(r) r.GetValue(FieldName), order)).ToList()
+            ' Each record goes in after the ones it does not come before, so records with equal values keep their order.
+            Dim sorted As New List(Of ZalleviaGenericEntityBase)
+            Dim values As New List(Of Object)
+            For Each rec As ZalleviaGenericEntityBase In m_Records
+                Dim value As Object = rec.GetValue(FieldName)
+                Dim pos As Integer = sorted.Count
+                Do While pos > 0
+                    Dim order As Integer = CompareValues(values(pos - 1), value)
+                    If Direction = ZalleviaSortDirection.Descending Then
+                        If order >= 0 Then Exit Do
+                    ElseIf order <= 0 Then
+                        Exit Do
+                    End If
+                    pos -= 1
+                Loop
+                sorted.Insert(pos, rec)
+                values.Insert(pos, value)
+            Next
+            m_Records = sorted
             Renumber()
         End Sub
-
-        Private Shared Function CompareValues(ByVal a As Object, ByVal b As Object) As Integer
-            If a Is Nothing OrElse b Is Nothing Then Return If(a Is Nothing, 0, 1) - If(b Is Nothing, 0, 1)
-            If a.GetType() Is b.GetType() AndAlso TypeOf a Is IComparable Then Return DirectCast(a, IComparable).CompareTo(b)
-            Return String.Compare(Convert.ToString(a), Convert.ToString(b), StringComparison.CurrentCultureIgnoreCase)
-        End Function
 
         ''' <summary>The first record from StartIndex on whose field matches the value; its index goes to FoundIndex.</summary>
         Public Function FindPosition(ByVal FieldName As String, ByVal Value As String, ByVal Compare As ZalleviaCompare, ByRef FoundIndex As Integer,
@@ -143,7 +164,8 @@ Namespace BusinessLogic.GenericEntity
                 Dim txtValue As New TextBox With {.Text = Value, .Bounds = New Rectangle(80, 70, 240, 21)}
                 Dim btnFind As New Button With {.Text = "Find", .DialogResult = DialogResult.OK, .Bounds = New Rectangle(164, 100, 75, 23)}
                 Dim btnCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Bounds = New Rectangle(245, 100, 75, 23)}
-                For Each f As EntityFieldMetaData In m_Info.EntityMetaData.Fields.Where(Function(x) x.DefaultInView)
+                For Each f As EntityFieldMetaData In m_Info.EntityMetaData.Fields
+                    If Not f.DefaultInView Then Continue For
                     Dim i As Integer = cboField.Items.Add(New ListItem(f.DisplayNameWithCulture(credentials.CultureID, credentials), f.Name))
                     If String.Equals(f.Name, FieldName, StringComparison.OrdinalIgnoreCase) Then cboField.SelectedIndex = i
                 Next
@@ -162,7 +184,9 @@ Namespace BusinessLogic.GenericEntity
             End Using
             Return FindPosition(FieldName, Value, Compare, FoundIndex, IgnoreCase, StartIndex)
         End Function
+#End Region
 
+#Region "IEnumerable Methods"
         Public Function GetEnumerator() As IEnumerator(Of ZalleviaGenericEntityBase) Implements IEnumerable(Of ZalleviaGenericEntityBase).GetEnumerator
             Return m_Records.GetEnumerator()
         End Function
@@ -170,20 +194,35 @@ Namespace BusinessLogic.GenericEntity
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
             Return GetEnumerator()
         End Function
+#End Region
+
+#Region "Private Methods"
+        Private Shared Function CompareValues(ByVal a As Object, ByVal b As Object) As Integer
+            If a Is Nothing OrElse b Is Nothing Then Return If(a Is Nothing, 0, 1) - If(b Is Nothing, 0, 1)
+            If a.GetType() Is b.GetType() AndAlso TypeOf a Is IComparable Then Return DirectCast(a, IComparable).CompareTo(b)
+            Return String.Compare(Convert.ToString(a), Convert.ToString(b), StringComparison.CurrentCultureIgnoreCase)
+        End Function
+#End Region
 
 #Region "With the parent record"
 
         ''' <summary>The records in the list and those removed from it but not yet deleted.</summary>
         Friend ReadOnly Property AllRecords As IEnumerable(Of ZalleviaGenericEntityBase)
             Get
-                Return m_Records.Concat(m_Removed)
+                Dim all As New List(Of ZalleviaGenericEntityBase)(m_Records)
+                all.AddRange(m_Removed)
+                Return all
             End Get
         End Property
 
         ''' <summary>True when records were added, removed or changed.</summary>
         Friend ReadOnly Property IsDirty As Boolean
             Get
-                Return m_Removed.Count > 0 OrElse m_Records.Any(Function(r) r.RecordID <= 0 OrElse r.IsDirty)
+                If m_Removed.Count > 0 Then Return True
+                For Each rec As ZalleviaGenericEntityBase In m_Records
+                    If rec.RecordID <= 0 OrElse rec.IsDirty Then Return True
+                Next
+                Return False
             End Get
         End Property
 
@@ -207,12 +246,12 @@ Namespace BusinessLogic.GenericEntity
         End Sub
 
         Friend Function Capture() As Object()
-            Return {m_Records.ToList(), m_Removed.ToList()}
+            Return {New List(Of ZalleviaGenericEntityBase)(m_Records), New List(Of ZalleviaGenericEntityBase)(m_Removed)}
         End Function
 
         Friend Sub Restore(ByVal State As Object())
-            m_Records = DirectCast(State(0), List(Of ZalleviaGenericEntityBase)).ToList()
-            m_Removed = DirectCast(State(1), List(Of ZalleviaGenericEntityBase)).ToList()
+            m_Records = New List(Of ZalleviaGenericEntityBase)(DirectCast(State(0), List(Of ZalleviaGenericEntityBase)))
+            m_Removed = New List(Of ZalleviaGenericEntityBase)(DirectCast(State(1), List(Of ZalleviaGenericEntityBase)))
         End Sub
 
         Friend Sub AddChanges(ByVal Lines As List(Of String), ByVal Prefix As String)
@@ -233,14 +272,19 @@ Namespace BusinessLogic.GenericEntity
         Friend Sub Load(ByVal da As DataAction)
             Reset()
             Dim md As EntityLevelMetaData = m_Info.EntityMetaData
-            Dim links As List(Of EntityFieldMetaData) = md.Fields.Where(Function(f) f.ParentLinkedValue <> "").ToList()
+            Dim links As New List(Of EntityFieldMetaData)
+            For Each f As EntityFieldMetaData In md.Fields
+                If f.ParentLinkedValue <> "" Then links.Add(f)
+            Next
             If links.Count = 0 OrElse ParentGE.RecordID <= 0 Then Return
             Dim args As New List(Of Object)
+            Dim conditions As New List(Of String)
             For i As Integer = 0 To links.Count - 1
                 args.Add("@p" & i) : args.Add(ParentGE.GetValue(links(i).ParentLinkedValue))
+                conditions.Add("[" & links(i).Name & "] = @p" & i)
             Next
             Dim dt As DataTable = ZalleviaGenericEntityBase.Query(da, "SELECT * FROM " & ZalleviaGenericEntityBase.Source(md) & " WHERE " &
-                                                                   String.Join(" AND ", links.Select(Function(f, i) "[" & f.Name & "] = @p" & i)), args.ToArray())
+                                                                   String.Join(" AND ", conditions.ToArray()), args.ToArray())
             For Each row As DataRow In dt.Select("", If(SequenceField = "", "", "[" & SequenceField & "]"))
                 Dim rec As ZalleviaGenericEntityBase = NewSubTypeRecord()
                 rec.LoadRow(da, row)
@@ -267,11 +311,17 @@ Namespace BusinessLogic.GenericEntity
     Public Class ZalleviaSubTypes
         Inherits List(Of ZalleviaSubTypeBase)
 
+#Region "Properties"
         Default Public Overloads ReadOnly Property Item(ByVal SubTypeName As String) As ZalleviaSubTypeBase
             Get
-                Return Find(Function(s) String.Equals(s.Name, SubTypeName, StringComparison.OrdinalIgnoreCase))
+                For Each st As ZalleviaSubTypeBase In Me
+                    If String.Equals(st.Name, SubTypeName, StringComparison.OrdinalIgnoreCase) Then Return st
+                Next
+                Return Nothing
             End Get
         End Property
+#End Region
+
     End Class
 
 End Namespace
