@@ -7,12 +7,27 @@ Namespace Application
     Friend Class FindDialog
         Inherits Form
 
+#Region " Private Variables "
         Private ReadOnly m_Search As Func(Of String, DataTable)
         Private ReadOnly txtSearch As New TextBox With {.Dock = DockStyle.Top}
         Private ReadOnly grdList As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
             .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = False, .RowHeadersVisible = False,
             .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill}
+#End Region
 
+#Region " Properties "
+        ''' <summary>The row the user chose, or Nothing.</summary>
+        Friend ReadOnly Property SelectedRow As DataRow
+            Get
+                If grdList.CurrentRow Is Nothing Then Return Nothing
+                Dim view As DataRowView = TryCast(grdList.CurrentRow.DataBoundItem, DataRowView)
+                If view Is Nothing Then Return Nothing
+                Return view.Row
+            End Get
+        End Property
+#End Region
+
+#Region " Constructor "
         ''' <summary>A list of the rows; with Search, a search box (starting with SearchText) that gives the rows shown.</summary>
         Friend Sub New(ByVal Title As String, ByVal Rows As DataTable, ByVal Search As Func(Of String, DataTable), ByVal SearchText As String, ByVal CanCancel As Boolean)
             Text = Title
@@ -27,23 +42,29 @@ Namespace Application
             Controls.AddRange({grdList, buttons})
             AcceptButton = cmdOK
             CancelButton = If(CanCancel, cmdCancel, cmdOK)
-            AddHandler grdList.CellDoubleClick, Sub(s, e) If e.RowIndex >= 0 Then DialogResult = DialogResult.OK
+            AddHandler grdList.CellDoubleClick, AddressOf grdList_CellDoubleClick
             m_Search = Search
             If Search IsNot Nothing Then
                 Controls.Add(txtSearch)
                 txtSearch.Text = SearchText
-                AddHandler txtSearch.TextChanged, Sub() grdList.DataSource = m_Search(txtSearch.Text)
+                AddHandler txtSearch.TextChanged, AddressOf txtSearch_TextChanged
                 Rows = Search(SearchText)
             End If
             grdList.DataSource = Rows
         End Sub
+#End Region
 
-        ''' <summary>The row the user chose, or Nothing.</summary>
-        Friend ReadOnly Property SelectedRow As DataRow
-            Get
-                Return TryCast(grdList.CurrentRow?.DataBoundItem, DataRowView)?.Row
-            End Get
-        End Property
+#Region " Events "
+        ''' <summary>A double-clicked row (not the header) is taken as with OK.</summary>
+        Private Sub grdList_CellDoubleClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+            If e.RowIndex >= 0 Then DialogResult = DialogResult.OK
+        End Sub
+
+        ''' <summary>The search box searches again as the user types.</summary>
+        Private Sub txtSearch_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+            grdList.DataSource = m_Search(txtSearch.Text)
+        End Sub
+#End Region
 
     End Class
 

@@ -6,6 +6,7 @@ Namespace Application
 
     Partial Public Class ZalleviaApplication
 
+#Region " Public Methods "
         ''' <summary>The entity's record as a GE: a blank new record for an ID below 1, Nothing when there is no such record.</summary>
         Public Function GetEntityObject(ByVal EntityName As String, ByVal RecordID As Long) As ZalleviaGenericEntityBase
             Dim info As EntityInfo = Entity(EntityName)
@@ -42,6 +43,7 @@ Namespace Application
             Message = ge.LastError
             Return False
         End Function
+#End Region
 
     End Class
 

@@ -5,6 +5,7 @@ Namespace Application
 
     Partial Public Class ZalleviaApplication
 
+#Region " Public Methods "
         ''' <summary>Prints the record: the report wizard (assembly ZalleviaReportWizard) on the record's row of the entity's view.</summary>
         Public Sub PrintEntityRecord(ByVal EntityName As String, ByVal RecordID As Long)
             ' The wizard takes its query as text; the key is a number.
@@ -17,6 +18,7 @@ Namespace Application
                 CType(wiz, IDisposable).Dispose()
             End Try
         End Sub
+#End Region
 
     End Class
 
