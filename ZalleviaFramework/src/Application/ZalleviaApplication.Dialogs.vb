@@ -6,14 +6,17 @@ Namespace Application
 
     Partial Public Class ZalleviaApplication
 
+#Region " Public Methods "
         ''' <summary>Shows the record form of an existing record.</summary>
         Public Sub DisplayEntityRecord(ByVal EntityName As String, ByVal RecordID As Long)
-            RecordForm.Create(Me, EntityName & "|OPEN:" & RecordID)?.Show()
+            Dim form As RecordForm = RecordForm.Create(Me, EntityName & "|OPEN:" & RecordID)
+            If form IsNot Nothing Then form.Show()
         End Sub
 
         ''' <summary>Shows the record form of a new record, filled from a PARAMS(...) string.</summary>
         Public Sub DisplayNewEntityRecord(ByVal EntityName As String, ByVal ParameterString As String)
-            RecordForm.Create(Me, EntityName & "|" & ParameterString)?.Show()
+            Dim form As RecordForm = RecordForm.Create(Me, EntityName & "|" & ParameterString)
+            If form IsNot Nothing Then form.Show()
         End Sub
 
         ''' <summary>
@@ -51,18 +54,15 @@ Namespace Application
         ''' </summary>
         Public Function DisplayEntityFindDialog(ByVal EntityName As String, ByVal SearchText As String, ByVal HiddenFilter As String, ByRef RecordName As String) As Long
             Dim md As EntityLevelMetaData = Entity(EntityName).EntityMetaData
-            Dim search As Func(Of String, DataTable) =
-                Function(text) ZalleviaGenericEntityBase.Query(New DataAction(UserCredentials),
-                    "SELECT ID, " & md.NameField & " AS Name FROM " & ZalleviaGenericEntityBase.Source(md) & " WHERE " & md.NameField & " LIKE @Text" &
-                    If(String.IsNullOrEmpty(HiddenFilter), "", " AND (" & HiddenFilter & ")") & " ORDER BY " & md.NameField, "@Text", text & "%")
+            Dim search As New EntityFindSearch(Me, md, HiddenFilter)
             Dim chosen As DataRow = Nothing
             If Not String.IsNullOrEmpty(SearchText) Then
-                Dim matches As DataTable = search(SearchText)
+                Dim matches As DataTable = search.Search(SearchText)
                 If matches.Rows.Count = 0 Then Return -1
                 If matches.Rows.Count = 1 Then chosen = matches.Rows(0)
             End If
             If chosen Is Nothing Then
-                Using dialog As New FindDialog("Find " & md.DisplayName, Nothing, search, SearchText, True)
+                Using dialog As New FindDialog("Find " & md.DisplayName, Nothing, AddressOf search.Search, SearchText, True)
                     If dialog.ShowDialog() <> DialogResult.OK OrElse dialog.SelectedRow Is Nothing Then
                         RecordName = ""
                         Return 0
@@ -102,7 +102,10 @@ Namespace Application
             For Each ge As ZalleviaGenericEntityBase In Dependencies
                 rows.Rows.Add(ge.EntityDisplayNameWCulture, ge.RecordID, ge.RecordName)
             Next
-            Dim title As String = String.Format("Records that refer to {0} {1} ({2})", Entity(Dependencies.EntityName)?.EntityMetaData.DisplayName,
+            Dim info As EntityInfo = Entity(Dependencies.EntityName)
+            Dim displayName As String = Nothing
+            If info IsNot Nothing Then displayName = info.EntityMetaData.DisplayName
+            Dim title As String = String.Format("Records that refer to {0} {1} ({2})", displayName,
                                                 Dependencies.RecordID, GetEntityRecordName(Dependencies.EntityName, Dependencies.RecordID))
             Using dialog As New FindDialog(title, rows, Nothing, "", False)
                 dialog.ShowDialog()
@@ -118,6 +121,35 @@ Namespace Application
                 Return dialog.ShowDialog() = DialogResult.OK
             End Using
         End Function
+#End Region
+
+#Region " Private Classes "
+        ''' <summary>
+        ''' The search of the entity find dialog: the records of the entity whose name starts with the text, among those
+        ''' the hidden filter (an SQL condition) lets through, by name.
+        ''' </summary>
+        Private Class EntityFindSearch
+
+            Private ReadOnly m_App As ZalleviaApplication
+            Private ReadOnly m_MetaData As EntityLevelMetaData
+            Private ReadOnly m_HiddenFilter As String
+
+            Public Sub New(ByVal App As ZalleviaApplication, ByVal MetaData As EntityLevelMetaData, ByVal HiddenFilter As String)
+                m_App = App
+                m_MetaData = MetaData
+                m_HiddenFilter = HiddenFilter
+            End Sub
+
+            ''' <summary>The ID and Name of the matching records.</summary>
+            Public Function Search(ByVal Text As String) As DataTable
+                Dim md As EntityLevelMetaData = m_MetaData
+                Return ZalleviaGenericEntityBase.Query(New DataAction(m_App.UserCredentials),
+                    "SELECT ID, " & md.NameField & " AS Name FROM " & ZalleviaGenericEntityBase.Source(md) & " WHERE " & md.NameField & " LIKE @Text" &
+                    If(String.IsNullOrEmpty(m_HiddenFilter), "", " AND (" & m_HiddenFilter & ")") & " ORDER BY " & md.NameField, "@Text", Text & "%")
+            End Function
+
+        End Class
+#End Region
 
     End Class
 
