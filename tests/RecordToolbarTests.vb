@@ -59,27 +59,25 @@ Public Class RecordToolbarTests
     ''' and notes each dialog's title and text (a message box draws its text, so that is read from its field).
     ''' </summary>
     Private Sub Answering(ByVal Action As Action, ByVal ParamArray Answers() As String)
-        Dim pending As New Queue(Of String)(Answers)
-        Dim timer As New Timer With {.Interval = 50}
-        AddHandler timer.Tick,
-            Sub()
-                For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                    If f Is m_Form OrElse Not f.Visible OrElse pending.Count = 0 Then Continue For
-                    Dim answer As Control = Descendants(f).FirstOrDefault(Function(x) (TypeOf x Is Button OrElse TypeOf x Is LinkLabel) AndAlso x.Visible AndAlso x.Text.Replace("&", "") = pending.Peek())
-                    If answer Is Nothing Then Continue For
-                    pending.Dequeue()
-                    Dim text As Object = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)?.GetValue(f)
-                    m_Dialogs.Add(f.Text & ": " & If(text, String.Join(" ", Descendants(f).Where(Function(x) TypeOf x Is Label OrElse TypeOf x Is TextBoxBase).Select(Function(x) x.Text))))
-                    Raise(answer, "OnClick", EventArgs.Empty)
-                Next
-            End Sub
-        timer.Start()
+        Dim handlers As New List(Of Action(Of Form))
+        For Each reply As String In Answers
+            Dim text As String = reply
+            handlers.Add(Sub(f) ClickAnswer(f, text))
+        Next
+        Dim seen As List(Of String) = Answer(handlers.ToArray())
         Try
             Action()
         Finally
-            timer.Dispose()
+            StopAnswering()
         End Try
-        Assert.Empty(pending)
+        Assert.Equal(Answers.Length, seen.Count)
+    End Sub
+
+    Private Sub ClickAnswer(ByVal Dialog As Form, ByVal Reply As String)
+        Dim button As Control = Descendants(Dialog).First(Function(x) (TypeOf x Is Button OrElse TypeOf x Is LinkLabel) AndAlso x.Visible AndAlso x.Text.Replace("&", "") = Reply)
+        Dim text As Object = Dialog.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)?.GetValue(Dialog)
+        m_Dialogs.Add(Dialog.Text & ": " & If(text, String.Join(" ", Descendants(Dialog).Where(Function(x) TypeOf x Is Label OrElse TypeOf x Is TextBoxBase).Select(Function(x) x.Text))))
+        Raise(button, "OnClick", EventArgs.Empty)
     End Sub
 
     Private Function Query(ByVal SQL As String) As DataTable

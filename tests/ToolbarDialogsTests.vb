@@ -23,28 +23,15 @@ Public Class ToolbarDialogsTests
         m_Form.Dispose()
     End Sub
 
-    ''' <summary>Runs Action; each modal window it opens goes to the next handler, which closes it (an unexpected one is closed and fails the test).</summary>
+    ''' <summary>Runs Action; each modal window it opens goes to the next handler, which closes it.</summary>
     Private Shared Sub WithDialogs(ByVal Action As Action, ByVal ParamArray Handlers As Action(Of Form)())
-        Dim pending As New Queue(Of Action(Of Form))(Handlers)
-        Dim seen As New HashSet(Of Form)
-        Dim failure As Exception = Nothing
-        Using timer As New Timer With {.Interval = 50}
-            AddHandler timer.Tick, Sub()
-                                       Dim dlg As Form = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
-                                       If dlg Is Nothing OrElse Not seen.Add(dlg) Then Return
-                                       Try
-                                           If pending.Count = 0 Then Throw New InvalidOperationException("Unexpected window: " & dlg.Text)
-                                           pending.Dequeue()(dlg)
-                                       Catch ex As Exception
-                                           If failure Is Nothing Then failure = ex
-                                           dlg.Close()
-                                       End Try
-                                   End Sub
-            timer.Start()
+        Dim seen As List(Of String) = Answer(Handlers)
+        Try
             Action()
-        End Using
-        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
-        Assert.Empty(pending)
+        Finally
+            StopAnswering()
+        End Try
+        Assert.Equal(Handlers.Length, seen.Count)
     End Sub
 
     ''' <summary>Clicks the record toolbar's button for the tool, as the user does.</summary>
