@@ -12,26 +12,44 @@ Namespace BusinessLogic.GenericEntity
     ''' </summary>
     Public Class ZalleviaGenericEntityBase
 
+#Region "Enums"
         ''' <summary>The fields that SaveAsPendingChange writes.</summary>
         Public Enum PendingChangeUpdateType
             ''' <summary>Every field of the record.</summary>
             All
         End Enum
+#End Region
 
+#Region "Events"
         ''' <summary>Raised with a message for the user, e.g. when a save fails.</summary>
         Public Event Warning(ByVal sender As ZalleviaGenericEntityBase, ByVal e As WarningEventArgs)
+#End Region
 
+#Region "Private Variables"
         ''' <summary>The key column of every entity table.</summary>
         Private Const KeyField As String = "ID"
 
         Friend ReadOnly App As Application.ZalleviaApplication
         Private ReadOnly m_Info As EntityInfo
         Private ReadOnly m_Transactions As New Stack(Of State)
+        Private ReadOnly m_Fields As New ZalleviaDataFieldsBase
+        Private ReadOnly m_SubTypes As New ZalleviaSubTypes
+        Private ReadOnly m_ParentGE As ZalleviaGenericEntityBase
+        Private m_LastError As String
+        Private m_LastUserError As String
+        ''' <summary>The arguments of the pending change that SaveAsPendingChange is writing, for its WritePendingChange method.</summary>
+        Private m_PendingChangeTypeID As Long
+        Private m_ScheduledDate As Date
+        Private m_Comment As String
+        Private m_UpdateType As PendingChangeUpdateType
+        Private m_PendingChangeID As Long
+#End Region
 
+#Region "Constructor"
         Friend Sub New(ByVal App As Application.ZalleviaApplication, ByVal Info As EntityInfo, ByVal ParentGE As ZalleviaGenericEntityBase)
             Me.App = App
             m_Info = Info
-            Me.ParentGE = ParentGE
+            m_ParentGE = ParentGE
             Dim secured As Boolean = Info.EntityMetaData.FieldLevelSecurity
             For Each md As EntityFieldMetaData In Info.EntityMetaData.Fields
                 Fields.Add(New ZalleviaDataFieldBase(Me, md, If(secured, Info.GetFieldPermissions()(md.Name), Nothing)))
@@ -41,18 +59,49 @@ Namespace BusinessLogic.GenericEntity
             Next
             NewRecord()
         End Sub
+#End Region
 
 #Region "Properties"
 
-        Public ReadOnly Property Fields As New ZalleviaDataFieldsBase
+        Public ReadOnly Property Fields() As ZalleviaDataFieldsBase
+            Get
+                Return m_Fields
+            End Get
+        End Property
+
         ''' <summary>The sub-type record lists by sub-type entity name; Item is Nothing for an unknown name.</summary>
-        Public ReadOnly Property SubTypes As New ZalleviaSubTypes
+        Public ReadOnly Property SubTypes() As ZalleviaSubTypes
+            Get
+                Return m_SubTypes
+            End Get
+        End Property
+
         ''' <summary>The record whose sub-type records this one belongs to; Nothing for a top-level record.</summary>
-        Public ReadOnly Property ParentGE As ZalleviaGenericEntityBase
+        Public ReadOnly Property ParentGE() As ZalleviaGenericEntityBase
+            Get
+                Return m_ParentGE
+            End Get
+        End Property
+
         ''' <summary>The technical reason of the last failure.</summary>
-        Public Property LastError As String
+        Public Property LastError() As String
+            Get
+                Return m_LastError
+            End Get
+            Set(ByVal Value As String)
+                m_LastError = Value
+            End Set
+        End Property
+
         ''' <summary>The last failure, told for the user.</summary>
-        Public Property LastUserError As String
+        Public Property LastUserError() As String
+            Get
+                Return m_LastUserError
+            End Get
+            Set(ByVal Value As String)
+                m_LastUserError = Value
+            End Set
+        End Property
 
         Friend ReadOnly Property Meta As EntityLevelMetaData
             Get
@@ -128,15 +177,27 @@ Namespace BusinessLogic.GenericEntity
         ''' <summary>True when the record, one of its sub-type records or a linked record it edits has unsaved changes.</summary>
         Public ReadOnly Property IsDirty As Boolean
             Get
-                Return SavedFields.Any(Function(f) f.IsDirty) OrElse SubTypes.Any(Function(s) s.IsDirty) OrElse
-                       Fields.Any(Function(f) f.EmbeddedObjectExists AndAlso f.EmbeddedObject.IsDirty)
+                For Each f As ZalleviaDataFieldBase In SavedFields
+                    If f.IsDirty Then Return True
+                Next
+                For Each st As ZalleviaSubTypeBase In SubTypes
+                    If st.IsDirty Then Return True
+                Next
+                For Each f As ZalleviaDataFieldBase In Fields
+                    If f.EmbeddedObjectExists AndAlso f.EmbeddedObject.IsDirty Then Return True
+                Next
+                Return False
             End Get
         End Property
 
         ''' <summary>The fields that are columns of the entity's table, the key excepted.</summary>
         Private ReadOnly Property SavedFields As IEnumerable(Of ZalleviaDataFieldBase)
             Get
-                Return Fields.Where(Function(f) f.InTable AndAlso Not String.Equals(f.Name, KeyField, StringComparison.OrdinalIgnoreCase))
+                Dim saved As New List(Of ZalleviaDataFieldBase)
+                For Each f As ZalleviaDataFieldBase In Fields
+                    If f.InTable AndAlso Not String.Equals(f.Name, KeyField, StringComparison.OrdinalIgnoreCase) Then saved.Add(f)
+                Next
+                Return saved
             End Get
         End Property
 
@@ -221,10 +282,12 @@ Namespace BusinessLogic.GenericEntity
         End Function
 
         Friend Sub AddChanges(ByVal Lines As List(Of String), ByVal Prefix As String)
-            For Each f As ZalleviaDataFieldBase In SavedFields.Where(Function(x) x.IsDirty)
+            For Each f As ZalleviaDataFieldBase In SavedFields
+                If Not f.IsDirty Then Continue For
                 Lines.Add(String.Format("{0}{1}: '{2}' -> '{3}'", Prefix, f.DisplayNameWCulture, f.Original, f.Value))
             Next
-            For Each f As ZalleviaDataFieldBase In Fields.Where(Function(x) x.EmbeddedObjectExists)
+            For Each f As ZalleviaDataFieldBase In Fields
+                If Not f.EmbeddedObjectExists Then Continue For
                 f.EmbeddedObject.AddChanges(Lines, Prefix & f.DisplayNameWCulture & " ")
             Next
             For Each st As ZalleviaSubTypeBase In SubTypes
@@ -370,18 +433,31 @@ Namespace BusinessLogic.GenericEntity
                 End If
             Next
             ' A new record leaves empty columns to the table's defaults.
-            Dim columns As List(Of ZalleviaDataFieldBase) = SavedFields.Where(Function(f) If(isNew, Convert.ToString(f.Value) <> "", f.IsDirty)).ToList()
+            Dim columns As New List(Of ZalleviaDataFieldBase)
+            For Each f As ZalleviaDataFieldBase In SavedFields
+                If (isNew AndAlso Convert.ToString(f.Value) <> "") OrElse (Not isNew AndAlso f.IsDirty) Then columns.Add(f)
+            Next
             Dim args As New List(Of Object)
             For i As Integer = 0 To columns.Count - 1
                 args.Add("@p" & i) : args.Add(columns(i).Value)
             Next
             If isNew Then
-                Dim sql As String = "INSERT INTO " & Target(Meta) & " (" & String.Join(", ", columns.Select(Function(f) "[" & f.Name & "]")) & ") VALUES (" &
-                    String.Join(", ", Enumerable.Range(0, columns.Count).Select(Function(i) "@p" & i)) & "); SELECT SCOPE_IDENTITY()"
+                Dim names As New List(Of String)
+                Dim params As New List(Of String)
+                For i As Integer = 0 To columns.Count - 1
+                    names.Add("[" & columns(i).Name & "]")
+                    params.Add("@p" & i)
+                Next
+                Dim sql As String = "INSERT INTO " & Target(Meta) & " (" & String.Join(", ", names.ToArray()) & ") VALUES (" &
+                    String.Join(", ", params.ToArray()) & "); SELECT SCOPE_IDENTITY()"
                 Fields(KeyField).Value = Query(da, sql, args.ToArray()).Rows(0)(0)
             ElseIf columns.Count > 0 Then
                 args.Add("@ID") : args.Add(RecordID)
-                Query(da, "UPDATE " & Target(Meta) & " SET " & String.Join(", ", columns.Select(Function(f, i) "[" & f.Name & "] = @p" & i)) & " WHERE " & KeyField & " = @ID", args.ToArray())
+                Dim sets As New List(Of String)
+                For i As Integer = 0 To columns.Count - 1
+                    sets.Add("[" & columns(i).Name & "] = @p" & i)
+                Next
+                Query(da, "UPDATE " & Target(Meta) & " SET " & String.Join(", ", sets.ToArray()) & " WHERE " & KeyField & " = @ID", args.ToArray())
             End If
             For Each f As ZalleviaDataFieldBase In Fields
                 f.Reset(f.Value, False)
@@ -400,7 +476,8 @@ Namespace BusinessLogic.GenericEntity
 
         Friend Sub DeleteRecord(ByVal da As DataAction, ByVal Messages As List(Of String()))
             For Each st As ZalleviaSubTypeBase In SubTypes
-                For Each rec As ZalleviaGenericEntityBase In st.AllRecords.Where(Function(r) r.RecordID > 0)
+                For Each rec As ZalleviaGenericEntityBase In st.AllRecords
+                    If rec.RecordID <= 0 Then Continue For
                     rec.DeleteRecord(da, Messages)
                 Next
             Next
@@ -414,23 +491,36 @@ Namespace BusinessLogic.GenericEntity
         ''' </summary>
         Public Function SaveAsPendingChange(ByVal PendingChangeTypeID As Long, ByVal ScheduledDate As Date, ByVal Comment As String,
                                             ByVal UpdateType As PendingChangeUpdateType, ByVal PendingChangeID As Long) As Boolean
-            Dim db As String = UserCredentials.EntitiesDatabase & ".."
-            Return Write(Sub(da, Messages)
-                             Dim args() As Object = {"@ID", PendingChangeID, "@EntityID", EntityID, "@RecordID", RecordID, "@TypeID", PendingChangeTypeID, "@Date", ScheduledDate,
-                                                     "@Comment", If(Comment, ""), "@UpdateType", UpdateType.ToString(), "@UserID", UserCredentials.ZalleviaUserID, "@Now", Date.Now}
-                             If PendingChangeID > 0 Then
-                                 Query(da, "UPDATE " & db & "PendingChanges SET PendingChangeTypeID = @TypeID, ScheduledDate = @Date, Comment = @Comment, UpdateType = @UpdateType, UserID = @UserID, DateCreated = @Now WHERE ID = @ID; " &
-                                           "DELETE FROM " & db & "PendingChangeValues WHERE PendingChangeID = @ID", args)
-                             Else
-                                 PendingChangeID = Convert.ToInt64(Query(da, "INSERT INTO " & db & "PendingChanges (EntityID, RecordID, PendingChangeTypeID, ScheduledDate, Comment, UpdateType, UserID, DateCreated) " &
-                                                                     "VALUES (@EntityID, @RecordID, @TypeID, @Date, @Comment, @UpdateType, @UserID, @Now); SELECT SCOPE_IDENTITY()", args).Rows(0)(0))
-                             End If
-                             For Each f As ZalleviaDataFieldBase In SavedFields
-                                 Query(da, "INSERT INTO " & db & "PendingChangeValues (PendingChangeID, FieldName, Value) VALUES (@ID, @Field, @Value)",
-                                       "@ID", PendingChangeID, "@Field", f.Name, "@Value", Convert.ToString(f.Value, CultureInfo.InvariantCulture))
-                             Next
-                         End Sub, "saved as a pending change")
+            m_PendingChangeTypeID = PendingChangeTypeID
+            m_ScheduledDate = ScheduledDate
+            m_Comment = Comment
+            m_UpdateType = UpdateType
+            m_PendingChangeID = PendingChangeID
+            Return Write(AddressOf WritePendingChange, "saved as a pending change")
         End Function
+
+        ''' <summary>The writes of SaveAsPendingChange, with the arguments it put in the m_PendingChange… fields.</summary>
+        Private Sub WritePendingChange(ByVal da As DataAction, ByVal Messages As List(Of String()))
+            Dim PendingChangeTypeID As Long = m_PendingChangeTypeID
+            Dim ScheduledDate As Date = m_ScheduledDate
+            Dim Comment As String = m_Comment
+            Dim UpdateType As PendingChangeUpdateType = m_UpdateType
+            Dim PendingChangeID As Long = m_PendingChangeID
+            Dim db As String = UserCredentials.EntitiesDatabase & ".."
+            Dim args() As Object = {"@ID", PendingChangeID, "@EntityID", EntityID, "@RecordID", RecordID, "@TypeID", PendingChangeTypeID, "@Date", ScheduledDate,
+                                    "@Comment", If(Comment, ""), "@UpdateType", UpdateType.ToString(), "@UserID", UserCredentials.ZalleviaUserID, "@Now", Date.Now}
+            If PendingChangeID > 0 Then
+                Query(da, "UPDATE " & db & "PendingChanges SET PendingChangeTypeID = @TypeID, ScheduledDate = @Date, Comment = @Comment, UpdateType = @UpdateType, UserID = @UserID, DateCreated = @Now WHERE ID = @ID; " &
+                          "DELETE FROM " & db & "PendingChangeValues WHERE PendingChangeID = @ID", args)
+            Else
+                PendingChangeID = Convert.ToInt64(Query(da, "INSERT INTO " & db & "PendingChanges (EntityID, RecordID, PendingChangeTypeID, ScheduledDate, Comment, UpdateType, UserID, DateCreated) " &
+                                                    "VALUES (@EntityID, @RecordID, @TypeID, @Date, @Comment, @UpdateType, @UserID, @Now); SELECT SCOPE_IDENTITY()", args).Rows(0)(0))
+            End If
+            For Each f As ZalleviaDataFieldBase In SavedFields
+                Query(da, "INSERT INTO " & db & "PendingChangeValues (PendingChangeID, FieldName, Value) VALUES (@ID, @Field, @Value)",
+                      "@ID", PendingChangeID, "@Field", f.Name, "@Value", Convert.ToString(f.Value, CultureInfo.InvariantCulture))
+            Next
+        End Sub
 
         ''' <summary>
         ''' Runs the writes in one database transaction; afterwards sends the messages they collected, or on failure
@@ -516,6 +606,7 @@ Namespace BusinessLogic.GenericEntity
     Public Class ZalleviaGenericEntityException
         Inherits BaseApplicationException
 
+#Region "Constructor"
         Public Sub New(ByVal Message As String)
             MyBase.New(Message)
         End Sub
@@ -523,34 +614,99 @@ Namespace BusinessLogic.GenericEntity
         Protected Sub New(ByVal info As Runtime.Serialization.SerializationInfo, ByVal context As Runtime.Serialization.StreamingContext)
             MyBase.New(info, context)
         End Sub
+#End Region
+
     End Class
 
     ''' <summary>A message of a GE for the user; a handler that shows it sets Handled and Result.</summary>
     Public Class WarningEventArgs
         Inherits EventArgs
 
-        Public Sub New(ByVal Message As String, ByVal Style As MsgBoxStyle, ByVal Title As String)
-            Me.Message = Message
-            Me.Style = Style
-            Me.Title = Title
-        End Sub
+#Region "Private Variables"
+        Private ReadOnly m_Message As String
+        Private ReadOnly m_Style As MsgBoxStyle
+        Private ReadOnly m_Title As String
+        Private m_Handled As Boolean
+        Private m_Result As MsgBoxResult
+#End Region
 
-        Public ReadOnly Property Message As String
-        Public ReadOnly Property Style As MsgBoxStyle
-        Public ReadOnly Property Title As String
-        Public Property Handled As Boolean
-        Public Property Result As MsgBoxResult
+#Region "Constructor"
+        Public Sub New(ByVal Message As String, ByVal Style As MsgBoxStyle, ByVal Title As String)
+            m_Message = Message
+            m_Style = Style
+            m_Title = Title
+        End Sub
+#End Region
+
+#Region "Properties"
+        Public ReadOnly Property Message() As String
+            Get
+                Return m_Message
+            End Get
+        End Property
+
+        Public ReadOnly Property Style() As MsgBoxStyle
+            Get
+                Return m_Style
+            End Get
+        End Property
+
+        Public ReadOnly Property Title() As String
+            Get
+                Return m_Title
+            End Get
+        End Property
+
+        Public Property Handled() As Boolean
+            Get
+                Return m_Handled
+            End Get
+            Set(ByVal Value As Boolean)
+                m_Handled = Value
+            End Set
+        End Property
+
+        Public Property Result() As MsgBoxResult
+            Get
+                Return m_Result
+            End Get
+            Set(ByVal Value As MsgBoxResult)
+                m_Result = Value
+            End Set
+        End Property
+#End Region
+
     End Class
 
     ''' <summary>A key column and the name of the SQL parameter that takes its value.</summary>
     Public Class FieldAndParamName
-        Public Sub New(ByVal Field As String, ByVal ParamName As String)
-            Me.Field = Field
-            Me.ParamName = ParamName
-        End Sub
 
-        Public ReadOnly Property Field As String
-        Public ReadOnly Property ParamName As String
+#Region "Private Variables"
+        Private ReadOnly m_Field As String
+        Private ReadOnly m_ParamName As String
+#End Region
+
+#Region "Constructor"
+        Public Sub New(ByVal Field As String, ByVal ParamName As String)
+            m_Field = Field
+            m_ParamName = ParamName
+        End Sub
+#End Region
+
+#Region "Properties"
+        Public ReadOnly Property Field() As String
+            Get
+                Return m_Field
+            End Get
+        End Property
+
+        Public ReadOnly Property ParamName() As String
+            Get
+                Return m_ParamName
+            End Get
+        End Property
+#End Region
+
     End Class
 
 End Namespace
