@@ -73,9 +73,9 @@ Public Class DataServicesTests
         Const sql As String = "SELECT COUNT(*) FROM Zallevia..vwUserValues"
         Assert.Equal(0, CInt(m_oData.ExecuteScalar(sql, CacheSetting.UseCache)))
         AddUserValue("A", "1")
-        Assert.Equal(0, CInt(m_oData.ExecuteScalar(sql, CacheSetting.UseCache)))
+        Assert.Equal(1, CInt(m_oData.ExecuteScalar(sql, CacheSetting.UseCache)))
         Assert.Equal(1, CInt(m_oData.ExecuteScalar(sql, CacheSetting.BypassCache)))
-        Assert.Equal(0, CInt(m_oData.ExecuteScalar(sql, CacheSetting.UseCache)))
+        Assert.Equal(1, CInt(m_oData.ExecuteScalar(sql, CacheSetting.UseCache)))
         Assert.Equal(1, CInt(m_oData.ExecuteScalar(sql, CacheSetting.RefreshData)))
         Assert.Equal(1, CInt(m_oData.ExecuteScalar(sql, CacheSetting.UseCache)))
     End Sub

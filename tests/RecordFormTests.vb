@@ -33,6 +33,45 @@ Public Class RecordFormTests
         DC(Form).FormTemplateContext.Coordinator.SendMessage(Nothing, "DATACONTROL", Command)
     End Sub
 
+    ''' <summary>Clicks the tool's button on the record toolbar, as the user does.</summary>
+    Private Shared Sub Click(ByVal Form As RecordForm, ByVal Key As String)
+        For Each item As ToolStripItem In Strip(Form.DataControl).Items
+            Dim tool As Infragistics.Win.UltraWinToolbars.ToolBase = TryCast(item.Tag, Infragistics.Win.UltraWinToolbars.ToolBase)
+            If tool IsNot Nothing AndAlso tool.Key = Key Then item.PerformClick()
+        Next
+    End Sub
+
+    Private Shared Function Strip(ByVal Parent As Control) As ToolStrip
+        For Each c As Control In Parent.Controls
+            Dim found As ToolStrip = If(TypeOf c Is ToolStrip, CType(c, ToolStrip), Strip(c))
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    <System.Runtime.InteropServices.DllImport("libX11")>
+    Private Shared Function XOpenDisplay(ByVal Name As IntPtr) As IntPtr
+    End Function
+
+    <System.Runtime.InteropServices.DllImport("libX11")>
+    Private Shared Function XSetInputFocus(ByVal Display As IntPtr, ByVal Window As IntPtr, ByVal RevertTo As Integer, ByVal Time As IntPtr) As Integer
+    End Function
+
+    <System.Runtime.InteropServices.DllImport("libX11")>
+    Private Shared Function XCloseDisplay(ByVal Display As IntPtr) As Integer
+    End Function
+
+    ''' <summary>
+    ''' Types Keys (SendKeys' notation) into the control that has the focus of the form, which the display's keyboard
+    ''' focus goes to first, as a window manager gives it; the keys then pass the form's message loop.
+    ''' </summary>
+    Private Shared Sub TypeKeys(ByVal Form As Form, ByVal Keys As String)
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        XSetInputFocus(display, Form.Handle, 2, IntPtr.Zero)
+        XCloseDisplay(display)
+        SendKeys.Send(Keys)
+    End Sub
+
     Private Shared Function Reply(ByVal Result As DialogResult) As Action(Of Form)
         Return Sub(f) f.DialogResult = Result
     End Function
@@ -195,6 +234,64 @@ Public Class RecordFormTests
             Assert.False(DC(form).Save())
         End Using
         Assert.Equal({"Company"}, titles)
+    End Sub
+
+    <Fact>
+    Public Sub NewFromTemplateShowsTheTemplatesEmail()
+        Using form As RecordForm = Open("Contacts|OPEN:1")
+            Answer(AddressOf NameTheTemplate)
+            Click(form, "SAVE_AS_TEMPLATE")
+            DC(form).NewRecord()
+            Answer(AddressOf PickTheTemplate)
+            Click(form, "NEW_FROM_TEMPLATE")
+            Assert.Equal("ann.smith@example.com", CType(form.Components("emlContact").Controls("Email"), ZalleviaTextBox).Value)
+        End Using
+    End Sub
+
+    Private Shared Sub NameTheTemplate(ByVal Dialog As Form)
+        Dialog.Controls("txtName").Text = "Oslo prospect"
+        Dialog.AcceptButton.PerformClick()
+    End Sub
+
+    Private Shared Sub PickTheTemplate(ByVal Dialog As Form)
+        For Each c As Control In Dialog.Controls
+            If TypeOf c Is ListBox Then CType(c, ListBox).SelectedIndex = CType(c, ListBox).FindStringExact("Oslo prospect")
+        Next
+        Dialog.AcceptButton.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub ToolbarShortcutsHoldWhereverTheFocusIs()
+        Using form As RecordForm = RecordForm.Create(m_App, "Contacts|OPEN:1")
+            Answer(AddressOf PressSaveAndNewInThePhonesGrid, Reply(DialogResult.Cancel))
+            form.ShowDialog()
+            StopAnswering()
+            Assert.Equal(-1L, DC(form).RecordID)
+        End Using
+    End Sub
+
+    ''' <summary>Presses Save and New's Ctrl+N in the Phones grid, whose own menu has Ctrl+N too; then closes the form.</summary>
+    Private Shared Sub PressSaveAndNewInThePhonesGrid(ByVal Form As Form)
+        CType(CType(Form, RecordForm).Components("tabContact"), System.Windows.Forms.TabControl).SelectedIndex = 2
+        CType(CType(Form, RecordForm).Components("subPhones"), ZalleviaSubType).flexSubType.Focus()
+        TypeKeys(Form, "^n")
+        Dim closer As New Timer With {.Interval = 500, .Tag = Form}
+        AddHandler closer.Tick, AddressOf CloseForm
+        closer.Start()
+    End Sub
+
+    Private Shared Sub CloseForm(ByVal sender As Object, ByVal e As EventArgs)
+        Dim closer As Timer = CType(sender, Timer)
+        closer.Dispose()
+        CType(closer.Tag, Form).DialogResult = DialogResult.Cancel
+    End Sub
+
+    <Fact>
+    Public Sub RefusedCreateIsToldOnceAndGivesNoForm()
+        Dim titles As List(Of String) = Answer(Reply(DialogResult.OK), Reply(DialogResult.OK), Reply(DialogResult.OK), Reply(DialogResult.OK))
+        Assert.Null(RecordForm.Create(m_App, "Currency Types|PARAMS(Name=GBP)"))
+        StopAnswering()
+        Assert.Equal({"Data Browser"}, titles)
     End Sub
 
     <Fact>

@@ -163,6 +163,26 @@ Public Class RecordToolbarTests
     End Sub
 
     <Fact>
+    Public Sub PrintAfterASaveShowsTheSavedValues()
+        Open("Contacts|OPEN:2")
+        Answer(AddressOf ReadPrintedName)
+        Click("PRINT")
+        m_Name.Value = "Bruno Renamed"
+        Click("SAVE")
+        Answer(AddressOf ReadPrintedName)
+        Click("PRINT")
+        Assert.Equal({"Print Contact: Bruno Weber", "Print Contact: Bruno Renamed"}, m_Dialogs)
+    End Sub
+
+    ''' <summary>Notes the name that the print dialog's preview shows, then closes it.</summary>
+    Private Sub ReadPrintedName(ByVal Dialog As Form)
+        For Each line As String() In CType(Dialog, Zallevia.Framework.BusinessLogic.Reporting.ReportWizardForm).ReportLines()
+            If line(0) = "Name" Then m_Dialogs.Add(Dialog.Text & ": " & line(1))
+        Next
+        Dialog.Close()
+    End Sub
+
+    <Fact>
     Public Sub CloseAsksToSaveTheChangesAndCancelKeepsTheFormOpen()
         Open("Contacts|OPEN:1")
         m_Name.Value = "Ann Jones"
@@ -273,7 +293,7 @@ Public Class RecordToolbarTests
             Assert.Equal("&Guardar", .Item("SAVE").SharedProps.Caption)
             Assert.Equal("Guardar el registro", .Item("SAVE").SharedProps.ToolTipText)
             Assert.Equal("Guardar y cerrar", .Item("SAVE_AND_CLOSE").SharedProps.ToolTipText)
-            Assert.Equal("Show Dependencies", .Item("SHOW_DEPENDENCIES").SharedProps.Caption)
+            Assert.Equal("Mostrar dependencias", .Item("SHOW_DEPENDENCIES").SharedProps.Caption)
         End With
     End Sub
 

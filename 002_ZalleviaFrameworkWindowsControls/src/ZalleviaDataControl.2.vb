@@ -353,11 +353,11 @@ Partial Public Class ZalleviaDataControl
 #Region "GUI"
 
     ''' <summary>
-    ''' Does nothing until m_bIsInitialized is set. The entity must be loaded first, because
-    ''' RecordID decides between the new-record and existing-record rules.
+    ''' Does nothing until m_bIsInitialized is set, nor once the form is closed. The entity must
+    ''' be loaded first, because RecordID decides between the new-record and existing-record rules.
     ''' </summary>
     Private Sub SetupSecurity()
-        If Not m_bIsInitialized Then
+        If Not m_bIsInitialized OrElse IsDisposed Then
             Exit Sub
         End If
 

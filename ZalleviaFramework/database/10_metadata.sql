@@ -224,6 +224,9 @@ GO
 INSERT INTO CultureStringValues (CultureStringID, CultureID, Value) VALUES
   (1, 3082, '&Guardar'), (2, 3082, 'Guardar y &cerrar'), (3, 3082, 'Guardar y &nuevo'), (4, 3082, '&Imprimir'),
   (5, 3082, '&Buscar'), (6, 3082, 'C&errar'), (7, 3082, 'Eliminar registro'), (8, 3082, '&Historial'),
+  (9, 3082, 'Mostrar cambios desde el último guardado'), (10, 3082, 'Volver a lo guardado'), (11, 3082, 'Mostrar dependencias'),
+  (12, 3082, 'Nuevo desde plantilla'), (13, 3082, 'Guardar como plantilla'), (14, 3082, 'Guardar como pendiente'),
+  (15, 3082, '&Clonar'), (16, 3082, 'Agregar a lista'),
   (17, 3082, 'Notas'), (18, 3082, 'Ay&uda'), (19, 3082, 'Mostrar alertas'),
   (20, 3082, 'Guardar el registro'), (21, 3082, 'Nombre'), (22, 3082, 'Empresa'),
   (1, 1031, '&Speichern'), (22, 1031, 'Firma')

@@ -78,6 +78,7 @@ INSERT INTO FormTemplateComponents (ID, EntityID, Sequence, ParentID, Name, Type
   (501, 5, 1, 0, 'cboPhoneType', 'Zallevia.Framework.WindowsControls.ZalleviaComboBox', 8, 12, 320, 22),
   (502, 5, 2, 0, 'txtNumber', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 38, 320, 22),
   (701, 7, 1, 0, 'txtSubject', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 12, 500, 22),
+  (702, 7, 2, 0, 'txtBody', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 38, 500, 160),
   (801, 8, 1, 0, 'txtName', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 12, 420, 22),
   (802, 8, 2, 0, 'txtDescription', 'Zallevia.Framework.WindowsControls.ZalleviaTextBox', 8, 38, 420, 66)
 GO
@@ -109,6 +110,7 @@ INSERT INTO FormTemplateProperties (ComponentID, Name, Value) VALUES
   (303, 'DataField', 'ScriptID'), (303, 'ScriptTypeID', '1'), (303, 'ScriptLanguageID', '1'),
   (501, 'FieldName', 'PhoneType'), (501, 'LabelWidth', '80'), (502, 'FieldName', 'Number'), (502, 'LabelWidth', '80'),
   (701, 'FieldName', 'Subject'), (701, 'LabelWidth', '80'),
+  (702, 'FieldName', 'Body'), (702, 'LabelWidth', '80'), (702, 'Multiline', 'True'),
   (801, 'FieldName', 'Name'), (801, 'LabelWidth', '90'), (802, 'FieldName', 'Description'), (802, 'LabelWidth', '90'),
   (802, 'Multiline', 'True')
 GO

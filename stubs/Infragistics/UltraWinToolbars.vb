@@ -306,12 +306,12 @@ Namespace Infragistics.Win.UltraWinToolbars
 
     ''' <summary>
     ''' Shows its toolbars, in order, as one ToolStrip in the top dock area (or else in DockWithinContainer). A click on
-    ''' a tool, or its shortcut pressed anywhere on the form while the toolbar shows, raises ToolClick; other keys
-    ''' pressed on the form raise ToolKeyDown.
+    ''' a tool, or its shortcut pressed anywhere on the form while the toolbar shows (before the control that has the
+    ''' focus sees the key), raises ToolClick; other keys pressed on the form raise ToolKeyDown.
     ''' </summary>
     Public Class UltraToolbarsManager
         Inherits Component
-        Implements ISupportInitialize
+        Implements ISupportInitialize, IMessageFilter
 
         Private ReadOnly m_Strip As New ToolStrip()
         Private m_Container As Control
@@ -335,6 +335,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             ' Mono misplaces buttons that were once in the overflow menu: lay the strip out only once it has its window.
             m_Strip.SuspendLayout()
             AddHandler m_Strip.HandleCreated, Sub() m_Strip.ResumeLayout(True)
+            Application.AddMessageFilter(Me)
         End Sub
 
         Public Sub New(ByVal container As IContainer)
@@ -455,17 +456,26 @@ Namespace Infragistics.Win.UltraWinToolbars
             End If
         End Sub
 
-        Private Sub Form_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
-            If e.Handled OrElse Not m_Strip.Visible Then Return
+        ''' <summary>
+        ''' A key pressed for any control of the form is a tool's shortcut first (a grid's own menu keys too): the tool is
+        ''' clicked and the key goes no further.
+        ''' </summary>
+        Private Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
+            Dim target As Control = Control.FromChildHandle(m.HWnd)
+            If (m.Msg <> &H100 AndAlso m.Msg <> &H104) OrElse target Is Nothing OrElse m_Form Is Nothing OrElse target.FindForm() IsNot m_Form OrElse Not m_Strip.Visible Then Return False
+            Dim key As Keys = CType(m.WParam.ToInt32(), Keys) Or Control.ModifierKeys
             For Each t As ToolBase In Tools
                 Dim sp As SharedProps = t.SharedProps
-                If sp.Shortcut <> Shortcut.None AndAlso CType(sp.Shortcut, Keys) = e.KeyData AndAlso sp.Enabled AndAlso sp.Visible Then
-                    e.Handled = True
-                    e.SuppressKeyPress = True
+                If sp.Shortcut <> Shortcut.None AndAlso CType(sp.Shortcut, Keys) = key AndAlso sp.Enabled AndAlso sp.Visible Then
                     RaiseEvent ToolClick(Me, New ToolClickEventArgs(t))
-                    Return
+                    Return True
                 End If
             Next
+            Return False
+        End Function
+
+        Private Sub Form_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+            If e.Handled OrElse Not m_Strip.Visible Then Return
             Dim args As New ToolKeyEventArgs(e.KeyData)
             RaiseEvent ToolKeyDown(Me, args)
             e.Handled = args.Handled
@@ -545,6 +555,7 @@ Namespace Infragistics.Win.UltraWinToolbars
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             If disposing AndAlso m_Form IsNot Nothing Then RemoveHandler m_Form.KeyDown, AddressOf Form_KeyDown
+            Application.RemoveMessageFilter(Me)
             MyBase.Dispose(disposing)
         End Sub
     End Class

@@ -124,6 +124,7 @@ Namespace Application
             ClientSize = New Size(extent.Width, extent.Height + If(m_Dialog, DataControl.Height, 0))
             OnEvent(dc, "RefreshDisplay", AddressOf RefreshComponents)
             OnEvent(dc, "AfterClone", AddressOf RefreshComponents)
+            OnEvent(dc, "AfterNewRecord", AddressOf RefreshComponents)
             OnEvent(context, "GEChanged", Sub()
                                               m_GE = dc.FormTemplateContext.GE
                                               For Each componentContext As Object In m_Contexts

@@ -138,6 +138,7 @@ Namespace DataServices
         End Function
 
         Private Function Run(ByVal Action As Func(Of DbCommand, Integer), ByVal SQL As String, ByVal CommandType As CommandType, ByVal Parameters As IDataParameter()) As Integer
+            If Not SQL.TrimStart().StartsWith("SELECT", StringComparison.OrdinalIgnoreCase) Then ClearCache()
             Dim cn As DbConnection = If(m_oConnection, OpenConnection())
             Try
                 Using cmd As DbCommand = cn.CreateCommand()

@@ -369,7 +369,8 @@ Namespace BusinessLogic.GenericEntity
                     f.Value = ParentGE.GetValue(f.ParentLinkedValue)
                 End If
             Next
-            ' A new record leaves empty columns to the table's defaults.
+            ' A new record names its creator by the user's login and leaves empty columns to the table's defaults.
+            If isNew AndAlso Fields("WhoCreated") IsNot Nothing AndAlso Convert.ToString(GetValue("WhoCreated")) = "" Then SetValue("WhoCreated", UserCredentials.SQLLogin)
             Dim columns As List(Of ZalleviaDataFieldBase) = SavedFields.Where(Function(f) If(isNew, Convert.ToString(f.Value) <> "", f.IsDirty)).ToList()
             Dim args As New List(Of Object)
             For i As Integer = 0 To columns.Count - 1
