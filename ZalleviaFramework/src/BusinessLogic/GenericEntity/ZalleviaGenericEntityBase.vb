@@ -432,7 +432,8 @@ Namespace BusinessLogic.GenericEntity
                     f.Value = ParentGE.GetValue(f.ParentLinkedValue)
                 End If
             Next
-            ' A new record leaves empty columns to the table's defaults.
+            ' A new record names its creator by the user's login and leaves empty columns to the table's defaults.
+            If isNew AndAlso Fields("WhoCreated") IsNot Nothing AndAlso Convert.ToString(GetValue("WhoCreated")) = "" Then SetValue("WhoCreated", UserCredentials.SQLLogin)
             Dim columns As New List(Of ZalleviaDataFieldBase)
             For Each f As ZalleviaDataFieldBase In SavedFields
                 If (isNew AndAlso Convert.ToString(f.Value) <> "") OrElse (Not isNew AndAlso f.IsDirty) Then columns.Add(f)
