@@ -174,7 +174,8 @@ Public Class RecordToolbarTests
 
     ''' <summary>Notes the name that the print dialog's preview shows, then closes it.</summary>
     Private Sub ReadPrintedName(ByVal Dialog As Form)
-        For Each line As String() In CType(Dialog, Zallevia.Framework.BusinessLogic.Reporting.ReportWizardForm).ReportLines()
+        Dim lines As Object = GetType(Zallevia.Framework.BusinessLogic.Reporting.ReportWizardForm).GetMethod("ReportLines", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Dialog, Nothing)
+        For Each line As String() In CType(lines, List(Of String()))
             If line(0) = "Name" Then m_Dialogs.Add(Dialog.Text & ": " & line(1))
         Next
         Dialog.Close()

@@ -107,7 +107,6 @@ Public Class ToolbarDialogsTests
         ' The user's preference names it as the template of new contacts.
         Dim da As New DataAction(m_Credentials)
         da.ExecuteNonQueryParametrized("UPDATE RecordTemplatePreferences SET DefaultTemplateID = @ID WHERE EntityID = 4", CommandType.Text, {da.GetDataParameter("@ID", SqlDbType.Int, id)})
-        DataAction.ClearCache()
         m_DC.NewRecord()
         Assert.Equal({"Supplier", "Potsdam"}, {m_DC.FormTemplateContext.GE.GetValue("ContactType"), m_DC.FormTemplateContext.GE.GetValue("City")})
     End Sub
