@@ -111,6 +111,9 @@ Namespace Application
                     Catch ex As TargetInvocationException
                         Throw ex.InnerException
                     End Try
+                    ' A text box keeps its row's height once its properties have made it multi-line.
+                    c.Height = CInt(row("Height"))
+                    If parent Is Me Then extent = New Size(Math.Max(extent.Width, c.Right + 8), Math.Max(extent.Height, c.Bottom + 8))
                     If c.GetType().GetInterface("IZalleviaControlBase") IsNot Nothing Then
                         Dim bound As Object = c
                         bound.DataControl = dc
