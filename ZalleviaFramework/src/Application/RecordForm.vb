@@ -1,4 +1,3 @@
-Imports System.Linq.Expressions
 Imports System.Reflection
 Imports Zallevia.Framework.BusinessLogic.GenericEntity
 Imports Zallevia.Framework.DataServices
@@ -18,6 +17,7 @@ Namespace Application
     Public Class RecordForm
         Inherits Form
 
+#Region " Private Variables "
         Private Const ControlsAssembly As String = "Zallevia.Framework.WindowsControls"
         Private ReadOnly m_App As ZalleviaApplication
         Private ReadOnly m_Dialog As Boolean
@@ -26,23 +26,39 @@ Namespace Application
         Private ReadOnly m_Contexts As New List(Of Object)
         Private m_GE As ZalleviaGenericEntityBase
         Private m_bSaveOnOK, m_bAnswered As Boolean
+        Private ReadOnly m_DataControl As Control
+        Private ReadOnly m_Components As New Dictionary(Of String, Control)(StringComparer.OrdinalIgnoreCase)
+#End Region
 
+#Region " Properties "
         ''' <summary>The record toolbar (a ZalleviaDataControl).</summary>
         Public ReadOnly Property DataControl As Control
+            Get
+                Return m_DataControl
+            End Get
+        End Property
 
         ''' <summary>The components by their Name.</summary>
-        Public ReadOnly Property Components As New Dictionary(Of String, Control)(StringComparer.OrdinalIgnoreCase)
+        Public ReadOnly Property Components As Dictionary(Of String, Control)
+            Get
+                Return m_Components
+            End Get
+        End Property
+#End Region
 
+#Region " Constructor "
         Private Sub New(ByVal App As ZalleviaApplication, ByVal Dialog As Boolean)
             m_App = App
             m_Dialog = Dialog
             AutoScroll = True
             StartPosition = FormStartPosition.CenterScreen
-            DataControl = CType(InstanceCreator.CreateInstance(ControlsAssembly, ControlsAssembly & ".ZalleviaDataControl"), Control)
+            m_DataControl = CType(InstanceCreator.CreateInstance(ControlsAssembly, ControlsAssembly & ".ZalleviaDataControl"), Control)
             DataControl.Dock = If(Dialog, DockStyle.Bottom, DockStyle.Top)
             Controls.Add(DataControl)
         End Sub
+#End Region
 
+#Region " Public Methods "
         ''' <summary>
         ''' The record form of a command line ("Contacts|OPEN:1", "Contacts|PARAMS(Name=Ann)", "Contacts|TEMPLATE" …), not
         ''' shown yet; Nothing when the data control closed it (e.g. the user may not read or create such records).
@@ -60,14 +76,13 @@ Namespace Application
             Dim dc As Object = form.DataControl
             dc.Config(GE, True)
             form.m_bSaveOnOK = SaveOnOK
-            form.OnEvent(dc, "AfterOK", AddressOf form.Accept)
-            form.OnEvent(dc, "AfterCancel", Sub()
-                                                form.m_bAnswered = True
-                                                form.DialogResult = DialogResult.Cancel
-                                            End Sub)
+            form.OnEvent(dc, "AfterOK", "Accept")
+            form.OnEvent(dc, "AfterCancel", "Cancelled")
             Return form.Build()
         End Function
+#End Region
 
+#Region " Private Methods "
         ''' <summary>Adds the entity's components to the form; Nothing when the form was closed while the record loaded.</summary>
         Private Function Build() As RecordForm
             If IsDisposed Then Return Nothing
@@ -126,25 +141,44 @@ Namespace Application
                 End Try
             Next
             ClientSize = New Size(extent.Width, extent.Height + If(m_Dialog, DataControl.Height, 0))
-            OnEvent(dc, "RefreshDisplay", AddressOf RefreshComponents)
-            OnEvent(dc, "AfterClone", AddressOf RefreshComponents)
-            OnEvent(dc, "AfterNewRecord", AddressOf RefreshComponents)
-            OnEvent(context, "GEChanged", Sub()
-                                              m_GE = dc.FormTemplateContext.GE
-                                              For Each componentContext As Object In m_Contexts
-                                                  componentContext.GE = m_GE
-                                              Next
-                                          End Sub)
-            Dim transfer As EventInfo = dc.GetType().GetEvent("TransferingDataToObject")
-            transfer.AddEventHandler(dc, [Delegate].CreateDelegate(transfer.EventHandlerType, Me, GetType(RecordForm).GetMethod(NameOf(TransferComponents), BindingFlags.NonPublic Or BindingFlags.Instance)))
+            OnEvent(dc, "RefreshDisplay", "RefreshComponentsFor")
+            OnEvent(dc, "AfterClone", "RefreshComponents")
+            OnEvent(dc, "AfterNewRecord", "RefreshComponents")
+            OnEvent(context, "GEChanged", "Context_GEChanged")
+            OnEvent(dc, "TransferingDataToObject", "TransferComponents")
             Return Me
         End Function
 
-        ''' <summary>Calls Handler whenever Source raises the event, whatever the event's arguments.</summary>
-        Private Sub OnEvent(ByVal Source As Object, ByVal EventName As String, ByVal Handler As Action)
+        ''' <summary>
+        ''' Calls the named method of the form whenever Source raises the event. The method takes the event's arguments; a
+        ''' generic one is made for the event's argument types (such as an enum of the Windows Controls part).
+        ''' </summary>
+        Private Sub OnEvent(ByVal Source As Object, ByVal EventName As String, ByVal MethodName As String)
             Dim info As EventInfo = Source.GetType().GetEvent(EventName)
-            Dim args() As ParameterExpression = info.EventHandlerType.GetMethod("Invoke").GetParameters().Select(Function(p) Expression.Parameter(p.ParameterType)).ToArray()
-            info.AddEventHandler(Source, Expression.Lambda(info.EventHandlerType, Expression.Invoke(Expression.Constant(Handler)), args).Compile())
+            Dim method As MethodInfo = GetType(RecordForm).GetMethod(MethodName, BindingFlags.NonPublic Or BindingFlags.Instance)
+            If method.IsGenericMethodDefinition Then
+                Dim parameters() As ParameterInfo = info.EventHandlerType.GetMethod("Invoke").GetParameters()
+                Dim types(parameters.Length - 1) As Type
+                For i As Integer = 0 To parameters.Length - 1
+                    types(i) = parameters(i).ParameterType
+                Next
+                method = method.MakeGenericMethod(types)
+            End If
+            info.AddEventHandler(Source, [Delegate].CreateDelegate(info.EventHandlerType, Me, method))
+        End Sub
+
+        ''' <summary>The data control's context has another record: the other components' contexts get it too.</summary>
+        Private Sub Context_GEChanged(ByVal sender As Object, ByVal e As EventArgs)
+            Dim dc As Object = DataControl
+            m_GE = dc.FormTemplateContext.GE
+            For Each componentContext As Object In m_Contexts
+                componentContext.GE = m_GE
+            Next
+        End Sub
+
+        ''' <summary>RefreshDisplay, whatever its reason.</summary>
+        Private Sub RefreshComponentsFor(Of TReason)(ByVal Reason As TReason)
+            RefreshComponents()
         End Sub
 
         ''' <summary>
@@ -180,11 +214,20 @@ Namespace Application
             DialogResult = DialogResult.OK
         End Sub
 
+        ''' <summary>Cancel of a dialog: the data control has undone the changes, and the dialog closes.</summary>
+        Private Sub Cancelled()
+            m_bAnswered = True
+            DialogResult = DialogResult.Cancel
+        End Sub
+#End Region
+
+#Region " Events "
         Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
             ' A dialog closed without OK or Cancel undoes its changes as Cancel does.
             If m_Dialog AndAlso Not m_bAnswered AndAlso m_GE IsNot Nothing Then m_GE.RollbackTransaction()
             MyBase.OnFormClosed(e)
         End Sub
+#End Region
 
     End Class
 

@@ -10,6 +10,7 @@ Namespace DataServices
     Public Class DataAction
         Implements IZalleviaDataAction
 
+#Region " Private Variables "
         Public Const ConnectionSettingName As String = "Zallevia"
         Private Shared ReadOnly s_Cache As New Dictionary(Of String, DataSet)
 
@@ -18,7 +19,9 @@ Namespace DataServices
         Private ReadOnly m_sConnectionString As String
         Private m_oConnection As DbConnection
         Private m_oTransaction As DbTransaction
+#End Region
 
+#Region " Constructor "
         Public Sub New(ByVal Credentials As UserCredentials)
             m_oCredentials = Credentials
             Dim setting As ConnectionStringSettings = ConfigurationManager.ConnectionStrings(ConnectionSettingName)
@@ -29,13 +32,17 @@ Namespace DataServices
             End If
             m_oFactory = DbProviderFactories.GetFactory(provider)
         End Sub
+#End Region
 
+#Region " Properties "
         Public ReadOnly Property UserCredentials As UserCredentials
             Get
                 Return m_oCredentials
             End Get
         End Property
+#End Region
 
+#Region " Public Methods "
         ''' <summary>Empties the shared result cache.</summary>
         Public Shared Sub ClearCache()
             SyncLock s_Cache
@@ -80,7 +87,7 @@ Namespace DataServices
 
         ''' <summary>Runs a statement; output parameters get their values back.</summary>
         Public Function ExecuteNonQueryParametrized(ByVal SQL As String, ByVal CommandType As CommandType, ByVal Parameters As IDataParameter()) As Integer
-            Return Run(Function(cmd) cmd.ExecuteNonQuery(), SQL, CommandType, Parameters)
+            Return Run(SQL, CommandType, Parameters, Nothing)
         End Function
 
         Public Function GetDataParameter(ByVal Name As String, ByVal Type As SqlDbType, Optional ByVal Value As Object = Nothing) As IDataParameter
@@ -108,7 +115,9 @@ Namespace DataServices
         Public Function InTransaction() As Boolean
             Return m_oTransaction IsNot Nothing
         End Function
+#End Region
 
+#Region " Private Methods "
         Private Sub EndTransaction(ByVal Commit As Boolean)
             If m_oTransaction Is Nothing Then Return
             Try
@@ -129,15 +138,12 @@ Namespace DataServices
 
         Private Function Fill(ByVal SQL As String, ByVal CommandType As CommandType, ByVal Parameters As IDataParameter()) As DataSet
             Dim ds As New DataSet()
-            Run(Function(cmd)
-                    Dim da As DbDataAdapter = m_oFactory.CreateDataAdapter()
-                    da.SelectCommand = cmd
-                    Return da.Fill(ds)
-                End Function, SQL, CommandType, Parameters)
+            Run(SQL, CommandType, Parameters, ds)
             Return ds
         End Function
 
-        Private Function Run(ByVal Action As Func(Of DbCommand, Integer), ByVal SQL As String, ByVal CommandType As CommandType, ByVal Parameters As IDataParameter()) As Integer
+        ''' <summary>Runs the statement into Target through a data adapter, or without one when Target is Nothing.</summary>
+        Private Function Run(ByVal SQL As String, ByVal CommandType As CommandType, ByVal Parameters As IDataParameter(), ByVal Target As DataSet) As Integer
             If Not SQL.TrimStart().StartsWith("SELECT", StringComparison.OrdinalIgnoreCase) Then ClearCache()
             Dim cn As DbConnection = If(m_oConnection, OpenConnection())
             Try
@@ -151,7 +157,10 @@ Namespace DataServices
                         Next
                     End If
                     Try
-                        Return Action(cmd)
+                        If Target Is Nothing Then Return cmd.ExecuteNonQuery()
+                        Dim da As DbDataAdapter = m_oFactory.CreateDataAdapter()
+                        da.SelectCommand = cmd
+                        Return da.Fill(Target)
                     Finally
                         cmd.Parameters.Clear()
                     End Try
@@ -168,6 +177,7 @@ Namespace DataServices
             If ds.Tables.Count = 0 Then Return New DataTable()
             Return ds.Tables(0)
         End Function
+#End Region
 
     End Class
 
