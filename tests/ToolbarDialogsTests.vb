@@ -9,7 +9,7 @@ Imports Zallevia.Framework.WindowsControls
 Public Class ToolbarDialogsTests
     Implements IDisposable
 
-    Private ReadOnly m_Credentials As New UserCredentials With {.ZalleviaUserID = 1, .CultureID = 1033, .EntitiesDatabase = "Zallevia"}
+    Private ReadOnly m_Credentials As New UserCredentials With {.ZalleviaUserID = 1, .CultureID = 1033, .EntitiesDatabase = "Zallevia", .SQLLogin = "tester"}
     Private ReadOnly m_Form As New Form With {.ShowInTaskbar = False, .Width = 900}
     Private ReadOnly m_DC As New ZalleviaDataControl With {.Dock = DockStyle.Top}
 
@@ -149,6 +149,7 @@ Public Class ToolbarDialogsTests
                         Assert.True(reply.Save(True))
                         Assert.Equal("RE: Credit limit review", view.tvNotes.SelectedNode.Text)
                         Assert.EndsWith("Raised to 6,000.", view.rtNote.Text)
+                        Assert.Contains("Created By:  " & vbTab & "tester", view.rtNote.Text)
                         CType(f, frmNotes).btnClose.PerformClick()
                     End Sub)
         Assert.Equal("There are 5 notes attached to this record, click on this icon to view the notes.", m_DC.tbarMain.Tools("NOTES").SharedProps.ToolTipText)
