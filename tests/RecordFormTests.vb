@@ -33,22 +33,6 @@ Public Class RecordFormTests
         DC(Form).FormTemplateContext.Coordinator.SendMessage(Nothing, "DATACONTROL", Command)
     End Sub
 
-    ''' <summary>Clicks the tool's button on the record toolbar, as the user does.</summary>
-    Private Shared Sub Click(ByVal Form As RecordForm, ByVal Key As String)
-        For Each item As ToolStripItem In Strip(Form.DataControl).Items
-            Dim tool As Infragistics.Win.UltraWinToolbars.ToolBase = TryCast(item.Tag, Infragistics.Win.UltraWinToolbars.ToolBase)
-            If tool IsNot Nothing AndAlso tool.Key = Key Then item.PerformClick()
-        Next
-    End Sub
-
-    Private Shared Function Strip(ByVal Parent As Control) As ToolStrip
-        For Each c As Control In Parent.Controls
-            Dim found As ToolStrip = If(TypeOf c Is ToolStrip, CType(c, ToolStrip), Strip(c))
-            If found IsNot Nothing Then Return found
-        Next
-        Return Nothing
-    End Function
-
     <System.Runtime.InteropServices.DllImport("libX11")>
     Private Shared Function XOpenDisplay(ByVal Name As IntPtr) As IntPtr
     End Function
@@ -240,10 +224,10 @@ Public Class RecordFormTests
     Public Sub NewFromTemplateShowsTheTemplatesEmail()
         Using form As RecordForm = Open("Contacts|OPEN:1")
             Answer(AddressOf NameTheTemplate)
-            Click(form, "SAVE_AS_TEMPLATE")
+            RecordToolbarTests.Click(DC(form), "SAVE_AS_TEMPLATE")
             DC(form).NewRecord()
             Answer(AddressOf PickTheTemplate)
-            Click(form, "NEW_FROM_TEMPLATE")
+            RecordToolbarTests.Click(DC(form), "NEW_FROM_TEMPLATE")
             Assert.Equal("ann.smith@example.com", CType(form.Components("emlContact").Controls("Email"), ZalleviaTextBox).Value)
         End Using
     End Sub

@@ -36,7 +36,7 @@ Public Class RecordToolbarTests
     End Sub
 
     ''' <summary>Clicks the tool's button on the data control's toolbar.</summary>
-    Private Shared Sub Click(ByVal DC As ZalleviaDataControl, ByVal Key As String)
+    Friend Shared Sub Click(ByVal DC As ZalleviaDataControl, ByVal Key As String)
         Dim strip As ToolStrip = Descendants(DC).OfType(Of ToolStrip)().First()
         strip.Items.Cast(Of ToolStripItem)().First(Function(i) TypeOf i.Tag Is ToolBase AndAlso CType(i.Tag, ToolBase).Key = Key).PerformClick()
     End Sub
@@ -174,8 +174,7 @@ Public Class RecordToolbarTests
 
     ''' <summary>Notes the name that the print dialog's preview shows, then closes it.</summary>
     Private Sub ReadPrintedName(ByVal Dialog As Form)
-        Dim lines As Object = GetType(Zallevia.Framework.BusinessLogic.Reporting.ReportWizardForm).GetMethod("ReportLines", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Dialog, Nothing)
-        For Each line As String() In CType(lines, List(Of String()))
+        For Each line As String() In ToolbarDialogsTests.ReportLines(Dialog)
             If line(0) = "Name" Then m_Dialogs.Add(Dialog.Text & ": " & line(1))
         Next
         Dialog.Close()

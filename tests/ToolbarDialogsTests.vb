@@ -49,7 +49,7 @@ Public Class ToolbarDialogsTests
     End Function
 
     ''' <summary>The caption and value of each line that the report wizard's selected report prints.</summary>
-    Private Shared Function ReportLines(ByVal Wizard As Form) As List(Of String())
+    Friend Shared Function ReportLines(ByVal Wizard As Form) As List(Of String())
         Return CType(GetType(ReportWizardForm).GetMethod("ReportLines", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Wizard, Nothing), List(Of String()))
     End Function
 
