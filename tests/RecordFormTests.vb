@@ -136,6 +136,27 @@ Public Class RecordFormTests
             Assert.Equal(-1L, DC(form).RecordID)
         End Using
         Assert.Null(m_App.GetEntityObject("Contacts", 3))
+        ' On the next start a new record gets a new ID, not the deleted one's.
+        TestDatabase.Reopen()
+        Using form As RecordForm = Open("Contacts|PARAMS(Name=Otto Next)")
+            Assert.True(DC(form).Save())
+            Assert.Equal(4L, DC(form).RecordID)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnlinkedCompanyAndCurrencyAreNoChangeAndAreSavedAsNull()
+        Using form As RecordForm = Open("Contacts|OPEN:3")
+            DC(form).TransferDataToObject(False)
+            Assert.DoesNotContain("Company", DC(form).EntityObject.RecordChangeString())
+            Assert.DoesNotContain("Currency", DC(form).EntityObject.RecordChangeString())
+        End Using
+        Using form As RecordForm = Open("Contacts|PARAMS(Name=Otto Berg)")
+            ' The currency list's blank row.
+            Field(form, "dcbCurrency").Value = 0
+            Assert.True(DC(form).Save())
+        End Using
+        Assert.Equal(2, CInt(New DataAction(m_App.UserCredentials).ExecuteScalar("SELECT COUNT(*) FROM Zallevia..Contacts WHERE CompanyID IS NULL AND CurrencyTypeID IS NULL")))
     End Sub
 
     <Fact>

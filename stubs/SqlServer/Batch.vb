@@ -626,6 +626,8 @@ Namespace SqlServerStandIn
             Dim count As Integer = 0
             Do
                 Dim row As DataRow = table.NewRow()
+                ' As in SQL Server, the next identity follows the last one given out (kept in the data file), not the highest one left.
+                If identity IsNot Nothing AndAlso identity.ExtendedProperties.Contains("LastIdentity") Then row(identity) = CLng(identity.ExtendedProperties("LastIdentity")) + identity.AutoIncrementStep
                 For Each c As DataColumn In table.Columns
                     If "GETDATE()".Equals(c.ExtendedProperties("Default")) Then row(c) = Date.Now
                 Next
@@ -638,6 +640,7 @@ Namespace SqlServerStandIn
                 table.Rows.Add(row)
                 count += 1
                 If identity IsNot Nothing Then m_oIdentity = Convert.ToDecimal(row(identity))
+                If identity IsNot Nothing Then identity.ExtendedProperties("LastIdentity") = CStr(Math.Max(CLng(row(identity)), CLng(If(identity.ExtendedProperties("LastIdentity"), 0))))
             Loop While Accept(",")
             Changed(count)
         End Sub
