@@ -123,7 +123,6 @@ Public Class LinkSubTypeAttachmentTests
         flex.Select(3, 1)
         flex.StartEditing()
         flex.Controls.OfType(Of TextBox).Single().Text = "INV-1003"
-        flex.FinishEditing()
         flex.Row = 2
         grid.DoDelete(False)
         grid.TransferDataToObject(False)
@@ -147,6 +146,87 @@ Public Class LinkSubTypeAttachmentTests
         flex.Controls.OfType(Of ComboBox)().Single().Text = "Home"
         flex.Select(2, type.Index)
         Assert.Equal("Home", ge.SubTypes("Contact Phones")(0).GetValue("PhoneType"))
+    End Sub
+
+    ''' <summary>Shows the record form on the tab page of the sub-type grid and lets the grid load; gives the grid.</summary>
+    Private Shared Function OpenGrid(ByVal Form As RecordForm, ByVal Page As String, ByVal Grid As String) As ZalleviaSubType
+        Form.Show()
+        CType(Form.Components("tabContact"), System.Windows.Forms.TabControl).SelectedTab = CType(Form.Components(Page), TabPage)
+        Dim subType As ZalleviaSubType = CType(Form.Components(Grid), ZalleviaSubType)
+        Dim until As Date = Date.Now.AddSeconds(10)
+        Do Until subType.flexSubType.Rows.Count > 1 OrElse Date.Now > until
+            System.Windows.Forms.Application.DoEvents()
+        Loop
+        Return subType
+    End Function
+
+    ''' <summary>Fills the new phone's dialog with a second Work number (the type's default) and saves it.</summary>
+    Private Shared Sub NewWorkPhone(ByVal Dialog As Form)
+        CType(CType(Dialog, RecordForm).Components("txtNumber"), ZalleviaDataFieldControlBase).Value = "425-555-0777"
+        CType(CType(Dialog, RecordForm).DataControl, ZalleviaDataControl).cmdOK.PerformClick()
+    End Sub
+
+    ''' <summary>Types Text into the cell's editor; then Enter, as the keyboard's message reaches the editor, when asked.</summary>
+    Private Shared Sub TypeInCell(ByVal Flex As C1.Win.C1FlexGrid.C1FlexGrid, ByVal Row As Integer, ByVal Col As Integer, ByVal Text As String, ByVal PressEnter As Boolean)
+        Flex.Select(Row, Col)
+        Flex.StartEditing()
+        Dim editor As TextBox = Nothing
+        For Each c As Control In Flex.Controls
+            If TypeOf c Is TextBox Then editor = CType(c, TextBox)
+        Next
+        editor.Text = Text
+        If Not PressEnter Then Return
+        Dim key As Message = Message.Create(editor.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero)
+        If Not editor.PreProcessMessage(key) Then CallPrivate(editor, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Assert.True(editor.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub PhonesSortedByTypeKeepEqualTypesInOrderSoDeleteRemovesThePhoneShown()
+        Using form As RecordForm = RecordForm.Create(m_App, "Contacts|OPEN:1")
+            Dim grid As ZalleviaSubType = OpenGrid(form, "pagePhones", "subPhones")
+            Dim flex As C1.Win.C1FlexGrid.C1FlexGrid = grid.flexSubType
+            Answer(AddressOf NewWorkPhone)
+            grid.mnuNew.PerformClick()
+            ' Type ascending, descending, ascending: the two Work phones are sorted as the records are.
+            For i As Integer = 1 To 3
+                CallPrivate(flex, "OnColumnHeaderMouseClick", New DataGridViewCellMouseEventArgs(1, -1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+            Next
+            For r As Integer = 1 To flex.Rows.Count - 1
+                If CStr(flex(r, 2)) = "425-555-0777" Then flex.Row = r
+            Next
+            grid.DoDelete(False)
+            Assert.True(CType(form.DataControl, ZalleviaDataControl).Save())
+        End Using
+        Dim left As New List(Of String)
+        For Each phone As ZalleviaGenericEntityBase In m_App.GetEntityObject("Contacts", 1).SubTypes("Contact Phones")
+            left.Add(CStr(phone.GetValue("Number")))
+        Next
+        Assert.Equal({"425-555-0199", "425-555-0100"}, left)
+    End Sub
+
+    <Fact>
+    Public Sub EnterEndsAnEditInTheLastRowAndAnEditLeftOpenIsDroppedNotWrittenToAnotherRow()
+        Using form As RecordForm = RecordForm.Create(m_App, "Contacts|OPEN:1")
+            Dim grid As ZalleviaSubType = OpenGrid(form, "pagePayments", "subPayments")
+            Dim flex As C1.Win.C1FlexGrid.C1FlexGrid = grid.flexSubType
+            grid.tbarButtonInPlaceEdit.PerformClick()
+            TypeInCell(flex, 2, 3, "83", True)
+            Assert.True(CType(form.DataControl, ZalleviaDataControl).Save())
+            ' Edit In Place switched off while the editor is still open.
+            grid.tbarButtonInPlaceEdit.PerformClick()
+            TypeInCell(flex, 2, 3, "99", False)
+            grid.tbarButtonInPlaceEdit.PerformClick()
+            flex.Row = 1
+            grid.tbarButtonInPlaceEdit.PerformClick()
+            flex.Row = 2
+            Assert.True(CType(form.DataControl, ZalleviaDataControl).Save())
+        End Using
+        Dim amounts As New List(Of Decimal)
+        For Each payment As ZalleviaGenericEntityBase In m_App.GetEntityObject("Contacts", 1).SubTypes("Contact Payments")
+            amounts.Add(CDec(payment.GetValue("Amount")))
+        Next
+        Assert.Equal({1250D, 83D}, amounts)
     End Sub
 
     <Fact>

@@ -598,8 +598,13 @@ Namespace C1.Win.C1FlexGrid
             AddHandler editor.KeyDown, AddressOf Editor_KeyDown
         End Sub
 
+        ''' <summary>
+        ''' Closes an open editor without taking its text. The sub-type grid calls it only once in-place editing is switched
+        ''' off, when an edit it was told of would be queued for no row and later written into another; Enter, a change of
+        ''' cell and leaving the editor still end an edit with its text.
+        ''' </summary>
         Public Sub FinishEditing()
-            EndEditing(False)
+            EndEditing(True)
         End Sub
 
         Private Sub EndEditing(ByVal cancel As Boolean)
@@ -618,6 +623,12 @@ Namespace C1.Win.C1FlexGrid
                 EndEditing(e.KeyCode = Keys.Escape)
             End If
         End Sub
+
+        ''' <summary>Enter ends an open edit in every row: the grid's own Enter, which moves down, never reaches the editor.</summary>
+        Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+            If keyData = Keys.Enter Then EndEditing(False)
+            Return MyBase.ProcessDialogKey(keyData)
+        End Function
 
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
             MyBase.OnKeyDown(e)
@@ -671,7 +682,7 @@ Namespace C1.Win.C1FlexGrid
             Sort(New CellComparer(e.ColumnIndex, order = SortFlags.Descending))
         End Sub
 
-        ''' <summary>Orders rows by their values in one column: empty cells first, then by value (as text if the types differ).</summary>
+        ''' <summary>Orders rows by their values in one column: empty cells first, then by value (as text if the types differ); rows with equal values keep their order.</summary>
         Private Class CellComparer
             Implements IComparer
             Private ReadOnly m_Col As Integer
@@ -693,6 +704,7 @@ Namespace C1.Win.C1FlexGrid
                 Else
                     result = String.Compare(a.ToString(), b.ToString(), StringComparison.CurrentCultureIgnoreCase)
                 End If
+                If result = 0 Then Return CType(x, DataGridViewRow).Index - CType(y, DataGridViewRow).Index
                 Return If(m_Descending, -result, result)
             End Function
         End Class
