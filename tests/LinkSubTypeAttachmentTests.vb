@@ -160,6 +160,15 @@ Public Class LinkSubTypeAttachmentTests
         Return subType
     End Function
 
+    ''' <summary>A field's values in contact 1's saved records of the sub-type, in their order.</summary>
+    Private Function SavedValues(ByVal SubType As String, ByVal Field As String) As List(Of String)
+        Dim values As New List(Of String)
+        For Each record As ZalleviaGenericEntityBase In m_App.GetEntityObject("Contacts", 1).SubTypes(SubType)
+            values.Add(Convert.ToString(record.GetValue(Field), Globalization.CultureInfo.InvariantCulture))
+        Next
+        Return values
+    End Function
+
     ''' <summary>Fills the new phone's dialog with a second Work number (the type's default) and saves it.</summary>
     Private Shared Sub NewWorkPhone(ByVal Dialog As Form)
         CType(CType(Dialog, RecordForm).Components("txtNumber"), ZalleviaDataFieldControlBase).Value = "425-555-0777"
@@ -198,11 +207,7 @@ Public Class LinkSubTypeAttachmentTests
             grid.DoDelete(False)
             Assert.True(CType(form.DataControl, ZalleviaDataControl).Save())
         End Using
-        Dim left As New List(Of String)
-        For Each phone As ZalleviaGenericEntityBase In m_App.GetEntityObject("Contacts", 1).SubTypes("Contact Phones")
-            left.Add(CStr(phone.GetValue("Number")))
-        Next
-        Assert.Equal({"425-555-0199", "425-555-0100"}, left)
+        Assert.Equal({"425-555-0199", "425-555-0100"}, SavedValues("Contact Phones", "Number"))
     End Sub
 
     <Fact>
@@ -222,11 +227,7 @@ Public Class LinkSubTypeAttachmentTests
             flex.Row = 2
             Assert.True(CType(form.DataControl, ZalleviaDataControl).Save())
         End Using
-        Dim amounts As New List(Of Decimal)
-        For Each payment As ZalleviaGenericEntityBase In m_App.GetEntityObject("Contacts", 1).SubTypes("Contact Payments")
-            amounts.Add(CDec(payment.GetValue("Amount")))
-        Next
-        Assert.Equal({1250D, 83D}, amounts)
+        Assert.Equal({"1250", "83"}, SavedValues("Contact Payments", "Amount"))
     End Sub
 
     <Fact>
