@@ -157,6 +157,14 @@ Public Class RecordFormTests
             Assert.True(DC(form).Save())
         End Using
         Assert.Equal(2, CInt(New DataAction(m_App.UserCredentials).ExecuteScalar("SELECT COUNT(*) FROM Zallevia..Contacts WHERE CompanyID IS NULL AND CurrencyTypeID IS NULL")))
+        ' A link with a default value (a category's parent: -1 is the top) keeps the control's unlinked value.
+        Using form As RecordForm = Open("Attachment Categories|OPEN:3")
+            CType(form.Components("lnkParent"), ZalleviaLinkBox).MenuItemClearLink.PerformClick()
+            Answer(Reply(DialogResult.OK))
+            Assert.True(DC(form).Save())
+            StopAnswering()
+        End Using
+        Assert.Equal(-1, CInt(New DataAction(m_App.UserCredentials).ExecuteScalar("SELECT ParentID FROM Zallevia..AttachmentCategories WHERE ID = 3")))
     End Sub
 
     <Fact>

@@ -368,13 +368,13 @@ Namespace BusinessLogic.GenericEntity
 #End Region
 
 #Region "Private Methods"
-        ''' <summary>The value in the field's type ("" or a NULL: "" for text, Nothing for others and for a link to no record); a value that does not convert is kept as it is.</summary>
+        ''' <summary>The value in the field's type ("" or a NULL: "" for text, Nothing for others and for a link without a default value to no record); a value that does not convert is kept as it is.</summary>
         Private Function Normalize(ByVal Value As Object) As Object
             If m_Type Is Nothing Then Return Value
             If m_Type Is GetType(String) Then Return If(IsDBNull(Value), "", Convert.ToString(Value))
             If Value Is Nothing OrElse IsDBNull(Value) OrElse Convert.ToString(Value).Trim() = "" Then Return Nothing
-            ' A link to another entity takes an ID of 0 or less (the controls' "nothing linked") as no link.
-            If m_LinkedEntity <> "" AndAlso IsNumeric(Value) AndAlso CDec(Value) <= 0 Then Return Nothing
+            ' A link to another entity without a default value takes an ID of 0 or less (the controls' "nothing linked") as no link.
+            If m_LinkedEntity <> "" AndAlso m_DefaultValue Is Nothing AndAlso IsNumeric(Value) AndAlso CDec(Value) <= 0 Then Return Nothing
             Try
                 Return CTypeDynamic(Value, m_Type)
             Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is OverflowException
