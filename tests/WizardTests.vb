@@ -73,7 +73,36 @@ Public Class WizardTests
     <Fact>
     Public Sub AnUnknownWizardIsNothing()
         Assert.Null(m_Processor.MetadataCache(99))
+        ' A cache whose database call fails gives Nothing too, instead of asking again without end.
+        Dim failing As New CacheWithoutDatabase(m_App)
+        Assert.Null(failing(1))
     End Sub
+
+    ''' <summary>A wizard cache whose database cannot be reached.</summary>
+    Private Class CacheWithoutDatabase
+        Inherits WizardMetadataCache
+
+        Public Sub New(ByVal App As ZalleviaApplication)
+            MyBase.New(App)
+        End Sub
+
+        Public Overrides ReadOnly Property DataAction() As DataAction
+            Get
+                Throw New InvalidOperationException("The database cannot be reached.")
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A wizard processor whose flows cannot reach the database.</summary>
+    Private Class ProcessorWithoutDatabase
+        Inherits WizardProcessor
+
+        Public Overrides ReadOnly Property DataAction() As DataAction
+            Get
+                Throw New InvalidOperationException("The database cannot be reached.")
+            End Get
+        End Property
+    End Class
 
     <Fact>
     Public Sub SavingAWizardsRecordReloadsTheCache()
@@ -105,6 +134,12 @@ Public Class WizardTests
         Assert.Equal("The new contact has been saved.", result.UserMessage)
         Assert.True(ge.RecordID > 0)
         Assert.Equal("Wanda Wizard", m_App.GetEntityRecordName("Contacts", ge.RecordID))
+        ' A finish flow that fails with an exception is an error, not a finished wizard.
+        Dim failing As New ProcessorWithoutDatabase With {.Application = m_App}
+        ge = m_App.GetEntityObject("Contacts", -1)
+        ge.SetValue("Name", "Walt Wizard")
+        Assert.Null(failing.HandlePageChange(confirm, ge, WizardPage.PageMovementType.Finish, result))
+        Assert.Equal(ResultCode.InternalError, result.Result)
     End Sub
 
     <Fact>

@@ -22,7 +22,7 @@ Public Class WizardMetadataCache
     ''' <summary>
     ''' Shared lock taken around every read or replacement of the dataset and the wizard dictionary.
     ''' </summary>
-    Private Shared m_gate As String = String.Empty
+    Private Shared m_gate As New Object
     Private m_ds As DataSet
     ''' <summary>
     ''' Keyed by wizard record ID. LoadWizard fills it and Refresh empties it.
@@ -103,7 +103,9 @@ Public Class WizardMetadataCache
             ' Construction loads nothing; data is fetched on the first Wizards lookup.
             If m_oWizardMetadataCache Is Nothing Then
                 SyncLock m_gate
-                    m_oWizardMetadataCache = New WizardMetadataCache(Application)
+                    If m_oWizardMetadataCache Is Nothing Then
+                        m_oWizardMetadataCache = New WizardMetadataCache(Application)
+                    End If
                 End SyncLock
             End If
             Return m_oWizardMetadataCache
@@ -133,15 +135,19 @@ Public Class WizardMetadataCache
         Get
             ' Order matters: a dictionary hit comes first, then a Wizard built from the loaded
             ' dataset, and otherwise a database reload.
-            If Not (RefreshCache) AndAlso m_colWizards.ContainsKey(WizardID) Then
-                Return m_colWizards(WizardID)
-            ElseIf Not RefreshCache And (Not m_ds Is Nothing) Then
-                Return LoadWizard(WizardID)
-            End If
-            LoadWizardData()
-            ' After the reload RefreshCache is False, so this call takes one of the first two
-            ' branches.
-            Return Wizards(WizardID)
+            SyncLock m_gate
+                If Not (RefreshCache) AndAlso m_colWizards.ContainsKey(WizardID) Then
+                    Return m_colWizards(WizardID)
+                ElseIf Not RefreshCache And (Not m_ds Is Nothing) Then
+                    Return LoadWizard(WizardID)
+                End If
+                LoadWizardData()
+                ' A failed reload leaves m_ds as Nothing: there is no wizard to give.
+                If m_ds Is Nothing Then Return Nothing
+                ' After the reload RefreshCache is False, so this call takes one of the first two
+                ' branches.
+                Return Wizards(WizardID)
+            End SyncLock
         End Get
     End Property
 
@@ -207,7 +213,7 @@ Public Class WizardMetadataCache
             End SyncLock
         Catch ex As Exception
             ' If GetDataSet fails, m_ds keeps its previous value, which is Nothing right after
-            ' Refresh.
+            ' Refresh; Wizards then gives Nothing.
             ExceptionManager.Publish(ex)
         End Try
 

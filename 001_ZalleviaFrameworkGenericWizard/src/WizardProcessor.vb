@@ -534,7 +534,7 @@ Public Class WizardProcessor
     Protected Overridable Sub FinishWizard(ByVal WizardPage As WizardPage, ByVal GE As ZalleviaGenericEntityBase, ByVal Result As WizardPageResult, ByVal ParamArray SelectedItems() As Object)
         Try
             ' The chosen mode sets the result. An unlisted FinishMode leaves Result unchanged, and
-            ' an exception is only published, leaving whatever was set before it.
+            ' an exception is published and reported as InternalError.
             Select Case WizardPage.Wizard.FinishMode
             
                 Case Wizard.WizardFinishMode.SaveEntity
@@ -561,6 +561,8 @@ Public Class WizardProcessor
 
         Catch ex As Exception
             ExceptionManager.Publish(ex)
+            Result.Result = ResultCode.InternalError
+            Result.UserMessage = ex.Message
         End Try
     End Sub
 
@@ -609,9 +611,11 @@ Public Class WizardProcessor
                 Return False
             End If
         Catch ex As Exception
-            ' An exception is published, and the function ends returning False without setting
-            ' InternalError on Result.
+            ' An exception is published, and the function ends returning False with InternalError
+            ' on Result.
             ExceptionManager.Publish(ex)
+            Result.Result = ResultCode.InternalError
+            Result.UserMessage &= "  " & ex.Message
         End Try
     End Function
 
