@@ -206,7 +206,19 @@ Public Class FieldControlTests
         Assert.Equal("Empresa", label.Text)
         Assert.Equal(ContentAlignment.MiddleLeft, label.TextAlignment)
         Assert.Equal("Address", Host(New ZalleviaGroupBox, m_Contact, "Text", "Address").Text)
-        Assert.Equal(2, Host(New Separator, m_Contact, "Style", "Vertical").Width)
+        Dim line As Separator = Host(New Separator, m_Contact, "Style", "Vertical")
+        Assert.Equal(2, line.Width)
+        ' Its size limits read back, and still hold after the style changes.
+        line.MaximumSize = New Size(0, 100)
+        line.MinimumSize = New Size(0, 10)
+        Assert.Equal(New Size(0, 100), line.MaximumSize)
+        Assert.Equal(New Size(0, 10), line.MinimumSize)
+        line.Style = Separator.SeparatorStyle.Horizontal
+        line.Style = Separator.SeparatorStyle.Vertical
+        line.Height = 500
+        Assert.Equal(100, line.Height)
+        line.Height = 1
+        Assert.Equal(10, line.Height)
     End Sub
 
     <Fact>
@@ -219,6 +231,7 @@ Public Class FieldControlTests
         DirectCast(options.Controls("Email"), RadioButton).Checked = True
         Assert.Equal({"Letter", "Email"}, chosen)
         Assert.Equal("Email", options.SelectedOption)
+        Assert.Null(New GroupedOptions().SelectedOption)
     End Sub
 
     <Fact>

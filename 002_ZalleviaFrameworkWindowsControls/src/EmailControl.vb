@@ -259,6 +259,7 @@ Partial Public Class EmailControl
             selectedFieldComponent.Enabled = True
         Else
             ' Reached when the selection is not a ListItem, which is the placeholder case.
+            Me.ResumeLayout(False)
             Throw New FormComponentException("The Email Form Component requires the entity to contain at least one field with an extended type of 'Email'.")
         End If
 

@@ -122,9 +122,15 @@ Public Class GroupedOptions
 
             ' Clears every child control, not just the buttons from the previous list.
             Me.Controls.Clear()
+            ' The previous list's buttons are disposed, freeing their handles and handlers.
+            For Each RadioButton As RadioButton In m_Options
+                RadioButton.Dispose()
+            Next
             m_Options.Clear()
+            ' The cached selection belonged to the old buttons.
+            m_sSelectedOption = Nothing
             ' In Visual Basic an empty string equals Nothing, so an empty list leaves the box
-            ' with no buttons.
+            ' with no buttons and no selection.
             If m_sOptions = Nothing Then
                 Me.ResumeLayout(True)
                 Exit Property
@@ -187,9 +193,9 @@ Public Class GroupedOptions
     <Browsable(False)> _
     Public Property SelectedOption() As String
         Get
-            ' Filled only while still Nothing. A value stored by the setter or a click is
-            ' returned as is.
-            If m_sSelectedOption Is Nothing Then m_sSelectedOption = GetSelectedOption.Text
+            ' Filled only while still Nothing, and only from a checked button, so with no
+            ' options it stays Nothing. A value stored by the setter or a click is returned as is.
+            If m_sSelectedOption Is Nothing AndAlso GetSelectedOption() IsNot Nothing Then m_sSelectedOption = GetSelectedOption.Text
             Return m_sSelectedOption
         End Get
         Set(ByVal Value As String)

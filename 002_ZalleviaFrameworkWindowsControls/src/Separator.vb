@@ -34,6 +34,7 @@ Public Class Separator
             Return m_oMaximumSize
         End Get
         Set(ByVal Value As System.Drawing.Size)
+            m_oMaximumSize = Value
             MyBase.MaximumSize = Value
         End Set
     End Property
@@ -94,6 +95,7 @@ Public Class Separator
             Return m_oMinimumSize
         End Get
         Set(ByVal Value As System.Drawing.Size)
+            m_oMinimumSize = Value
             MyBase.MinimumSize = Value
         End Set
     End Property
