@@ -150,6 +150,11 @@ Public Class ToolbarDialogsTests
                         Assert.Equal("RE: Credit limit review", view.tvNotes.SelectedNode.Text)
                         Assert.EndsWith("Raised to 6,000.", view.rtNote.Text)
                         Assert.Contains("Created By:  " & vbTab & "tester", view.rtNote.Text)
+                        ' A removed note is no longer found by its tree node.
+                        Dim thread As Node = view.TreeRoot.Children(0)
+                        Dim removed As TreeNode = thread.Children(0).c
+                        thread.Children.Remove(thread.Children(0).ID)
+                        Assert.Null(NodeCollection.HashNode(removed.GetHashCode))
                         CType(f, frmNotes).btnClose.PerformClick()
                     End Sub)
         Assert.Equal("There are 5 notes attached to this record, click on this icon to view the notes.", m_DC.tbarMain.Tools("NOTES").SharedProps.ToolTipText)

@@ -33,7 +33,7 @@ Friend NotInheritable Class NodeCollection
         Try
             Key(ID).c.Nodes.Clear()
             MyBase.List.Remove(m_Nodes(CStr(ID)))
-            m_HashCode.Remove(m_Nodes(CStr(ID)))
+            m_HashCode.Remove(CStr(Key(ID).c.GetHashCode))
             m_Nodes.Remove(CStr(ID))
         Catch ex As Exception
 
