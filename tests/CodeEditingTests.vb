@@ -104,11 +104,12 @@ Public Class CodeEditingTests
         Dim editor As ZalleviaUnboundCodeEditor = component.ZalleviaCodeEditor.CodeEditorControl
         editor.Select(0, 0)
         Type(editor, "Dim o = ")
-        Answer(Sub(f)
-                   Dim grid = CType(f, InformationForm).grdInformation
-                   grid.Row = Enumerable.Range(1, grid.Rows.Count - 1).First(Function(r) CStr(grid(r, "Data")) = "Record")
-                   Raise(grid, "OnDoubleClick", EventArgs.Empty)
-               End Sub)
+        Dim pick As Action(Of Form) = Sub(f)
+                                          Dim grid = CType(f, InformationForm).grdInformation
+                                          grid.Row = Enumerable.Range(1, grid.Rows.Count - 1).First(Function(r) CStr(grid(r, "Data")) = "Record")
+                                          Raise(grid, "OnDoubleClick", EventArgs.Empty)
+                                      End Sub
+        Answer(pick)
         Raise(component.ScriptButtons.tbMain, "OnButtonClick", New ToolBarButtonClickEventArgs(component.ScriptButtons.tbObjects))
         Type(editor, vbLf)
         Assert.StartsWith("Dim o = Record" & vbLf & "'Keep", component.Text)
@@ -119,6 +120,23 @@ Public Class CodeEditingTests
         Dim script As ZalleviaGenericEntityBase = m_App.GetEntityObject("Scripts", 1)
         Assert.Equal(component.Text, script.GetValue("ScriptText"))
         Assert.Equal("Companies.ScriptID(Northwind Traders)", script.RecordName)
+
+        ' One dialog set up for references and then for objects still hands back the object picked.
+        Dim info As New InformationForm
+        info.ConfigForReferences(m_App.GetEntityObject("Script Types", 1))
+        info.ConfigForObjects(m_App.GetEntityObject("Script Types", 1))
+        Answer(pick)
+        Assert.Equal("Record", info.GetData(m_Form))
+
+        ' A type set by name is the one whose examples the buttons show.
+        Dim languages As String() = Nothing
+        component.ScriptButtons.ScriptType = "SQL Query"
+        Answer(Sub(f)
+                   languages = CType(f, InformationForm).cmbLanguage.Items.Cast(Of Object)().Select(Function(i) i.ToString()).ToArray()
+                   CType(f, InformationForm).btnExit.PerformClick()
+               End Sub)
+        Raise(component.ScriptButtons.tbMain, "OnButtonClick", New ToolBarButtonClickEventArgs(component.ScriptButtons.examples))
+        Assert.Equal({"SQL"}, languages)
     End Sub
 
     <Fact>

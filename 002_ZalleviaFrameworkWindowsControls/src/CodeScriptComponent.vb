@@ -165,8 +165,8 @@ Public Class CodeScriptComponent
     ''' <summary>
     ''' Writes only when there is text, a linked record already exists, or the field holds a
     ''' positive ID. Clearing the text resets the linked record's updateable fields to their
-    ''' defaults; it does not remove the record. Exceptions are published and swallowed, and Cancel
-    ''' is never set.
+    ''' defaults; it does not remove the record. Exceptions are published and set Cancel, so the
+    ''' save does not go on without the script.
     ''' </summary>
     Protected Overrides Sub OnTransferDataToObject(ByRef Cancel As Boolean)
         Dim oField As Zallevia.Framework.BusinessLogic.GenericEntity.ZalleviaDataFieldBase
@@ -196,6 +196,7 @@ Public Class CodeScriptComponent
             End If
         Catch ex As Exception
             Zallevia.Framework.ExceptionManagement.ExceptionManager.Publish(ex)
+            Cancel = True
         End Try
     End Sub
     ''' <summary>

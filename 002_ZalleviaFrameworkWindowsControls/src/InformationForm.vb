@@ -36,10 +36,10 @@ Public Class InformationForm
     End Sub
 
     Public Sub ConfigForReferences(ByVal ScriptType As ZalleviaGenericEntityBase)
-        ' This must be set before the combo's SelectedIndex changes below, because that handler
-        ' reads it.
-        m_oScriptTypeGE = ScriptType
+        ' Kept only once validated, so a rejected entity leaves the stored one. It must be set
+        ' before the combo's SelectedIndex changes, because that handler reads it.
         Me.Validate(ScriptType)
+        m_oScriptTypeGE = ScriptType
         grdInformation.Show()
         pnlSampleCode.Hide()
         Me.Text = "All References"
@@ -78,9 +78,9 @@ Public Class InformationForm
     End Sub
 
     Public Sub ConfigForExamples(ByVal ScriptType As ZalleviaGenericEntityBase)
-        m_oScriptTypeGE = ScriptType
         txtSampleCode.Enabled = False
         Me.Validate(ScriptType)
+        m_oScriptTypeGE = ScriptType
         Me.Text = "Examples"
         grdInformation.Hide()
         pnlSampleCode.Show()
@@ -99,8 +99,8 @@ Public Class InformationForm
     End Sub
 
     Public Sub ConfigForObjects(ByVal ScriptType As ZalleviaGenericEntityBase)
-        m_oScriptTypeGE = ScriptType
         Me.Validate(ScriptType)
+        m_oScriptTypeGE = ScriptType
         Me.Text = "Available Objects"
         grdInformation.Show()
         pnlSampleCode.Hide()
@@ -122,6 +122,8 @@ Public Class InformationForm
             ' Object Name=Log, Object Type=Type.
             grdInformation.AddItem(subGE.GetValue("Name") & "|" & subGE.GetValue("Name") & "|" & subGE.GetValue("ObjectType"))
         Next
+
+        btnCopy.Visible = True
     End Sub
 
     Private Sub Validate(ByVal ScriptType As ZalleviaGenericEntityBase)

@@ -32,13 +32,14 @@ Public Class ScriptButtons
             Return sScriptType
         End Get
         Set(ByVal Value As String)
+            ' Set through ScriptTypeID, so the type's record and the examples button follow.
             If Value Is Nothing Then
                 ' Every lookup requires an ID above zero, so -1 turns the buttons off.
-                m_iScriptTypeID = -1
+                Me.ScriptTypeID = -1
             Else
                 ' Before Config a name cannot be resolved, and the previous ID is kept.
                 If Not m_oApplication Is Nothing Then
-                    m_iScriptTypeID = CInt(m_oApplication.GetEntityRecordIDFromRecordName("Script Types", Value))
+                    Me.ScriptTypeID = CInt(m_oApplication.GetEntityRecordIDFromRecordName("Script Types", Value))
                 End If
             End If
         End Set
@@ -54,8 +55,10 @@ Public Class ScriptButtons
             'create the current datarecord object
             Try
                 ' Examples start hidden, so a type without example code or a failed lookup leaves
-                ' the button hidden.
+                ' the button hidden. The previous type's record goes too, so it is never shown
+                ' for the new ID.
                 examples.Visible = False
+                m_geScriptTypes = Nothing
                 If m_iScriptTypeID > 0 AndAlso Not m_oApplication Is Nothing Then
                     m_geScriptTypes = m_oApplication.GetEntityObject("Script Types", CLng(m_iScriptTypeID))
                     If Not m_geScriptTypes Is Nothing Then
@@ -71,8 +74,8 @@ Public Class ScriptButtons
                     End If
                 End If
             Catch ex As Exception
-                ' Errors are only published, so the setter never throws and the new ID stays
-                ' stored.
+                ' Errors are only published, so the setter never throws; the new ID stays stored
+                ' without a record, and clicks do nothing.
                 ExceptionManager.Publish(ex)
             End Try
 

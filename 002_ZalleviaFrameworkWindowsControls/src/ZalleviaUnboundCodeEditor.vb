@@ -51,7 +51,7 @@ Public Class ZalleviaUnboundCodeEditor
             End Set
         End Property
         Public Overloads Sub Remove(ByVal obj As ScriptTypeAvailableObject)
-            MyBase.Remove(obj)
+            MyBase.Remove(obj.Name.ToUpper)
         End Sub
         Public Overloads Function Contains(ByVal key As String) As Boolean
             Return MyBase.Contains(key.ToUpper)
@@ -1046,8 +1046,8 @@ ExitLoops:
                                 ' Only a Then as the last non-whitespace token before the caret
                                 ' indents; any other token ends the search unchanged.
                                 e.IndentAmount += 1
-                                bFound = True
                             End If
+                            bFound = True
                         Case Else
                             bFound = True
                     End Select
