@@ -129,6 +129,39 @@ Public Class LinkSubTypeAttachmentTests
         Assert.True(ge.Save(True))
 
         Assert.Equal("1=INV-1002,2=INV-1003", Payments(m_App.GetEntityObject("Contacts", 1)))
+
+        ' An amount too large to set is reported and not kept queued for the next row.
+        grid.InPlaceEditMode = ZalleviaSubType.STInPlaceEditMode.AllowEditMode
+        Dim reported As List(Of String) = Answer(Sub(f) f.Close())
+        TypeInCell(flex, 1, 3, "1" & New String("0"c, 30), False)
+        flex.Row = 2
+        Assert.Equal(1, reported.Count)
+        Assert.Equal(0, grid.PendingChanges.Count)
+        grid.InPlaceEditMode = ZalleviaSubType.STInPlaceEditMode.NoEditMode
+        ' A row that a BeforeDelete handler keeps stays; the grid's own row delete leaves the deleting to DoDelete.
+        Dim keep As ZalleviaSubType.BeforeDeleteEventHandler = Sub(ByRef i As Integer, ByRef cancel As Boolean, ByRef ask As Boolean) cancel = True
+        AddHandler grid.BeforeDelete, keep
+        flex.Row = 1
+        grid.DoDelete(False)
+        Assert.Equal("2 items", grid.sbarPanelCount.Text)
+        RemoveHandler grid.BeforeDelete, keep
+        Answer(Sub(f) f.DialogResult = DialogResult.OK)
+        Dim own As New DataGridViewRowCancelEventArgs(CType(flex, DataGridView).Rows(0))
+        CallPrivate(flex, "OnUserDeletingRow", own)
+        Assert.True(own.Cancel)
+        Assert.Equal(1, ge.SubTypes("Contact Payments").Count)
+
+        ' A user who may not add payments cannot clone one with Ctrl+Shift+C.
+        Call New DataAction(m_App.UserCredentials).ExecuteNonQuery("INSERT INTO EntityPermissions (EntityID, UserID, CanCreate, CanRead, CanEdit, CanDelete, AllowInPlaceEditing) VALUES (162, 3, 0, 1, 1, 1, 1)")
+        grid.Dispose()
+        Dim viewer As New ZalleviaApplication(New UserCredentials With {.ZalleviaUserID = 3, .CultureID = 1033, .EntitiesDatabase = "Zallevia"})
+        Dim noCreate As ZalleviaSubType = Host(New ZalleviaSubType, viewer.GetEntityObject("Contacts", 1), "SubTypeName", "Contact Payments")
+        ShowUntil(Function() noCreate.flexSubType.Rows.Count > 1)
+        noCreate.flexSubType.Row = 1
+        Dim refused As List(Of String) = Answer(Sub(f) f.Close())
+        Press(noCreate.flexSubType, Keys.Control Or Keys.Shift Or Keys.C)
+        Assert.Equal(1, refused.Count)
+        Assert.Equal("2 items", noCreate.sbarPanelCount.Text)
     End Sub
 
     <Fact>
@@ -254,6 +287,18 @@ Public Class LinkSubTypeAttachmentTests
         Assert.Equal(saved, attachments.GetAttachmentFile(CLng(added.Tag), saved))
         Assert.Equal("Our offer", IO.File.ReadAllText(saved))
         IO.File.Delete(saved)
+
+        ' Content dropped as a virtual file (a mail's attachment) is kept byte for byte.
+        Dim descriptor(591) As Byte
+        Text.Encoding.ASCII.GetBytes("Quote " & Guid.NewGuid().ToString("N") & ".txt").CopyTo(descriptor, 76)
+        Dim virtualDrop As New DataObject()
+        virtualDrop.SetData("FileGroupDescriptor", New MemoryStream(descriptor))
+        virtualDrop.SetData("FileContents", New MemoryStream(Text.Encoding.ASCII.GetBytes("Our quote")))
+        CallPrivate(control, "lstMain_DragDrop", control.lstMain, New DragEventArgs(virtualDrop, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+        Dim quote As ListViewItem = control.lstMain.Items.Cast(Of ListViewItem).Single(Function(i) i.Text.Contains("Quote "))
+        Assert.Equal(saved, New ZalleviaAttachments(m_App, "Contacts", 1).GetAttachmentFile(CLng(quote.Tag), saved))
+        Assert.Equal("Our quote", IO.File.ReadAllText(saved))
+        IO.File.Delete(saved)
     End Sub
 
     <Fact>
@@ -312,6 +357,28 @@ Public Class LinkSubTypeAttachmentTests
         ShowUntil(Function() control.lstMain.Items.Count > 0)
         CallPrivate(control.cMnuList, "OnPopup", EventArgs.Empty)
         Assert.Equal({"Open Attachment", "Save Attachment"}, control.cMnuList.MenuItems.Cast(Of MenuItem)().Where(Function(m) m.Visible).Select(Function(m) m.Text))
+
+        ' Nor may this user add attachments by dropping files.
+        Dim file As String = Path.Combine(Path.GetTempPath(), "Offer " & Guid.NewGuid().ToString("N") & ".txt")
+        IO.File.WriteAllText(file, "Our offer")
+        Dim refused As List(Of String) = Answer(Sub(f) f.Close())
+        CallPrivate(control, "lstMain_DragDrop", control.lstMain, New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+        IO.File.Delete(file)
+        Assert.Equal(1, refused.Count)
+        Assert.Equal(2, New ZalleviaAttachments(m_App, "Contacts", 1).Attachments.Rows.Count)
+
+        ' A user who may not read attachments cannot open one by double-clicking it.
+        Call New DataAction(m_App.UserCredentials).ExecuteNonQuery("INSERT INTO EntityPermissions (EntityID, UserID, CanCreate, CanRead, CanEdit, CanDelete, AllowInPlaceEditing) VALUES (161, 3, 0, 0, 0, 0, 0)")
+        control.Dispose()
+        Dim opened As String = Path.Combine(Path.GetTempPath(), "Zallevia Attachments", "1", "Agreement.txt")
+        If IO.File.Exists(opened) Then IO.File.Delete(opened)
+        Dim other As New ZalleviaApplication(New UserCredentials With {.ZalleviaUserID = 3, .CultureID = 1033, .EntitiesDatabase = "Zallevia"})
+        Dim blind As ZalleviaAttachmentsControl = Host(New ZalleviaAttachmentsControl, other.GetEntityObject("Contacts", 1))
+        ShowUntil(Function() blind.lstMain.Items.Count > 0)
+        Answer(Sub(f) f.Close())
+        CallPrivate(blind, "lstMain_DoubleClick", blind.lstMain, EventArgs.Empty)
+        StopAnswering()
+        Assert.False(IO.File.Exists(opened))
     End Sub
 
 End Class

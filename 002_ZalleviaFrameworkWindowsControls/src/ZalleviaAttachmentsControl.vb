@@ -282,10 +282,12 @@ Public Class ZalleviaAttachmentsControl
                         gen = Me.MyApplication.GetEntityObject("Attachment Categories", idCategory)
                         gen.SetValue("Name", e.Label)
                         ' A failed save cancels the edit so the node text stays in step with
-                        ' the database.
+                        ' the database; a saved name also goes into the cached category.
                         If Not gen.Save(True) Then
                             ' cancel if update fails
                             e.CancelEdit = True
+                        Else
+                            CType(e.Node.Tag, ZalleviaAttachmentCategory).Name = e.Label
                         End If
                     End If
                 End If
@@ -542,9 +544,9 @@ Public Class ZalleviaAttachmentsControl
                 End If
                 BeginStatusDisplay(strMsg)
                 ' The open-file dialog passes ForceNew True and always adds new attachments.
-                ' Dropped files pass False and are first checked against existing attachment
-                ' names.
-                If Not ForceNew Then
+                ' Dropped files pass False and, when the user may edit attachments, are first
+                ' checked against existing attachment names.
+                If Not ForceNew AndAlso m_bCanEditAttachments Then
 
                     'get inplace updates for files known to be already present...
                     ' First, set-up a collection by which existing files present will be updated
@@ -681,9 +683,10 @@ Public Class ZalleviaAttachmentsControl
                         m_iPercentInProgress = Me.pbarStatus.Value
 
                         ' Note: empty entries will keep array indexes valid and skip over 
-                        ' entries which were not added from the array
+                        ' entries which were not added from the array. Without the create
+                        ' permission a file is not added and counts as failed.
                         If strFullFileName.Length > 0 Then
-                            If Not Me.m_Attachments.AddAttachment(strFullFileName, "") Then
+                            If Not m_bCanCreateAttachments OrElse Not Me.m_Attachments.AddAttachment(strFullFileName, "") Then
                                 iFailed = iFailed + 1
                             End If
                         End If
@@ -846,7 +849,9 @@ Public Class ZalleviaAttachmentsControl
     End Sub
 
     Private Sub mnuOpenAttachment_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOpenAttachment.Click
-        If Me.lstMain.SelectedItems.Count > 0 Then
+        ' The view permission is checked here, because a double-click in the list comes here
+        ' without the menu.
+        If m_bCanViewAttachments AndAlso Me.lstMain.SelectedItems.Count > 0 Then
             If Not Me.m_Attachments.OpenAttachment(CType(Me.lstMain.SelectedItems(0).Tag, Long)) Then
                 Dim strCaption As String, strMsg As String
                 strCaption = Me.FormTemplateContext.GE.EntityDisplayName & " " & Zallevia.Framework.WindowsControls.BoundControls.BoundControlResourceString.ResourceManager.GetString("Attachments")
@@ -971,7 +976,8 @@ Public Class ZalleviaAttachmentsControl
     End Sub
 
     ''' <summary>
-    ''' The handler ignores its arguments, so passing Nothing is enough.
+    ''' The handler ignores its arguments, so passing Nothing is enough. It checks the view
+    ''' permission itself.
     ''' </summary>
     Private Sub lstMain_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstMain.DoubleClick
         ' open current attachment
@@ -1139,6 +1145,14 @@ Public Class ZalleviaAttachmentsControl
                                 strAttachmentFile = strAttachmentFile.Replace("|", "-")
                                 strAttachmentFile = strAttachmentFile.Replace(Chr(34), "-")
                             End If
+                            ' A name already saved in this drop gets the message's number, e.g.
+                            ' "Hello (2).msg", so each message keeps its own file.
+                            For Each strSaved As String In aryzstrMsgFiles
+                                If String.Compare(strSaved, strDropPath & "\" & strAttachmentFile, True) = 0 Then
+                                    strAttachmentFile = strAttachmentFile.Insert(strAttachmentFile.Length - 4, " (" & (intMsgCnt + 1).ToString & ")")
+                                    Exit For
+                                End If
+                            Next
 
                             strAttachmentFile = strDropPath & "\" & strAttachmentFile
                             itemMessage.SaveAs(strAttachmentFile, Microsoft.Office.Interop.Outlook.OlSaveAsType.olMSG)
@@ -1149,9 +1163,10 @@ Public Class ZalleviaAttachmentsControl
                         applOutlook = Nothing
 
                         ' The .msg files go through the same name-matching path as dropped
-                        ' files. The temporary copies are then deleted, and failures to delete
-                        ' are ignored.
-                        ProcessNewAttachments(aryzstrMsgFiles, False)
+                        ' files. A copy of the array is passed, as that path blanks the entries
+                        ' it updates in place. The temporary copies are then deleted, and
+                        ' failures to delete are ignored.
+                        ProcessNewAttachments(CType(aryzstrMsgFiles.Clone(), String()), False)
 
                         For Each strAttachmentFile In aryzstrMsgFiles
                             Try
@@ -1203,18 +1218,19 @@ Public Class ZalleviaAttachmentsControl
                 FileGroupDescriptor = CType(e.Data.GetData("FileContents", True), System.IO.MemoryStream)
 
                 Dim Bytes() As Byte = System.Text.Encoding.ASCII.GetBytes(New Char() {})
-                Array.Resize(Bytes, CType(FileGroupDescriptor.Length, Integer) + 1)
+                Array.Resize(Bytes, CType(FileGroupDescriptor.Length, Integer))
 
                 FileGroupDescriptor.Position = 0
 
-                FileGroupDescriptor.Read(Bytes, 0, System.Runtime.InteropServices.Marshal.SizeOf(CType(Bytes(0), Object)) * Bytes.Length)
+                ' The buffer holds exactly the content; an empty file reads nothing.
+                FileGroupDescriptor.Read(Bytes, 0, Bytes.Length)
 
                 Dim oFileStream As System.IO.FileStream
                 oFileStream = New System.IO.FileStream(strAttachmentFile, System.IO.FileMode.Create)
                 oFileStream.Write(Bytes, 0, Bytes.Length)
                 oFileStream.Close()
                 strFiles(0) = strAttachmentFile
-                ProcessNewAttachments(strFiles, False)
+                ProcessNewAttachments(CType(strFiles.Clone(), String()), False)
                 For Each strAttachmentFile In strFiles
                     Try
                         System.IO.File.Delete(strAttachmentFile)

@@ -405,6 +405,14 @@ Public Class ZalleviaSubType
         If iRow <= 0 Or iRow > Me.InnerControl.Rows.Count - 1 Then
             Exit Sub
         End If
+        ' A copy is a new record, so it needs the Create permission, as DoNew does; the
+        ' keyboard shortcut comes here without the menu.
+        With Me.Permissions
+            If Not (.Create = EntityPermissionType.Allow) Then
+                MsgBox(BoundControlResourceString.ResourceManager.GetString("SubTypeCreatePermission"), MsgBoxStyle.Information, BoundControlResourceString.ResourceManager.GetString("DataBrowser"))
+                Exit Sub
+            End If
+        End With
         Dim oGE As ZalleviaGenericEntityBase
         Dim crPrev As Cursor
         Dim iCol As Integer
@@ -687,7 +695,9 @@ Public Class ZalleviaSubType
                 For iRow = arrSorted.Keys.Count - 1 To 0 Step -1
                     iVal = arrSorted.Keys(iRow)
                     'fire off event to let controls that are built around this one fire
-                    'before the actual deletion of the record occurs
+                    'before the actual deletion of the record occurs; a handler's Cancel
+                    'keeps this row
+                    bCancel = False
                     RaiseEvent BeforeDelete(iVal - 1, bCancel, VerifyWithUser)
                     ' The confirmation is asked once, on the first pass, which is the highest
                     ' selected row. BeforeDelete has already fired for that row, and a handler can
@@ -711,12 +721,14 @@ Public Class ZalleviaSubType
                     ' Grid row N holds record N-1 of the subtype collection because grid row 0 is
                     ' the fixed header. The record and the grid row are both removed so the two
                     ' lists stay aligned.
-                    Me.ZalleviaSubTypeBase.RemoveAt(iVal - 1)
-                    Me.InnerControl.RemoveItem(iVal)
+                    If Not bCancel Then
+                        Me.ZalleviaSubTypeBase.RemoveAt(iVal - 1)
+                        Me.InnerControl.RemoveItem(iVal)
 
-                    'fire off event to let controls that are built around this one fire
-                    'after the actual deletion of the record occurs as a matter of cleanup
-                    RaiseEvent AfterDelete(iVal - 1)
+                        'fire off event to let controls that are built around this one fire
+                        'after the actual deletion of the record occurs as a matter of cleanup
+                        RaiseEvent AfterDelete(iVal - 1)
+                    End If
                 Next
             Finally
                 Me.InnerControl.Redraw = True
@@ -1451,15 +1463,13 @@ Public Class ZalleviaSubType
     End Sub
 
     ''' <summary>
-    ''' The grid's own row delete is cancelled unless DoDelete went ahead. DoDelete removes the rows
-    ''' itself.
+    ''' The grid's own row delete is always cancelled. DoDelete removes the rows itself.
     ''' </summary>
     Private Sub flexSubType_BeforeDeleteRow(ByVal sender As System.Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles flexSubType.BeforeDeleteRow
         If Me.Enabled Then
-            e.Cancel = Not Me.DoDelete(True)
-        Else
-            e.Cancel = True
+            Me.DoDelete(True)
         End If
+        e.Cancel = True
     End Sub
 
     Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
@@ -1749,8 +1759,8 @@ Public Class ZalleviaSubType
             End If
             ' Assigning Checked raises CheckStateChanged when the value changes, and that event
             ' comes back through ToggleInPlaceEdit.
-            Me.tbarButtonInPlaceEdit.Checked = IIf(bMode = ZalleviaSubType.STInPlaceEditMode.AllowEditMode, True, False)
-            If bMode = ZalleviaSubType.STInPlaceEditMode.AllowEditMode Then
+            Me.tbarButtonInPlaceEdit.Checked = IIf(Me.m_bInPlaceEditMode = ZalleviaSubType.STInPlaceEditMode.AllowEditMode, True, False)
+            If Me.m_bInPlaceEditMode = ZalleviaSubType.STInPlaceEditMode.AllowEditMode Then
                 Me.tbarButtonInPlaceEdit.Checked = True
                 With Me.flexSubType
                     ' Cell selection, with Tab moving across and out of the grid and Enter moving
@@ -1835,12 +1845,16 @@ Public Class ZalleviaSubType
                         ' maps to record N-1.
                         Me.ZalleviaSubTypeBase.Item(iRow - 1).SetValue(pd.Field, pd.NewValue)
                     Next
-                    ' The queue is cleared only after every change has been applied.
                     Me.PendingChanges.Clear()
                     Cursor.Current = Cursors.Default
                 End If
             End If
-        Catch
+        Catch ex As Exception
+            ' A change that cannot be set is reported, and the row's queue is dropped so that
+            ' it is not applied to another row.
+            Me.PendingChanges.Clear()
+            Cursor.Current = Cursors.Default
+            ExceptionManager.PublishAndDisplayException(Me, ex)
         Finally
         End Try
     End Sub
