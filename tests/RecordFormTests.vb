@@ -232,6 +232,10 @@ Public Class RecordFormTests
             copy.Value = "Other"
             DC(form).TransferDataToObject(False)
             Assert.Equal("Northwind Traders", DC(form).EntityObject.GetValue("Name"))
+            DC(form).Config(m_App.UserCredentials, "Companies|OPEN:1")
+            Assert.Same(name, DC(form).BoundControls("Name"))
+            copy.DataControl = Nothing
+            Assert.Same(name, DC(form).BoundControls("Name"))
         End Using
     End Sub
 

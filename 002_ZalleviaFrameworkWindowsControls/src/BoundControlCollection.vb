@@ -46,8 +46,8 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
     End Sub
 
     ''' <summary>
-    ''' Rebuilds only the field map from the list; Hashtable.Add throws if two listed controls share
-    ''' a DataField, so fields must be unique here.
+    ''' Rebuilds only the field map from the list; as in Add, the first listed control of a DataField
+    ''' keeps the lookup, and controls with an empty DataField get none.
     ''' </summary>
     Friend Sub LoadDataFields()
         'Call this after Deserialization 
@@ -60,7 +60,9 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
             'we may have to check for the DataField property to be non-null,
             'depending on the type implemeting IZalleviaDataFieldControlBase for the DataField property
             If Not List.Item(i).GetType.GetInterface("IZalleviaDataFieldControlBase") Is Nothing Then
-                If Not CType(List.Item(i), IZalleviaDataFieldControlBase).DataField Is Nothing Then
+                If Not CType(List.Item(i), IZalleviaDataFieldControlBase).DataField Is Nothing _
+                AndAlso CType(List.Item(i), IZalleviaDataFieldControlBase).DataField.Length > 0 _
+                AndAlso m_oHashTable.Item(CType(List.Item(i), IZalleviaDataFieldControlBase).DataField) Is Nothing Then
                     m_oHashTable.Add(CType(List.Item(i), IZalleviaDataFieldControlBase).DataField, List.Item(i))
                 End If
             End If
@@ -103,7 +105,8 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
                 'we may have to check for the DataField property to be non-null,
                 'therefore we add specific handling here to check for that condition.
                 If Not CType(value, IZalleviaDataFieldControlBase).DataField Is Nothing _
-                AndAlso CType(value, IZalleviaDataFieldControlBase).DataField.Length > 0 Then
+                AndAlso CType(value, IZalleviaDataFieldControlBase).DataField.Length > 0 _
+                AndAlso m_oHashTable.Item(CType(value, IZalleviaDataFieldControlBase).DataField) Is value Then
                     m_oHashTable.Remove(CType(value, IZalleviaDataFieldControlBase).DataField)
                 End If
             End If

@@ -184,14 +184,16 @@ Public Class ZalleviaControlBase
 
     ' TextChanged, Validated, Validating, VisibleChanged
     Private Sub m_oInternalControl_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_oInternalControl.TextChanged
-        If Not (m_oFormTemplateContext Is Nothing) AndAlso Not (m_oFormTemplateContext.Properties Is Nothing) Then
+        If Not (m_oFormTemplateContext Is Nothing) AndAlso Not (m_oFormTemplateContext.Properties Is Nothing) _
+            AndAlso Not (m_oFormTemplateContext.GE Is Nothing) Then
             Dim oProp As Object = m_oFormTemplateContext.Properties.GetProperty("FieldName")
             If Not (oProp Is Nothing) Then
                 Dim oVal As Object = m_oFormTemplateContext.GE.GetValue(oProp.ToString)
             End If
         End If
-        ' This event is raised whether or not a form context is present.
+        ' These events are raised whether or not a form context is present.
         RaiseEvent TextChanged(Me, e)
+        RaiseEvent ZalleviaControlBaseTextChanged(Me, e)
     End Sub
 
     Private Sub m_oInternalControl_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_oInternalControl.Validated

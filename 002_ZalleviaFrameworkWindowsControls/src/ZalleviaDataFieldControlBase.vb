@@ -329,10 +329,7 @@ Public Class ZalleviaDataFieldControlBase
 		If CStr(props.GetProperty("RunMode")) <> "" Then
 			'Examine the 'RunMode' property value
 			Select Case CStr(props.GetProperty("RunMode"))
-				' These cases compare "NewOnly" and "SavedOnly" without a space, while
-				' DoFormComponentConfigRunMode compares "New Only" and "Saved Only". A given
-				' RunMode string therefore matches in only one of the two methods.
-				Case "NewOnly"
+				Case "New Only"
 					'RunMode = NewOnly 
 					If Me.FormTemplateContext.GE.RecordID <= 0 Then
 						'Record ID<=0 means the new record is being added
@@ -343,11 +340,11 @@ Public Class ZalleviaDataFieldControlBase
 						' On a saved record the control is disabled. It is also hidden only
 						' when DisabledBehavior is "Hide".
 						Me.InternalControl.Enabled = False
-						If CStr(props("DisabledBehavior").ToString) = "Hide" Then
+						If CStr(props("DisabledBehavior")) = "Hide" Then
 							Me.InternalControl.Visible = False
 						End If
 					End If
-				Case "SavedOnly"
+				Case "Saved Only"
 					'RunMode = SavedOnly 
 					If Me.FormTemplateContext.GE.RecordID > 0 Then
 						'Record ID>0 means Saved record is being edited
@@ -355,7 +352,7 @@ Public Class ZalleviaDataFieldControlBase
 						Me.InternalControl.Enabled = Me.m_bEdit
 					Else
 						Me.InternalControl.Enabled = False
-						If CStr(props("DisabledBehavior").ToString) = "Hide" Then
+						If CStr(props("DisabledBehavior")) = "Hide" Then
 							Me.InternalControl.Visible = False
 						End If
 					End If
@@ -695,7 +692,7 @@ Public Class ZalleviaDataFieldControlBase
 
                        ' When the description is empty or only repeats the label, a generic
                        ' message naming the entity is shown instead.
-                       If HelpText.Trim.Length = 0 OrElse String.Compare(Label.Text, HelpText, True) = 0 Then
+                       If HelpText Is Nothing OrElse HelpText.Trim.Length = 0 OrElse String.Compare(Label.Text, HelpText, True) = 0 Then
                            HelpText = "No specific help is available for this field. Click on the link below to open the help topic for '" & m_oFormTemplateContext.GE.EntityDisplayNameWCulture & "'."
 
                        End If
