@@ -54,6 +54,19 @@ Public Class FieldControlTests
     Public Sub TextBoxSavesTypedTextFormatsMoneyInTheRecordsCurrencyAndTakesItsLengthFromTheColumn()
         Dim name As ZalleviaTextBox = Field("Name")
         Dim credit As ZalleviaTextBox = Field("CreditLimit")
+        Dim copy As ZalleviaTextBox = Field("Name", "DisableGEDataTransfer", "1")
+        Dim changes As Integer = 0
+        AddHandler CType(name, IZalleviaControlBase).TextChanged, Sub(sender, e) changes += 1
+        copy.FormTemplateContext.GE = Nothing
+        copy.txtInner.Text = "Ann"
+        Assert.Equal("Ann", copy.Value)
+        Dim fresh As ZalleviaGenericEntityBase = m_App.GetEntityObject("Contacts", 0)
+        Dim newOnly As ZalleviaTextBox = Host(New ZalleviaTextBox, fresh, "FieldName", "Name", "RunMode", "New Only")
+        Assert.True(newOnly.txtInner.Enabled)
+        newOnly.txtInner.Text = "Bo Berg"
+        Assert.True(fresh.Save(True))
+        newOnly.Refresh()
+        Assert.False(newOnly.txtInner.Enabled)
         Assert.Equal(100, name.MaxLength)
         Assert.Equal("$5,000.00", credit.Value)
         m_Contact.SetValue("CurrencyTypeID", 2)
@@ -61,6 +74,7 @@ Public Class FieldControlTests
         credit.FormatString = "#,##0"
         Assert.Equal("5,000", credit.Value)
         name.txtInner.Text = "Ann Jones"
+        Assert.Equal(1, changes)
         name.TransferDataToObject(False)
         credit.TransferDataToObject(False)
         Assert.Equal("Ann Jones", m_Contact.GetValue("Name"))
@@ -133,6 +147,11 @@ Public Class FieldControlTests
         Dim category As ZalleviaComboBox = Host(New ZalleviaComboBox, m_App.GetEntityObject("Documents", 1), "FieldName", "Category")
         Assert.Equal({"", "Letter", "Contract", "Invoice", "Memo"}, Enumerable.Range(0, category.Count).Select(Function(i) category.Item(i).ToString()))
         Assert.Equal("Letter", category.Value)
+        Call New DataAction(m_App.UserCredentials).ExecuteNonQuery("UPDATE EntityFields SET IsRequired = 1 WHERE ID = 14008")
+        TestDatabase.Reopen()
+        Dim document As ZalleviaGenericEntityBase = New ZalleviaApplication(m_App.UserCredentials).GetEntityObject("Documents", 0)
+        Dim newCategory As ZalleviaComboBox = Host(New ZalleviaComboBox, document, "FieldName", "Category", "DisplayMember", "Description", "ValueMember", "Value")
+        Assert.Equal("Letter", newCategory.Value)
     End Sub
 
     <Fact>
@@ -146,6 +165,9 @@ Public Class FieldControlTests
         company.TransferDataToObject(False)
         Assert.Equal(2, m_Contact.GetValue("CompanyID"))
         Assert.Equal("Contoso Ltd", m_Contact.GetValue("CompanyID_Name"))
+        Dim contact As New ZalleviaDataComboBox With {.AllowBlank = True}
+        Host(contact, m_App.GetEntityObject("Contact Phones", 1), "FieldName", "ContactID", "DisplaySQL", "SELECT ID, Name, Birthday FROM Contacts", "DisplayField", "Name", "ValueField", "ID")
+        Assert.Equal("", contact.ucCombo.Rows(0).Cells("Name").Text)
     End Sub
 
     <Fact>

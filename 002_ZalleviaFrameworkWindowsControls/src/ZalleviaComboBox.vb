@@ -675,7 +675,7 @@ Partial Public Class ZalleviaComboBox
                     FormTemplateContext.GE.Fields(DataField).IsRequired = True Then
 
                 If Me.cmbBox.Items.Count > 0 Then
-                    Me.Value = Me.cmbBox.Items(0)
+                    Me.cmbBox.SelectedIndex = 0
                 End If
             End If
 

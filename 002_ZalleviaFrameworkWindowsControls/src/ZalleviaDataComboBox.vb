@@ -322,11 +322,15 @@ Public Property LabelAutoSize() As Boolean
                 If Not (DisableGeDataTransfer) AndAlso DataField.Length > 0 AndAlso IsNumeric(FormTemplateContext.GE.Fields(DataField).DefaultValue) AndAlso CLng(FormTemplateContext.GE.Fields(DataField).DefaultValue) <= Nothing AndAlso String.Compare(dtLookup.Columns(i).ColumnName, ValueMember, True) = 0 Then
                     drBlank(i) = FormTemplateContext.GE.Fields(DataField).DefaultValue
                 ElseIf IsDBNull(dtLookup.Columns(i).DefaultValue) Then
-                    ' Assigning "" fails on numeric columns, and those fall back to 0.
+                    ' Assigning "" fails on numeric columns, and those fall back to 0. Columns that
+                    ' take neither (dates, GUIDs) keep the new row's DBNull.
                     Try
                         drBlank(i) = "" 'target strings
                     Catch
-                        drBlank(i) = 0 'target numeric fields
+                        Try
+                            drBlank(i) = 0 'target numeric fields
+                        Catch
+                        End Try
                     End Try
                 Else
                     drBlank(i) = dtLookup.Columns(i).DefaultValue
@@ -577,8 +581,9 @@ Public Property LabelAutoSize() As Boolean
 
     End Sub
     ''' <summary>
-    ''' Keeps a name-to-index Hashtable beside the list. List.Add returns the new index, and a
-    ''' duplicate name makes Hashtable.Add throw before the item is added.
+    ''' Keeps a name-to-index Hashtable beside the list. The new index is the list's count, and a
+    ''' duplicate name makes Hashtable.Add throw before the item is added. A removal moves the
+    ''' later names' indices down by one.
     ''' </summary>
     Public NotInheritable Class SortColumnCollection
         Inherits System.Collections.CollectionBase
@@ -600,7 +605,8 @@ Public Property LabelAutoSize() As Boolean
 
         Public Sub Add(ByVal SortColumn As SortColumn)
 
-            m_oHashTable.Add(SortColumn.Name, List.Add(SortColumn))
+            m_oHashTable.Add(SortColumn.Name, List.Count)
+            List.Add(SortColumn)
 
         End Sub
         Public Sub Remove(ByVal SortColumn As SortColumn)
@@ -615,6 +621,12 @@ Public Property LabelAutoSize() As Boolean
         Public Sub Clear()
             m_oHashTable.Clear()
             MyBase.Clear()
+        End Sub
+        Protected Overrides Sub OnRemoveComplete(ByVal index As Integer, ByVal value As Object)
+            Dim sName As Object
+            For Each sName In New ArrayList(m_oHashTable.Keys)
+                If CType(m_oHashTable(sName), Integer) > index Then m_oHashTable(sName) = CType(m_oHashTable(sName), Integer) - 1
+            Next
         End Sub
         Public ReadOnly Property Current() As Object Implements System.Collections.IEnumerator.Current
             Get

@@ -626,6 +626,7 @@ Partial Public Class ZalleviaTextBox
                     ' chosen date.
                     Value = frmSelectDate.ShortDate
                 End If
+                frmSelectDate.Dispose()
             Case ExtendedType.RepositoryObject
                 Dim sID As String
                 If Value Is Nothing Then
