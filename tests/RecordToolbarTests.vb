@@ -186,6 +186,10 @@ Public Class RecordToolbarTests
         m_Name.Value = "Ann Jones"
         Answering(Sub() Click("CLOSE"), "Cancel")
         Assert.True(m_Form.Visible)
+        Dim refuse As IDataControl.BeforeSaveEventHandler = Sub(ByRef Cancel As Boolean) Throw New InvalidOperationException("Refused")
+        AddHandler m_DC.BeforeSave, refuse
+        Assert.Throws(Of InvalidOperationException)(Sub() Answering(Sub() Click("CLOSE"), "Yes"))
+        RemoveHandler m_DC.BeforeSave, refuse
         Answering(Sub() Click("CLOSE"), "Yes")
         Assert.StartsWith("Contact Record 1 - Save Changes?: This record has changed", m_Dialogs(0))
         Assert.Equal("Ann Jones", ContactName(1))
@@ -281,6 +285,22 @@ Public Class RecordToolbarTests
                 f.Controls.Add(dc)
                 dc.Config(New UserCredentials With {.ZalleviaUserID = user, .CultureID = 1033, .EntitiesDatabase = "Zallevia"}, "Contacts|OPEN:1")
                 Assert.Equal(If(user = 1, "HELP", "SAVE"), dc.tbarMain.Toolbars(0).Tools(0).Key)
+            End Using
+        Next
+        ' A Spanish user's layout holds non-ASCII captions ("Mostrar cambios desde el último guardado").
+        Dim spanish As New UserCredentials With {.ZalleviaUserID = 2, .CultureID = 3082, .EntitiesDatabase = "Zallevia"}
+        For Each reopen As Boolean In {False, True}
+            Using f As New Form, dc As New ZalleviaDataControl
+                f.Controls.Add(dc)
+                dc.Config(spanish, "Contacts|OPEN:1")
+                f.Show()
+                If reopen Then
+                    Assert.Equal("HELP", dc.tbarMain.Toolbars(0).Tools(0).Key)
+                Else
+                    dc.tbarMain.Toolbars(0).Tools.Remove("HELP")
+                    dc.tbarMain.Toolbars(0).Tools.Insert(0, New ButtonTool("HELP"))
+                    Click(dc, "CLOSE")
+                End If
             End Using
         Next
     End Sub

@@ -77,35 +77,39 @@ Partial Public Class ZalleviaDataControl
         ' close request.
         If Not m_bInside Then
             m_bInside = True
-            RaiseEvent BeforeClose(bCancel)
-            If Not bCancel Then
+            ' Cleared in Finally, so a close that throws does not block every later close.
+            Try
+                RaiseEvent BeforeClose(bCancel)
+                If Not bCancel Then
 
-                ' With Check False the save prompt is skipped, so pending changes are neither
-                ' offered for saving nor kept.
-                If Check Then
-                    If OKToHide() Then
-                        ' Held True while the form closes, so any OKToHide call made during the
-                        ' close returns True at once instead of prompting a second time.
+                    ' With Check False the save prompt is skipped, so pending changes are neither
+                    ' offered for saving nor kept.
+                    If Check Then
+                        If OKToHide() Then
+                            ' Held True while the form closes, so any OKToHide call made during the
+                            ' close returns True at once instead of prompting a second time.
+                            m_bInOkToHide = True
+                            DoInnerClose()
+                            m_bInOkToHide = False
+                        Else
+                            bCancel = True
+                        End If
+                    Else
+                        ' Let the cancel happen for unloading
                         m_bInOkToHide = True
                         DoInnerClose()
                         m_bInOkToHide = False
-                    Else
-                        bCancel = True
                     End If
-                Else
-                    ' Let the cancel happen for unloading
-                    m_bInOkToHide = True
-                    DoInnerClose()
-                    m_bInOkToHide = False
-                End If
 
-                ' AfterClose is raised only when neither BeforeClose nor the save prompt
-                ' cancelled.
-                If Not bCancel Then
-                    RaiseEvent AfterClose()
+                    ' AfterClose is raised only when neither BeforeClose nor the save prompt
+                    ' cancelled.
+                    If Not bCancel Then
+                        RaiseEvent AfterClose()
+                    End If
                 End If
-            End If
-            m_bInside = False
+            Finally
+                m_bInside = False
+            End Try
 
         End If
         Return Not bCancel
@@ -207,6 +211,7 @@ Partial Public Class ZalleviaDataControl
                                 bOK = Save()
 
                             Catch ex As Exception
+                                m_bInOkToHide = False
                                 Throw
 
                             End Try

@@ -551,8 +551,8 @@ Partial Public Class ZalleviaDataControl
         If ShowLine Then
             ' With the fixed height of 28, the two lines fall at y = 25 and y = 27, giving a
             ' two-tone separator along the bottom edge.
-            e.Graphics.DrawLine(New Pen(SystemColors.InactiveCaption, 1), New Point(0, Me.Height - 3), New Point(Me.Width, Me.Height - 3))
-            e.Graphics.DrawLine(New Pen(SystemColors.Window, 1), New Point(0, Me.Height - 1), New Point(Me.Width, Me.Height - 1))
+            e.Graphics.DrawLine(SystemPens.InactiveCaption, New Point(0, Me.Height - 3), New Point(Me.Width, Me.Height - 3))
+            e.Graphics.DrawLine(SystemPens.Window, New Point(0, Me.Height - 1), New Point(Me.Width, Me.Height - 1))
         End If
     End Sub
     'FORM RESIZING

@@ -450,10 +450,10 @@ Partial Public Class ZalleviaDataControl
             ' The cursor is set to Default while the dialog is up, then restored.
             OrigCursor = System.Windows.Forms.Cursor.Current
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
-            Me.InnerNewFromTemplate()
+            bRet = Me.InnerNewFromTemplate()
             System.Windows.Forms.Cursor.Current = OrigCursor
         ElseIf Me.m_lDefaultRecordTemplateID > 0 Then
-            DoLoadTemplate(Me.m_lDefaultRecordTemplateID)
+            bRet = DoLoadTemplate(Me.m_lDefaultRecordTemplateID)
         End If
 
         Return bRet

@@ -60,11 +60,11 @@ Partial Public Class ZalleviaDataControl
             Dim i As Integer
 
             If (sToolBarConfig <> String.Empty) Then
-                For i = 0 To sToolBarConfig.Length - 1
-                    ' Each character is written as a single byte via its Asc code. A code
-                    ' outside 0–255 makes Convert.ToByte throw, which is published, and the
-                    ' designer layout stays in place.
-                    ms.WriteByte(Convert.ToByte(Asc(sToolBarConfig.Chars(i))))
+                ' The layout is written back as the UTF-8 bytes that SaveUserToolBarConfig
+                ' decoded it from, so non-ASCII text such as localized captions survives.
+                Dim abConfig As Byte() = Encoding.UTF8.GetBytes(sToolBarConfig)
+                For i = 0 To abConfig.Length - 1
+                    ms.WriteByte(abConfig(i))
                 Next
                 If ms.Capacity > 0 Then
                     ' The stream is rewound after writing, or LoadFromXml would start reading
@@ -104,7 +104,7 @@ Partial Public Class ZalleviaDataControl
         Catch ex As Exception
             ExceptionManager.Publish(ex)
         Finally
-            sr.Close()
+            If Not sr Is Nothing Then sr.Close()
             ms.Close()
         End Try
     End Function

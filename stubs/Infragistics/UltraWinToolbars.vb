@@ -483,10 +483,10 @@ Namespace Infragistics.Win.UltraWinToolbars
 
         ''' <summary>
         ''' Writes the root tools' shared state and each toolbar's tool instances (order, grouping, visibility) as XML,
-        ''' in ASCII (other characters as character references).
+        ''' in UTF-8, as the toolbars manager does.
         ''' </summary>
         Public Sub SaveAsXml(ByVal stream As Stream, ByVal saveUserCustomizations As Boolean)
-            Using w As XmlWriter = XmlWriter.Create(stream, New XmlWriterSettings() With {.Encoding = Encoding.ASCII, .CloseOutput = False})
+            Using w As XmlWriter = XmlWriter.Create(stream, New XmlWriterSettings() With {.Encoding = Encoding.UTF8, .CloseOutput = False})
                 w.WriteStartElement("ToolbarsManager")
                 For Each t As ToolBase In Tools
                     w.WriteStartElement("Tool")
