@@ -128,6 +128,19 @@ Public Class ToolbarDialogsTests
                     Sub(f) f.Close())
         Assert.Equal({1, 2, 5}, Query("SELECT ListID FROM ListDetails WHERE EntityID = 4 AND RecordID = 1 ORDER BY ListID").Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(0))))
         Assert.Equal("Ann Smith", Query("SELECT RecordName FROM ListDetails WHERE ListID = 2").Rows(0)(0))
+        ' Sorted by name, the first row shown is Top suppliers (3): ticking it and unticking Newsletter adds list 3.
+        WithDialogs(Sub() Click("ADD_TO_LIST"),
+                    Sub(f)
+                        Dim grid As DataGridView = CType(f, frmMultipleSelectList).ugLists
+                        grid.Sort(grid.Columns("Name"), System.ComponentModel.ListSortDirection.Descending)
+                        For Each r As Integer In {0, 2}
+                            Dim row As DataRowView = CType(grid.Rows(r).DataBoundItem, DataRowView)
+                            row("Select") = Not CBool(row("Select"))
+                        Next
+                        CType(f, frmMultipleSelectList).cmdOK.PerformClick()
+                    End Sub,
+                    Sub(f) f.Close())
+        Assert.Equal({1, 2, 3, 5}, Query("SELECT ListID FROM ListDetails WHERE EntityID = 4 AND RecordID = 1 ORDER BY ListID").Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(0))))
     End Sub
 
     <Fact>

@@ -44,9 +44,10 @@ Public Class SaveAsPendingDialog
         m_bIsOK = False
     End Sub
 
-    Private Sub SaveAsPendingDialog_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+    Private Sub SaveAsPendingDialog_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
         ' only reload the list if we havent loaded before
-        SetupForm(Not m_bIsLoaded)
+        ' VisibleChanged comes on every showing, where Shown may come only on the first.
+        If Me.Visible Then SetupForm(Not m_bIsLoaded)
     End Sub
     Private Sub LoadPCTypes()
         Me.m_bIsLoaded = True

@@ -41,7 +41,7 @@ Public NotInheritable Class SelMultLists
     End Sub
 
     ''' <summary>
-    ''' The prefix is "&lt;Lists database&gt;.dbo.spCreateListDetail ". The database name is
+    ''' The prefix is "EXEC &lt;Lists database&gt;.dbo.spCreateListDetail ". The database name is
     ''' looked up on every call, so it follows the current connection.
     ''' </summary>
     Private Function AddMultListsToMultRecords(
@@ -61,15 +61,17 @@ Public NotInheritable Class SelMultLists
         'Get the lists databases name for the current data connection
         sTmp = m_Application.GetEntityBaseDatabase("Lists")
         'define the statement
-        sSql = sTmp + ".dbo.spCreateListDetail "
+        sSql = "EXEC " + sTmp + ".dbo.spCreateListDetail "
         Return ModifyMultLists(lEntityID, arRecords, arLists, sSql)
     End Function
 
     ''' <summary>
-    ''' Appends into the StringBuilder the caller passes in. If either ArrayList is empty,
-    ''' nothing is appended.
+    ''' Appends into the StringBuilder the caller passes in, one statement a line. If either
+    ''' ArrayList is empty, nothing is appended and False is returned.
     ''' </summary>
     Private Function IterateOutSQL( _
+                        ByVal lEntityID As Long, _
+                        ByVal sSql As String, _
                         ByVal arRecords As ArrayList, _
                         ByVal arLists As ArrayList, _
                         ByVal sBuildString As System.Text.StringBuilder) As Boolean
@@ -78,7 +80,7 @@ Public NotInheritable Class SelMultLists
         '/           in arRecords into arLists which is a multi value collection
         '/           of list ids.
         '/
-        Dim i As Integer, x As Integer, sTmp As String, sSql As String, lEntityID As Long
+        Dim i As Integer, x As Integer, sTmp As String
 
         ' Records form the outer loop and lists the inner loop. For example, 3 records and 2
         ' lists give 6 pieces, ordered record by record.
@@ -89,9 +91,10 @@ Public NotInheritable Class SelMultLists
                     ",@EntityID=" & CStr(lEntityID) & ",@RecordID=" & CStr(arRecords.Item(i))
 
                 'append it
-                sBuildString.Append(sTmp)
+                sBuildString.Append(sTmp & ControlChars.NewLine)
             Next
         Next
+        Return sBuildString.Length > 0
 
     End Function
 
@@ -121,7 +124,7 @@ Public NotInheritable Class SelMultLists
         sTmp = New System.Text.StringBuilder()
 
         'get the string returned
-        If IterateOutSQL(arRecords, arLists, sTmp) Then
+        If IterateOutSQL(lEntityID, sPrefix, arRecords, arLists, sTmp) Then
             'execute the sql
             Try
                 ' All the pieces run as one batch in a single call, not one call per record
@@ -232,8 +235,10 @@ Public NotInheritable Class SelMultLists
                 ' Each key is stored as Int64, which is the type GetSelectedItem reads back.
                 m_arSelected.Add(lKey)
             Next
+            form.Dispose()
             Return True
         Else
+            form.Dispose()
             Return False
         End If
     End Function

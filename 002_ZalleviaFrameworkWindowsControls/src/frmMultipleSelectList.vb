@@ -301,10 +301,10 @@ Friend Class frmMultipleSelectList
         ' the same IDs twice.
         Me.m_arSelected.Clear()
         For iRow = 0 To udLists.Rows.Count - 1
-            ' The tick comes from the grid row, and the ID comes from the data source row at
-            ' the same index. This relies on the two row orders matching.
+            ' The tick and the ID both come from the grid row, so they stay paired when the
+            ' grid is sorted.
             If CBool(ugLists.Rows(iRow).Cells("Select").Value) Then
-                Me.m_arSelected.Add(CLng(udLists.Rows(iRow).Item("ListID")))
+                Me.m_arSelected.Add(CLng(ugLists.Rows(iRow).Cells("ListID").Value))
             End If
         Next
         Return (True)

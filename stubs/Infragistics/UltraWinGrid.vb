@@ -409,8 +409,8 @@ Namespace Infragistics.Win.UltraWinGrid
     End Class
 
     ''' <summary>
-    ''' A grid over the table of an UltraDataSource (or a DataTable), in data order; the first band's columns give the
-    ''' headers and widths.
+    ''' A grid over the table of an UltraDataSource (or a DataTable), in data order until the user sorts it by a column
+    ''' header; the first band's columns give the headers and widths.
     ''' </summary>
     Public Class UltraGrid
         Inherits DataGridView
@@ -455,7 +455,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Private Sub ApplyLayout()
             For Each c As DataGridViewColumn In Columns
-                c.SortMode = DataGridViewColumnSortMode.NotSortable
+                c.SortMode = DataGridViewColumnSortMode.Automatic
                 If TypeOf c Is DataGridViewCheckBoxColumn Then c.ReadOnly = True
                 If DisplayLayout.Bands.Count = 0 OrElse Not DisplayLayout.Bands(0).Columns.Contains(c.DataPropertyName) Then Continue For
                 Dim uc As UltraGridColumn = DisplayLayout.Bands(0).Columns(c.DataPropertyName)
