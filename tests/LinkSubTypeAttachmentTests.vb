@@ -85,6 +85,17 @@ Public Class LinkSubTypeAttachmentTests
         Assert.Equal("Northwind Ltd", link.txtLink.Text)
         link.TransferDataToObject(False)
         Assert.Equal("Northwind Ltd", ge.GetValue("CompanyID_Name"))
+
+        ' Leaving the box with the pointer over Clear looks the text up later, on the form's thread.
+        Press(link.txtLink, Keys.Delete)
+        link.txtLink.Text = "1"
+        Dim lookupThread As Integer = -1
+        AddHandler link.RecordIDChanged, Sub(s, o, n) lookupThread = Threading.Thread.CurrentThread.ManagedThreadId
+        CallPrivate(link.cmdClear, "OnMouseEnter", EventArgs.Empty)
+        CallPrivate(link.txtLink, "OnLeave", EventArgs.Empty)
+        ShowUntil(Function() link.RecordID = 1L)
+        Assert.Equal("Northwind Ltd", link.txtLink.Text)
+        Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, lookupThread)
     End Sub
 
     <Fact>

@@ -203,7 +203,7 @@ Public Class ZalleviaLinkBox
             Else
                 ' No entity name set at design time, get it using the ID.
                 m_sEntityName = MyApplication.GetEntityName(m_lEntityID)
-                If m_sEntityName Is Nothing AndAlso m_sEntityName.Length = 0 Then
+                If m_sEntityName Is Nothing OrElse m_sEntityName.Length = 0 Then
                     ' This shouldn't happen...
                     Throw New ZalleviaLinkBoxEntityNameDoesNotExist(Me.Name & " " & BoundControls.ExceptionResourceString.ResourceManager.GetString("ZalleviaLinkBoxEntityNameDoesNotExist"))
                 End If
@@ -1026,7 +1026,12 @@ Public Class ZalleviaLinkBox
     ' before the clear click, thereby making the clear pointless since we immediately look 
     ' up the text in the link and re-populate it with a link if found.
     Private Sub WaitForClearClick()
-        Threading.Thread.Sleep(100)
+        ' Only the wait runs on the worker thread; the check and the lookup run on the UI thread.
+        If Me.InvokeRequired Then
+            Threading.Thread.Sleep(100)
+            Me.Invoke(New MethodInvoker(AddressOf WaitForClearClick))
+            Return
+        End If
         If txtLink.Text.Length > 0 Then
             System.Diagnostics.Debug.WriteLine("WaitForClearClick")
             DoLookup()
@@ -1037,9 +1042,9 @@ Public Class ZalleviaLinkBox
         m_bTextBoxLeaveFired = True
         ' Issue #13104
         If m_bMouseOverClear Then
-            ' While the pointer is over the Clear button, the lookup is deferred to a worker
-            ' thread that waits 100 ms first. A Clear click that empties the text in that time
-            ' means no lookup runs, so the link is not filled in again.
+            ' While the pointer is over the Clear button, the lookup is deferred: a worker
+            ' thread waits 100 ms first, then hands it back to the UI thread. A Clear click that
+            ' empties the text in that time means no lookup runs, so the link is not filled in again.
             oThread = New Threading.Thread(AddressOf WaitForClearClick)
             oThread.Start()
             m_bTextBoxLeaveFired = False
@@ -1287,7 +1292,7 @@ Public Class ZalleviaLinkBox
                 Dim sRecordName As String = Convert.ToString(FormTemplateContext.GE.GetValue(sLinkField)).Trim
                 If sRecordName = "" Then
                     RecordID = CLng(FormTemplateContext.GE.GetValue(DataField))
-                    If String.Compare(RecordName, "ID", True) <> 0 Then
+                    If String.Compare(sLinkField, "ID", True) <> 0 Then
                         ' Don't pass the record name to a hidden ID field.
                         FormTemplateContext.GE.SetValue(sLinkField, RecordName)
                     End If
