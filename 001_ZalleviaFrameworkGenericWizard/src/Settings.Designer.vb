@@ -26,7 +26,7 @@ Namespace My
     Friend Module MySettingsProperty
         
         <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
-        Friend ReadOnly Property GetDefaultSettings() As Global.Zallevia.Framework.GenericWizard.Settings
+        Friend ReadOnly Property Settings() As Global.Zallevia.Framework.GenericWizard.Settings
             Get
                 Return Global.Zallevia.Framework.GenericWizard.Settings.Default
             End Get

@@ -73,7 +73,6 @@ Public Class WizardMetadataCache
             If nIndex > 0 Then
                 Dim lID As Long = -1
                 Dim nIndex2 As Integer = InStr(nIndex + 1, Body, ";")
-                Dim strDbName As String = Left(Body, nIndex - 1).Trim
                 Dim strTemp As String = Mid$(Body, nIndex + 1, nIndex2 - nIndex - 1)
                 If IsNumeric(strTemp) Then
                     lID = CLng(strTemp)

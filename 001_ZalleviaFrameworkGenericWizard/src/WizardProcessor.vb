@@ -276,7 +276,6 @@ Public Class WizardProcessor
         Dim bCancel As Boolean
         Dim GoToPage As WizardPage = Nothing
         Dim ProcessFlow As WizardPageProcessFlow
-        Dim ShortUserMsg As String
         Try
 
             GoToPage = Nothing
@@ -309,7 +308,6 @@ Public Class WizardProcessor
             ' page then only changes if the flow leaves ContinueToSpecifiedPage with a page code
             ' in its result.
             If Not ProcessFlow Is Nothing Then
-                ShortUserMsg = Nothing
                 Result = RunPageLevelProcessFlow(CurrentPage, ProcessFlow, GE, GoToPage, SelectedItems)
             Else
                 'no process flow, so run the wizard page's action code
