@@ -294,8 +294,7 @@ Public Class ZalleviaUnboundCodeEditor
     ''' </summary>
     Private Function GetDeclaredObjectIdentiferType(ByVal sIdentifier As String) As String
         With Document
-            Dim i As Int32 = 0
-            i += 1
+            Dim i As Int32 = 1
             Do While i < .Tokens.Count
                 If Not .Tokens(i).IsWhitespace Then
                     Select Case .Tokens(i).Key
@@ -303,8 +302,8 @@ Public Class ZalleviaUnboundCodeEditor
                             If (String.Compare(.GetTokenText(.Tokens(i)).Trim(), sIdentifier.Trim(), True) = 0) Then
                                 Dim iCount As Integer = 0
                                 Dim bFoundAsToken As Boolean = False
-                                Dim sType As String
-                                Dim sItemFullName As String
+                                Dim sPunctuation As String
+                                Dim sTypeName As String
                                 i += 1
                                 ' At most three whitespace tokens are read after the identifier,
                                 ' so As and the type name must follow it closely. A result needs
@@ -321,14 +320,14 @@ Public Class ZalleviaUnboundCodeEditor
                                                     ' seen.
                                                     GoTo ExitLoops ' break out of loop
                                                 Case "PunctuationToken"
-                                                    sType = .GetTokenText(.Tokens(i)).Trim
-                                                    If (sType = "," OrElse sType = ";" OrElse sType = ":" OrElse sType = "'") Then
+                                                    sPunctuation = .GetTokenText(.Tokens(i)).Trim
+                                                    If (sPunctuation = "," OrElse sPunctuation = ";" OrElse sPunctuation = ":" OrElse sPunctuation = "'") Then
                                                         GoTo ExitLoops ' break out of loop
-                                                    ElseIf sType = "." Then
-                                                        sItemFullName = sItemFullName & .GetTokenText(.Tokens(i))
+                                                    ElseIf sPunctuation = "." Then
+                                                        sTypeName = sTypeName & .GetTokenText(.Tokens(i))
                                                     End If
                                                 Case Else
-                                                    sItemFullName = sItemFullName & .GetTokenText(.Tokens(i))
+                                                    sTypeName = sTypeName & .GetTokenText(.Tokens(i))
                                             End Select
                                         Else
                                             bFoundAsToken = True
@@ -338,7 +337,7 @@ Public Class ZalleviaUnboundCodeEditor
                                 Loop
 ExitLoops:
                                 If bFoundAsToken AndAlso iCount >= 1 Then
-                                    Return sItemFullName
+                                    Return sTypeName
                                 End If
                                 Return ""
                             End If
@@ -524,7 +523,6 @@ ExitLoops:
     End Sub
     Private Sub LoadStandardAssemblies()
         Dim sAssemblyName As String
-        Dim lowerAssemblyName As String
 
         ' Only those of the six framework assemblies already loaded into the AppDomain are added,
         ' keyed by their full display name.
@@ -536,8 +534,7 @@ ExitLoops:
             Else
                 sAssemblyName = ass.FullName.Trim()
             End If
-            lowerAssemblyName = sAssemblyName.ToLower()
-            Select Case lowerAssemblyName
+            Select Case sAssemblyName.ToLower()
                 Case "mscorlib", "system.windows.forms", "system", "system.drawing", "system.data", "system.xml"
                     m_oAssemblies.Add(ass.FullName, ass)
                 Case Else
@@ -797,11 +794,10 @@ ExitLoops:
     Private Function GetTypeMemberFlags() As IntelliPromptTypeMemberFlags
         ' Lists only members the type declares itself. GetTypeBindingFlags, used when resolving
         ' member types and descriptions, still finds inherited public members.
-        Return CType((IntelliPromptTypeMemberFlags.VisibleMask Or IntelliPromptTypeMemberFlags.HideSpecialMembers _
+        Return IntelliPromptTypeMemberFlags.VisibleMask Or IntelliPromptTypeMemberFlags.HideSpecialMembers _
                     Or IntelliPromptTypeMemberFlags.HideNonBrowsable Or IntelliPromptTypeMemberFlags.HideInheritedMembers _
                     Or IntelliPromptTypeMemberFlags.ShowMethods Or IntelliPromptTypeMemberFlags.ShowFields _
-                    Or IntelliPromptTypeMemberFlags.ShowProperties Or IntelliPromptTypeMemberFlags.ShowEnumMembers), _
-                    IntelliPromptTypeMemberFlags)
+                    Or IntelliPromptTypeMemberFlags.ShowProperties Or IntelliPromptTypeMemberFlags.ShowEnumMembers
     End Function
 
     Private Function MatchTypeName(ByVal sItemFullName As String, ByVal MemberList As IntelliPromptMemberList) As Boolean
