@@ -27,14 +27,13 @@ Public MustInherit Class ZalleviaSemanticDefaultParser
     ''' </summary>
     Public Overridable Function GetPropertyIntellipromptDescription(ByVal propInfo As PropertyInfo, ByVal Type As Type, ByVal sItem As String) As String
         Dim sReturn As String
-        Dim pi As PropertyInfo = propInfo
         sReturn = ""
         ' START USING PropertyDescriptor METHOD
-        Dim list As PropertyDescriptor = TypeDescriptor.GetProperties(Type)(sItem)
+        Dim descriptor As PropertyDescriptor = TypeDescriptor.GetProperties(Type)(sItem)
         ' The descriptor is Nothing when Type has no property named sItem, and the result then
         ' has only the name and type.
-        If Not list Is Nothing Then
-            Dim ac As AttributeCollection = list.Attributes
+        If Not descriptor Is Nothing Then
+            Dim ac As AttributeCollection = descriptor.Attributes
             If Not ac Is Nothing Then
                 Dim da As DescriptionAttribute
                 da = CType(ac(GetType(DescriptionAttribute)), DescriptionAttribute)
@@ -42,7 +41,7 @@ Public MustInherit Class ZalleviaSemanticDefaultParser
             End If
         End If
         ' END USING PropertyDescriptor METHOD
-        sReturn = "<b>" & sItem & "</b>" & GetKeywordXMLMarkup(True) & " As " & GetKeywordXMLMarkup(False) & pi.PropertyType.ToString() & _
+        sReturn = "<b>" & sItem & "</b>" & GetKeywordXMLMarkup(True) & " As " & GetKeywordXMLMarkup(False) & propInfo.PropertyType.ToString() & _
             IIf(sReturn.Length = 0, "", "<br/><br/>").ToString() & sReturn
         Return sReturn
     End Function
