@@ -211,7 +211,7 @@ Public Class CodeScriptComponent
         Dim oGE As Zallevia.Framework.BusinessLogic.GenericEntity.ZalleviaGenericEntityBase = oField.ParentGE
         ' Entity names are matched in lower case, but the generated name keeps the original
         ' casing.
-        Dim sEntity As String = CType(oGE.EntityName.ToLower(), String)
+        Dim sEntity As String = oGE.EntityName.ToLower()
         Dim sQual As String = ""
         'Create the sQual string based on genericentityname
         Select Case sEntity
@@ -237,7 +237,7 @@ Public Class CodeScriptComponent
     ''' <summary>
     ''' Errors are shown to the user rather than passed to the button strip.
     ''' </summary>
-    Private Sub VBScriptButtons_CopyData(ByVal Sender As Object, ByVal Data As String) Handles ScriptButtons.CopyData
+    Private Sub ScriptButtons_CopyData(ByVal Sender As Object, ByVal Data As String) Handles ScriptButtons.CopyData
         Try
             txtScript.CodeEditorControl.SelectedView.InsertText(Data)
         Catch ex As Exception
