@@ -50,7 +50,7 @@ Public Class ScriptButtons
             Return m_iScriptTypeID
         End Get
         Set(ByVal Value As Integer)
-            Dim gScriptType As ZalleviaGenericEntityBase
+            Dim gScriptTypeLanguage As ZalleviaGenericEntityBase
             m_iScriptTypeID = Value
             'create the current datarecord object
             Try
@@ -63,10 +63,10 @@ Public Class ScriptButtons
                     m_geScriptTypes = m_oApplication.GetEntityObject("Script Types", CLng(m_iScriptTypeID))
                     If Not m_geScriptTypes Is Nothing Then
                         ' if we have examples, make the examples button visible
-                        For Each gScriptType In m_geScriptTypes.SubTypes("ScriptTypeLanguages")
+                        For Each gScriptTypeLanguage In m_geScriptTypes.SubTypes("ScriptTypeLanguages")
                             ' Convert.ToString gives an empty string for a null value, so missing
                             ' example code counts as none.
-                            If (System.Convert.ToString(gScriptType.GetValue("examplecode")).Length > 0) Then
+                            If (System.Convert.ToString(gScriptTypeLanguage.GetValue("examplecode")).Length > 0) Then
                                 examples.Visible = True
                                 Exit For
                             End If
@@ -94,12 +94,12 @@ Public Class ScriptButtons
                     Exit Sub
                 Else
                     form = New InformationForm
-                    Dim sCT As String = e.Button.Tag.ToString.ToLower()
-                    If sCT = "objects" Then
+                    Dim sButtonTag As String = e.Button.Tag.ToString.ToLower()
+                    If sButtonTag = "objects" Then
                         form.ConfigForObjects(m_geScriptTypes)
-                    ElseIf sCT = "references" Then
+                    ElseIf sButtonTag = "references" Then
                         form.ConfigForReferences(m_geScriptTypes)
-                    ElseIf sCT = "examples" Then
+                    ElseIf sButtonTag = "examples" Then
                         form.ConfigForExamples(m_geScriptTypes)
                     End If
                     sData = form.GetData(Me.ParentForm)
