@@ -498,7 +498,6 @@ Partial Public Class ZalleviaDataControl
     Private Sub ShowReportWizard()
         Dim wiz As IReportWizard = Nothing
         Dim sql As String
-        Dim vWizardOutput As Object
 
         Try
             Dim oField As FieldAndParamName
@@ -510,7 +509,7 @@ Partial Public Class ZalleviaDataControl
             ' IReportWizard.
             wiz = CType(InstanceCreator.CreateInstance("ZalleviaReportWizard", "Zallevia.Framework.BusinessLogic.Reporting.ReportWizardForm"), IReportWizard)
             wiz.Config(m_oZalleviaApplication, -1, -1, sql, FormTemplateContext.GE.EntityID, "", IZalleviaDataAction.DSLCacheSetting.UseCache)
-            vWizardOutput = wiz.ShowDialog(Me)
+            wiz.ShowDialog(Me)
 
         Finally
             ' It is disposed in Finally, so it is released even when configuring or showing it
@@ -620,7 +619,6 @@ Partial Public Class ZalleviaDataControl
 
     End Sub
     Private Sub LoadObject(ByVal bReload As Boolean)
-        Dim sUserAnswer As String
 
         'qa 398
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
@@ -677,8 +675,6 @@ Partial Public Class ZalleviaDataControl
     End Sub
     Private Sub DoClone()
         Dim lID As Long
-        Dim sUserAnswer As String
-        Dim sMsg As String
         ' Cloning only fills a record that has not been saved yet. A saved record ignores the
         ' command.
         If (FormTemplateContext.GE.RecordID <= 0) Then
@@ -708,7 +704,6 @@ Partial Public Class ZalleviaDataControl
     ' Purpose: Deletes the current record
     '
     Private Sub DoDeleteRecord()
-        Dim id As Object
         Dim bCancel As Boolean
         Dim iDialogAnswer As MsgBoxResult
         Dim hCursor As Cursor
