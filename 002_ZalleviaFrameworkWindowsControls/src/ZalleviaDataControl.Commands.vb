@@ -133,7 +133,6 @@ Partial Public Class ZalleviaDataControl
         TransferDataToObject(cancel)
         If Not cancel Then
             If Not Me.FormTemplateContext.GE Is Nothing Then
-                sChanges = ""
                 sChanges = Me.FormTemplateContext.GE.RecordChangeString()
                 ' A Nothing change string is treated as empty, so the length checks below do
                 ' not fail.
@@ -257,10 +256,10 @@ Partial Public Class ZalleviaDataControl
         SMList = New ArrayList
         Me.PopulateListArray(SMList)
 
-        Dim slsl As SelMultLists
-        slsl = New SelMultLists(Me.m_oZalleviaApplication.UserCredentials)
+        Dim oSelMultLists As SelMultLists
+        oSelMultLists = New SelMultLists(Me.m_oZalleviaApplication.UserCredentials)
 
-        If slsl.SelectMultipleLists(Me.EntityName, SMList, "", -1, -1, True, True, True) = True Then
+        If oSelMultLists.SelectMultipleLists(Me.EntityName, SMList, "", -1, -1, True, True, True) = True Then
 
             Dim sSP As String = m_oZalleviaApplication.entity(EntityName).spAddToList
             ' A blank or whitespace-only entity procedure falls back to spCreateListDetail.
@@ -278,11 +277,11 @@ Partial Public Class ZalleviaDataControl
 
             Dim sb As New System.Text.StringBuilder
             Dim item As Integer
-            For item = 0 To slsl.SelectedList.Count - 1
+            For item = 0 To oSelMultLists.SelectedList.Count - 1
                 ' Lists that RecordInList finds in SMList, which PopulateListArray filled, get
                 ' no statement.
-                If RecordInList(slsl.SelectedList(item), SMList) = False Then
-                    sb.Append(String.Format(sTemplateStatement, CType(slsl.SelectedList(item), String)))
+                If RecordInList(oSelMultLists.SelectedList(item), SMList) = False Then
+                    sb.Append(String.Format(sTemplateStatement, CType(oSelMultLists.SelectedList(item), String)))
                 End If
             Next
 
