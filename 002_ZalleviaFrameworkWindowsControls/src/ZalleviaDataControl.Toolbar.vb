@@ -484,9 +484,8 @@ Partial Public Class ZalleviaDataControl
             ' Inside a GE or data-action transaction, no dialog is shown and e stays
             ' unhandled, so the raiser decides what to do.
             If sender.CurrentTransactionCount = 0 AndAlso Not m_oDataAction.InTransaction() Then
-                Dim result As MsgBoxResult = ZalleviaMessageBox.ShowMsgBox(e.Message, e.Style, e.Title)
                 ' The user's choice is returned to the raiser through e.Result.
-                e.Result = result
+                e.Result = ZalleviaMessageBox.ShowMsgBox(e.Message, e.Style, e.Title)
                 e.Handled = True
             End If
         End If
