@@ -500,9 +500,8 @@ Partial Public Class ZalleviaDataControl
 
         ' now see if the user wants to save the changes
         If PromptUser Then
-            ' AbortRetryIgnore (2) plus OkCancel (1) adds up to 3, which is YesNoCancel, so
-            ' with Question (32) the dialog offers Yes, No and Cancel.
-            Return MsgBox(sMessage, MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.OkCancel + MsgBoxStyle.Question, sTitle)
+            ' The dialog offers Yes, No and Cancel.
+            Return MsgBox(sMessage, MsgBoxStyle.YesNoCancel + MsgBoxStyle.Question, sTitle)
         Else
             ' Without prompting, this returns No with no dialog, the same result the caller
             ' would get if the user had clicked No.
