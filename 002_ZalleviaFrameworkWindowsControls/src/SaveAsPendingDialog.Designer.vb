@@ -22,10 +22,10 @@ Partial Class SaveAsPendingDialog
         Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel
         Me.OK_Button = New System.Windows.Forms.Button
         Me.Cancel_Button = New System.Windows.Forms.Button
-        Me.TextBox1 = New System.Windows.Forms.TextBox
-        Me.Label2 = New System.Windows.Forms.Label
+        Me.txtComments = New System.Windows.Forms.TextBox
+        Me.lblScheduledDate = New System.Windows.Forms.Label
         Me.dtpScheduledDate = New System.Windows.Forms.DateTimePicker
-        Me.Label3 = New System.Windows.Forms.Label
+        Me.lblComments = New System.Windows.Forms.Label
         Me.TableLayoutPanel1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -69,24 +69,24 @@ Partial Class SaveAsPendingDialog
         Me.Cancel_Button.TabIndex = 1
         Me.Cancel_Button.Text = "Cancel"
         '
-        'TextBox1
+        'txtComments
         '
-        Me.TextBox1.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.TextBox1.Location = New System.Drawing.Point(113, 132)
-        Me.TextBox1.Multiline = True
-        Me.TextBox1.Name = "TextBox1"
-        Me.TextBox1.Size = New System.Drawing.Size(186, 67)
-        Me.TextBox1.TabIndex = 21
+        Me.txtComments.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.txtComments.Location = New System.Drawing.Point(113, 132)
+        Me.txtComments.Multiline = True
+        Me.txtComments.Name = "txtComments"
+        Me.txtComments.Size = New System.Drawing.Size(186, 67)
+        Me.txtComments.TabIndex = 21
         '
-        'Label2
+        'lblScheduledDate
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label2.Location = New System.Drawing.Point(23, 10)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(78, 13)
-        Me.Label2.TabIndex = 20
-        Me.Label2.Text = "Scheduled Date"
+        Me.lblScheduledDate.AutoSize = True
+        Me.lblScheduledDate.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblScheduledDate.Location = New System.Drawing.Point(23, 10)
+        Me.lblScheduledDate.Name = "lblScheduledDate"
+        Me.lblScheduledDate.Size = New System.Drawing.Size(78, 13)
+        Me.lblScheduledDate.TabIndex = 20
+        Me.lblScheduledDate.Text = "Scheduled Date"
         '
         'dtpScheduledDate
         '
@@ -96,15 +96,15 @@ Partial Class SaveAsPendingDialog
         Me.dtpScheduledDate.Size = New System.Drawing.Size(188, 21)
         Me.dtpScheduledDate.TabIndex = 19
         '
-        'Label3
+        'lblComments
         '
-        Me.Label3.AutoSize = True
-        Me.Label3.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label3.Location = New System.Drawing.Point(48, 135)
-        Me.Label3.Name = "Label3"
-        Me.Label3.Size = New System.Drawing.Size(53, 13)
-        Me.Label3.TabIndex = 16
-        Me.Label3.Text = "Comments"
+        Me.lblComments.AutoSize = True
+        Me.lblComments.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblComments.Location = New System.Drawing.Point(48, 135)
+        Me.lblComments.Name = "lblComments"
+        Me.lblComments.Size = New System.Drawing.Size(53, 13)
+        Me.lblComments.TabIndex = 16
+        Me.lblComments.Text = "Comments"
         '
         'SaveAsPendingDialog
         '
@@ -113,10 +113,10 @@ Partial Class SaveAsPendingDialog
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.Cancel_Button
         Me.ClientSize = New System.Drawing.Size(305, 61)
-        Me.Controls.Add(Me.TextBox1)
-        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.txtComments)
+        Me.Controls.Add(Me.lblScheduledDate)
         Me.Controls.Add(Me.dtpScheduledDate)
-        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.lblComments)
         Me.Controls.Add(Me.TableLayoutPanel1)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
@@ -133,8 +133,8 @@ Partial Class SaveAsPendingDialog
     Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents OK_Button As System.Windows.Forms.Button
     Friend WithEvents Cancel_Button As System.Windows.Forms.Button
-    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
-    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents txtComments As System.Windows.Forms.TextBox
+    Friend WithEvents lblScheduledDate As System.Windows.Forms.Label
     Friend WithEvents dtpScheduledDate As System.Windows.Forms.DateTimePicker
-    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents lblComments As System.Windows.Forms.Label
 End Class

@@ -6,7 +6,6 @@ Public Class SaveAsPendingDialog
     ''' Always 1, since nothing in this class changes it.
     ''' </summary>
     Private m_lPendingChangeTypeID As Long = 1
-    Private m_Dictionary As New Dictionary(Of String, Long)
     Private m_bIsLoaded As Boolean = False
     Private m_bIsOK As Boolean = False
     ''' <summary>
