@@ -44,7 +44,7 @@ Partial Class FieldHelp
         Me.picBackground.Appearance = Appearance2
         Me.picBackground.BackColor = System.Drawing.SystemColors.GradientInactiveCaption
         Me.picBackground.BorderShadowColor = System.Drawing.Color.Empty
-        Me.picBackground.BorderStyle = CType(1, Infragistics.Win.UIElementBorderStyle)
+        Me.picBackground.BorderStyle = Infragistics.Win.UIElementBorderStyle.None
         Me.picBackground.Location = New System.Drawing.Point(2, 2)
         Me.picBackground.Name = "picBackground"
         Me.picBackground.Size = New System.Drawing.Size(276, 103)
@@ -57,7 +57,7 @@ Partial Class FieldHelp
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.picForeground.BackColor = System.Drawing.Color.White
         Me.picForeground.BorderShadowColor = System.Drawing.Color.Empty
-        Me.picForeground.BorderStyle = CType(2, Infragistics.Win.UIElementBorderStyle)
+        Me.picForeground.BorderStyle = Infragistics.Win.UIElementBorderStyle.Solid
         Me.picForeground.Location = New System.Drawing.Point(0, 0)
         Me.picForeground.Name = "picForeground"
         Me.picForeground.Size = New System.Drawing.Size(275, 102)
@@ -81,7 +81,7 @@ Partial Class FieldHelp
         'cmdClose
         '
         Me.cmdClose.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Appearance1.Image = CType(resources.GetObject("Appearance2.Image"), Object)
+        Appearance1.Image = resources.GetObject("Appearance2.Image")
         Me.cmdClose.Appearance = Appearance1
         Me.cmdClose.ButtonStyle = CType(6, Infragistics.Win.UIElementButtonStyle)
         Me.cmdClose.DialogResult = System.Windows.Forms.DialogResult.OK
