@@ -8,12 +8,10 @@ Imports Zallevia.Framework.Application
 ''' Data-bound field that hosts a RichTextBox under a formatting toolbar in one panel beside the
 ''' label. Value holds either the RTF or the plain text of the box, as chosen by ValueSource.
 ''' </summary>
-<System.ComponentModel.ToolboxItem(True), ToolboxBitmap(GetType(ZalleviaRichTextBox), "Zallevia.Framework.WindowsControls.ZalleviaRichTextBox.bmp")> Public Class _
- ZalleviaRichTextBox
+<System.ComponentModel.ToolboxItem(True), ToolboxBitmap(GetType(ZalleviaRichTextBox), "Zallevia.Framework.WindowsControls.ZalleviaRichTextBox.bmp")> Public Class ZalleviaRichTextBox
     Inherits ZalleviaDataFieldControlBase
 #Region "Data Members"
 
-    Private m_eExtendedType As ExtendedType = Framework.WindowsControls.ExtendedType.Null
     Private m_bDefaultRichTextBoxScrollBar As Boolean = False
 
 #End Region
