@@ -19,7 +19,7 @@ Partial Class ZalleviaRichTextBox
     Friend WithEvents FormatTextToolbar1 As Zallevia.Framework.WindowsControls.FormatTextToolbar
     Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
     Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
-    Friend WithEvents FontDialog1 As System.windows.Forms.fontdialog
+    Friend WithEvents FontDialog1 As System.Windows.Forms.FontDialog
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.pnlMain = New System.Windows.Forms.Panel

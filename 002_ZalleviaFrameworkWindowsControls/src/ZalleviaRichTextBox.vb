@@ -46,7 +46,7 @@ Imports Zallevia.Framework.Application
             Return RichTextBox.Lines
         End Get
         Set(ByVal Value As String())
-            RichTextBox.lines = Value
+            RichTextBox.Lines = Value
         End Set
     End Property
     <Browsable(True)> _
@@ -74,7 +74,7 @@ Imports Zallevia.Framework.Application
             Return RichTextBox.ScrollBars
         End Get
         Set(ByVal Value As RichTextBoxScrollBars)
-            RichTextBox.ScrollBars = value
+            RichTextBox.ScrollBars = Value
         End Set
     End Property
     ''' <summary>
@@ -82,34 +82,34 @@ Imports Zallevia.Framework.Application
     ''' choose RTF or plain text.
     ''' </summary>
     Public Sub LoadFile(ByVal Path As String)
-        richtextbox.LoadFile(Path)
+        RichTextBox.LoadFile(Path)
     End Sub
     Public Sub LoadFile(ByVal Data As System.IO.Stream, ByVal Type As RichTextBoxStreamType)
-        richtextbox.LoadFile(Data, Type)
+        RichTextBox.LoadFile(Data, Type)
     End Sub
     Public Sub LoadFile(ByVal Data As String, ByVal Type As RichTextBoxStreamType)
-        richtextbox.LoadFile(Data, Type)
+        RichTextBox.LoadFile(Data, Type)
     End Sub
     Public Sub SaveFile(ByVal Path As String)
-        richtextbox.savefile(path)
+        RichTextBox.SaveFile(Path)
     End Sub
     Public Sub SaveFile(ByVal Data As System.IO.Stream, ByVal Type As RichTextBoxStreamType)
-        richtextbox.savefile(data, type)
+        RichTextBox.SaveFile(Data, Type)
     End Sub
     Public Sub SaveFile(ByVal Data As String, ByVal Type As RichTextBoxStreamType)
-        richtextbox.savefile(data, type)
+        RichTextBox.SaveFile(Data, Type)
     End Sub
     Public Sub Redo()
-        richtextbox.redo()
+        RichTextBox.Redo()
     End Sub
     Public Sub [Select](ByVal Start As Integer, ByVal Length As Integer)
-        richtextbox.select(start, length)
+        RichTextBox.Select(Start, Length)
     End Sub
     Public Sub [Select]()
-        richtextbox.select()
+        RichTextBox.Select()
     End Sub
     Public Sub SelectAll()
-        richtextbox.selectall()
+        RichTextBox.SelectAll()
     End Sub
     ''' <summary>
     ''' ReadOnly here only affects the property grid. Code can still set these selection
@@ -122,7 +122,7 @@ Public Property SelectedRtf() As String
 
         End Get
         Set(ByVal Value As String)
-            RichTextBox.SelectedRtf = value
+            RichTextBox.SelectedRtf = Value
         End Set
     End Property
     <Browsable(False), [ReadOnly](True)> _
@@ -186,7 +186,7 @@ Public Property SelectionHangingIndent() As Integer
             Return RichTextBox.SelectionHangingIndent
         End Get
         Set(ByVal Value As Integer)
-            RichTextBox.SelectionHangingIndent = value
+            RichTextBox.SelectionHangingIndent = Value
         End Set
     End Property
     <Browsable(False), [ReadOnly](True)> _
@@ -195,7 +195,7 @@ Public Property SelectionProtected() As Boolean
             Return RichTextBox.SelectionProtected
         End Get
         Set(ByVal Value As Boolean)
-            RichTextBox.SelectionProtected = value
+            RichTextBox.SelectionProtected = Value
         End Set
     End Property
     <Browsable(False), [ReadOnly](True)> _
@@ -204,7 +204,7 @@ Public Property SelectionRightIndent() As Integer
             Return RichTextBox.SelectionRightIndent
         End Get
         Set(ByVal Value As Integer)
-            RichTextBox.SelectionRightIndent = value
+            RichTextBox.SelectionRightIndent = Value
         End Set
     End Property
     <Browsable(False), [ReadOnly](True)> _
@@ -213,7 +213,7 @@ Public Property SelectionStart() As Integer
             Return RichTextBox.SelectionStart
         End Get
         Set(ByVal Value As Integer)
-            RichTextBox.SelectionStart = value
+            RichTextBox.SelectionStart = Value
         End Set
     End Property
 
@@ -223,7 +223,7 @@ Public Property SelectionTabs() As Integer()
             Return RichTextBox.SelectionTabs
         End Get
         Set(ByVal Value As Integer())
-            RichTextBox.SelectionTabs = value
+            RichTextBox.SelectionTabs = Value
         End Set
     End Property
 
@@ -245,7 +245,7 @@ Public ReadOnly Property SelectionType() As RichTextBoxSelectionTypes
             Return RichTextBox.WordWrap
         End Get
         Set(ByVal Value As Boolean)
-            RichTextBox.WordWrap = value
+            RichTextBox.WordWrap = Value
         End Set
     End Property
 
@@ -255,7 +255,7 @@ Public Property ZoomFactor() As Single
             Return RichTextBox.ZoomFactor
         End Get
         Set(ByVal Value As Single)
-            RichTextBox.ZoomFactor = value
+            RichTextBox.ZoomFactor = Value
         End Set
     End Property
     <Browsable(True)> _
@@ -266,7 +266,7 @@ Public Property ZoomFactor() As Single
             Return RichTextBox.AutoSize
         End Get
         Set(ByVal Value As Boolean)
-            RichTextBox.AutoSize = value
+            RichTextBox.AutoSize = Value
         End Set
     End Property
     <Browsable(True)> _
@@ -276,7 +276,7 @@ Public Property ZoomFactor() As Single
             Return RichTextBox.AutoWordSelection
         End Get
         Set(ByVal Value As Boolean)
-            RichTextBox.AutoWordSelection = value
+            RichTextBox.AutoWordSelection = Value
         End Set
     End Property
     <Browsable(True)> _
@@ -295,7 +295,7 @@ Public Property ZoomFactor() As Single
             Return RichTextBox.BulletIndent
         End Get
         Set(ByVal Value As Integer)
-            RichTextBox.BulletIndent = value
+            RichTextBox.BulletIndent = Value
         End Set
     End Property
     <Browsable(True)> _
@@ -329,7 +329,7 @@ Public Property ZoomFactor() As Single
         RichTextBox.Clear()
     End Sub
     Public Sub ClearUndo()
-        RichTextbox.ClearUndo()
+        RichTextBox.ClearUndo()
     End Sub
     Public Sub Cut()
         RichTextBox.Cut()
@@ -412,7 +412,7 @@ Public Property ZoomFactor() As Single
         End Set
     End Property
     Public Sub New()
-        MyBase.new()
+        MyBase.New()
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
@@ -435,7 +435,7 @@ Public Property ZoomFactor() As Single
     ''' set.
     ''' </summary>
     Public Sub New(ByVal DataField As String)
-        Me.new()
+        Me.New()
         Me.DataField = DataField
     End Sub
 
@@ -488,7 +488,7 @@ Public Property ZoomFactor() As Single
 
         End Get
         Set(ByVal Value As Integer)
-            RichTextBox.MaxLength = value
+            RichTextBox.MaxLength = Value
         End Set
     End Property
 
@@ -498,7 +498,7 @@ Public Property SelectionIndent() As Integer
             Return RichTextBox.SelectionIndent
         End Get
         Set(ByVal Value As Integer)
-            RichTextBox.SelectionIndent = value
+            RichTextBox.SelectionIndent = Value
         End Set
     End Property
 
@@ -557,7 +557,7 @@ Public Property SelectionIndent() As Integer
         Else
             newFont = New Font(RichTextBox.SelectionFont, RichTextBox.SelectionFont.Style Or FontStyle.Bold)
         End If
-        richtextbox.selectionfont = newfont
+        RichTextBox.SelectionFont = newFont
     End Sub
 
     Private Sub FormatTextToolbar1_BulletListClicked() Handles FormatTextToolbar1.BulletListClicked
@@ -607,7 +607,7 @@ Public Property SelectionIndent() As Integer
     Private Sub FormatTextToolbar1_FontClicked() Handles FormatTextToolbar1.FontClicked
         With FontDialog1
             ' The dialog opens on the selection's font, and the choice is applied only on OK.
-            .font = RichTextBox.SelectionFont
+            .Font = RichTextBox.SelectionFont
             If .ShowDialog() = DialogResult.OK Then
                 RichTextBox.SelectionFont = .Font
             End If
@@ -630,7 +630,7 @@ Public Property SelectionIndent() As Integer
 
             newFont = New Font(RichTextBox.SelectionFont, RichTextBox.SelectionFont.Style Or FontStyle.Italic)
         End If
-        richtextbox.selectionfont = newfont
+        RichTextBox.SelectionFont = newFont
     End Sub
 
     Private Sub FormatTextToolbar1_OpenClicked() Handles FormatTextToolbar1.OpenClicked
@@ -679,7 +679,7 @@ Public Property SelectionIndent() As Integer
         End If
 
 
-        RichTextBox.SelectionFont = newfont
+        RichTextBox.SelectionFont = newFont
     End Sub
 
     Private Sub FormatTextToolbar1_UndoClicked() Handles FormatTextToolbar1.UndoClicked
