@@ -188,7 +188,7 @@ Public Class ZalleviaControlBase
             AndAlso Not (m_oFormTemplateContext.GE Is Nothing) Then
             Dim oProp As Object = m_oFormTemplateContext.Properties.GetProperty("FieldName")
             If Not (oProp Is Nothing) Then
-                Dim oVal As Object = m_oFormTemplateContext.GE.GetValue(oProp.ToString)
+                m_oFormTemplateContext.GE.GetValue(oProp.ToString)
             End If
         End If
         ' These events are raised whether or not a form context is present.
