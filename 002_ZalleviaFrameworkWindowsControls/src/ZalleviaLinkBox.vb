@@ -486,7 +486,7 @@ Public Class ZalleviaLinkBox
                 Value = ""
             End If
             Value = Value.Trim
-            If Value.ToString <> m_sRecordName Then
+            If Value <> m_sRecordName Then
                 ' The text change is fenced off so the TextChanged handler does not treat this
                 ' programmatic write as typing in record-name mode.
                 m_bDisableTextChange = True
@@ -811,7 +811,6 @@ Public Class ZalleviaLinkBox
             Dim c As Cursor
             Dim sName, s As String
             Dim sFoundName As String
-            Dim oMsgBox As ZalleviaMessageBox
 
             ' Guards against re-entry. The earlier value is saved and restored in Finally, so
             ' a nested call does no work and the outermost call leaves the flag as it found
@@ -866,7 +865,6 @@ Public Class ZalleviaLinkBox
                     End If
                     If RecordID = -1 Then
                         Try
-                            oMsgBox = New ZalleviaMessageBox
                             ZalleviaMessageBox.Show(BoundControlResourceString.ResourceManager.GetString("LabelLinkNoRecordMatch") & "'" & Trim(s) & "'", BoundControlResourceString.ResourceManager.GetString("LabelLinkNoRecordMatch") & "'" & Trim(s) & "'", BoundControlResourceString.ResourceManager.GetString("LabelLinkNoRecordFound"))
                         Catch ex As Exception
                             Throw
@@ -928,7 +926,6 @@ Public Class ZalleviaLinkBox
     Private m_LinkCursor As Cursor = Cursors.Hand
     Private m_DisabledLinkFont As Drawing.Font = New Drawing.Font("Tahoma", 8)
     Private m_DisabledLinkColor As Drawing.Color = Control.DefaultForeColor
-    Private m_bEnabledFind As Boolean = True
     Private m_sNewRecordParameterString As String
     Private m_bRecordNameMatchNotRequired As Boolean = False
     Private WithEvents m_EntityMessageObject As ZalleviaMessage
@@ -959,21 +956,21 @@ Public Class ZalleviaLinkBox
         Next oMenuItem
 
         With ctxMenuLink
-            .MenuItems(0).Text = BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuNew") & " " & EntityName & " " & BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuRecord")
-            .MenuItems(0).Visible = True
+            .MenuItems(MenuItemList.[New]).Text = BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuNew") & " " & EntityName & " " & BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuRecord")
+            .MenuItems(MenuItemList.[New]).Visible = True
             ' Only New is offered when no record is linked.
             If RecordID > 0 Then
-                .MenuItems(2).Text = BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuOpen") & " " & RecordName & " (" & BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuOpenID") & ":" & RecordID & ")"
-                .MenuItems(2).DefaultItem = True
-                .MenuItems(2).Visible = True
-                .MenuItems(1).Visible = True
-                .MenuItems(5).Visible = True
+                .MenuItems(MenuItemList.Open).Text = BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuOpen") & " " & RecordName & " (" & BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuOpenID") & ":" & RecordID & ")"
+                .MenuItems(MenuItemList.Open).DefaultItem = True
+                .MenuItems(MenuItemList.Open).Visible = True
+                .MenuItems(MenuItemList.Spacer).Visible = True
+                .MenuItems(MenuItemList.Spacer2).Visible = True
                 ' only enabled when there is a (valid) record in the link box
-                .MenuItems(4).Text = BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuViewHistory") & " " & RecordName
-                .MenuItems(4).Visible = True
-                .MenuItems(3).Text = BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuPrint") & " " & RecordName
-                .MenuItems(3).Visible = True
-                .MenuItems(6).Visible = True
+                .MenuItems(MenuItemList.ViewHistory).Text = BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuViewHistory") & " " & RecordName
+                .MenuItems(MenuItemList.ViewHistory).Visible = True
+                .MenuItems(MenuItemList.Print).Text = BoundControlResourceString.ResourceManager.GetString("LabelLinkMenuPrint") & " " & RecordName
+                .MenuItems(MenuItemList.Print).Visible = True
+                .MenuItems(MenuItemList.ClearLink).Visible = True
             End If
         End With
 
