@@ -22,18 +22,18 @@ Partial Class ZalleviaSubType
     Friend WithEvents imageList As System.Windows.Forms.ImageList
     Friend WithEvents cMnuSubType As System.Windows.Forms.ContextMenu
     Friend WithEvents mnuNew As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuOpenSep As System.Windows.Forms.MenuItem
     Friend WithEvents mnuOpen As System.Windows.Forms.MenuItem
     Friend WithEvents mnuClone As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem5 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuDeleteSep As System.Windows.Forms.MenuItem
     Friend WithEvents mnuDelete As System.Windows.Forms.MenuItem
     Friend WithEvents mnuDeleteAll As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem8 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuMoveSep As System.Windows.Forms.MenuItem
     Friend WithEvents mnuMoveToTop As System.Windows.Forms.MenuItem
     Friend WithEvents mnuMoveUp As System.Windows.Forms.MenuItem
     Friend WithEvents mnuMoveDown As System.Windows.Forms.MenuItem
     Friend WithEvents mnuMoveBottom As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem13 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuSortSep As System.Windows.Forms.MenuItem
     Friend WithEvents mnuSortAsc As System.Windows.Forms.MenuItem
     Friend WithEvents mnuSortDesc As System.Windows.Forms.MenuItem
     'NOTE: The following procedure is required by the Windows Form Designer
@@ -49,18 +49,18 @@ Partial Class ZalleviaSubType
         Me.flexSubType = New C1.Win.C1FlexGrid.C1FlexGrid
         Me.cMnuSubType = New System.Windows.Forms.ContextMenu
         Me.mnuNew = New System.Windows.Forms.MenuItem
-        Me.MenuItem2 = New System.Windows.Forms.MenuItem
+        Me.mnuOpenSep = New System.Windows.Forms.MenuItem
         Me.mnuOpen = New System.Windows.Forms.MenuItem
         Me.mnuClone = New System.Windows.Forms.MenuItem
-        Me.MenuItem5 = New System.Windows.Forms.MenuItem
+        Me.mnuDeleteSep = New System.Windows.Forms.MenuItem
         Me.mnuDelete = New System.Windows.Forms.MenuItem
         Me.mnuDeleteAll = New System.Windows.Forms.MenuItem
-        Me.MenuItem8 = New System.Windows.Forms.MenuItem
+        Me.mnuMoveSep = New System.Windows.Forms.MenuItem
         Me.mnuMoveToTop = New System.Windows.Forms.MenuItem
         Me.mnuMoveUp = New System.Windows.Forms.MenuItem
         Me.mnuMoveDown = New System.Windows.Forms.MenuItem
         Me.mnuMoveBottom = New System.Windows.Forms.MenuItem
-        Me.MenuItem13 = New System.Windows.Forms.MenuItem
+        Me.mnuSortSep = New System.Windows.Forms.MenuItem
         Me.mnuSortAsc = New System.Windows.Forms.MenuItem
         Me.mnuSortDesc = New System.Windows.Forms.MenuItem
         Me.tbar = New System.Windows.Forms.ToolStrip
@@ -144,7 +144,7 @@ Partial Class ZalleviaSubType
         '
         'cMnuSubType
         '
-        Me.cMnuSubType.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuNew, Me.MenuItem2, Me.mnuOpen, Me.mnuClone, Me.MenuItem5, Me.mnuDelete, Me.mnuDeleteAll, Me.MenuItem8, Me.mnuMoveToTop, Me.mnuMoveUp, Me.mnuMoveDown, Me.mnuMoveBottom, Me.MenuItem13, Me.mnuSortAsc, Me.mnuSortDesc})
+        Me.cMnuSubType.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuNew, Me.mnuOpenSep, Me.mnuOpen, Me.mnuClone, Me.mnuDeleteSep, Me.mnuDelete, Me.mnuDeleteAll, Me.mnuMoveSep, Me.mnuMoveToTop, Me.mnuMoveUp, Me.mnuMoveDown, Me.mnuMoveBottom, Me.mnuSortSep, Me.mnuSortAsc, Me.mnuSortDesc})
         '
         'mnuNew
         '
@@ -152,10 +152,10 @@ Partial Class ZalleviaSubType
         Me.mnuNew.Shortcut = System.Windows.Forms.Shortcut.CtrlN
         Me.mnuNew.Text = "&New"
         '
-        'MenuItem2
+        'mnuOpenSep
         '
-        Me.MenuItem2.Index = 1
-        Me.MenuItem2.Text = "-"
+        Me.mnuOpenSep.Index = 1
+        Me.mnuOpenSep.Text = "-"
         '
         'mnuOpen
         '
@@ -168,10 +168,10 @@ Partial Class ZalleviaSubType
         Me.mnuClone.Index = 3
         Me.mnuClone.Text = "&Clone"
         '
-        'MenuItem5
+        'mnuDeleteSep
         '
-        Me.MenuItem5.Index = 4
-        Me.MenuItem5.Text = "-"
+        Me.mnuDeleteSep.Index = 4
+        Me.mnuDeleteSep.Text = "-"
         '
         'mnuDelete
         '
@@ -183,10 +183,10 @@ Partial Class ZalleviaSubType
         Me.mnuDeleteAll.Index = 6
         Me.mnuDeleteAll.Text = "Delete &All"
         '
-        'MenuItem8
+        'mnuMoveSep
         '
-        Me.MenuItem8.Index = 7
-        Me.MenuItem8.Text = "-"
+        Me.mnuMoveSep.Index = 7
+        Me.mnuMoveSep.Text = "-"
         '
         'mnuMoveToTop
         '
@@ -208,11 +208,11 @@ Partial Class ZalleviaSubType
         Me.mnuMoveBottom.Index = 11
         Me.mnuMoveBottom.Text = "Move &Bottom"
         '
-        'MenuItem13
+        'mnuSortSep
         '
-        Me.MenuItem13.Index = 12
-        Me.MenuItem13.Text = "-"
-        Me.MenuItem13.Visible = False
+        Me.mnuSortSep.Index = 12
+        Me.mnuSortSep.Text = "-"
+        Me.mnuSortSep.Visible = False
         '
         'mnuSortAsc
         '

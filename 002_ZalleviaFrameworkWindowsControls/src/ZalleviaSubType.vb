@@ -749,7 +749,6 @@ Public Class ZalleviaSubType
 
     Public Sub DoDeleteAll(ByVal VerifyWithUser As Boolean)
         Dim bCancel As Boolean
-        Dim iCol As Integer
 
         With Me.Permissions
             If Not (.Delete = EntityPermissionType.Allow) Then
@@ -796,7 +795,6 @@ Public Class ZalleviaSubType
             ' An unchanged value does nothing. A new one reformats only columns tagged Currency,
             ' and only while the grid exists.
             If value <> m_sCurrencyFormat Then
-                Dim sOldFormat As String = m_sCurrencyFormat
                 m_sCurrencyFormat = value
                 If Not IsNothing(flexSubType) AndAlso Not flexSubType.IsDisposed Then
                     For Each oColumn As Column In flexSubType.Cols
@@ -1366,7 +1364,7 @@ Public Class ZalleviaSubType
         Me.mnuMoveDown.Visible = Me.SubTypeHasSequenceField AndAlso Me.AllowMove
         Me.mnuMoveToTop.Visible = Me.SubTypeHasSequenceField AndAlso Me.AllowMove
         Me.mnuMoveBottom.Visible = Me.SubTypeHasSequenceField AndAlso Me.AllowMove
-        Me.MenuItem8.Visible = Me.mnuMoveBottom.Visible
+        Me.mnuMoveSep.Visible = Me.mnuMoveBottom.Visible
 
         Me.tbarButtonUp.Visible = Me.SubTypeHasSequenceField AndAlso Me.AllowMove
         Me.tbarButtonDown.Visible = Me.SubTypeHasSequenceField AndAlso Me.AllowMove
@@ -1384,7 +1382,7 @@ Public Class ZalleviaSubType
     Private Sub SetSortMenus()
         Me.mnuSortAsc.Visible = False
         Me.mnuSortDesc.Visible = False
-        Me.MenuItem13.Visible = False
+        Me.mnuSortSep.Visible = False
         Me.tbarButtonSortAsc.Visible = False
         Me.tbarButtonSortDesc.Visible = False
         Me.tbarButtonSep3.Visible = False
@@ -1821,7 +1819,7 @@ Public Class ZalleviaSubType
         m_sOldValue = Me.InnerControl.GetData(e.Row, e.Col)
     End Sub
 
-    Private Sub fgMain_AfterRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles flexSubType.AfterRowColChange
+    Private Sub flexSubType_AfterRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles flexSubType.AfterRowColChange
         If Me.m_bInPlaceEditMode = ZalleviaSubType.STInPlaceEditMode.AllowEditMode Then
             ' Only a change of row commits. Moving between cells of one row keeps queuing changes
             ' for that row, and OldRange.r1 is the row they were typed into.
