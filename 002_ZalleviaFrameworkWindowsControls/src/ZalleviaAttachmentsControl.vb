@@ -590,7 +590,7 @@ Public Class ZalleviaAttachmentsControl
                         End If
 
                         'Display message; action for response below
-                        msgResult = Zallevia.Framework.Application.ZalleviaMessageBox.ShowMsgBox(strMsg, CType(MsgBoxStyle.Question + MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.OkCancel, MsgBoxStyle), strCaption)
+                        msgResult = Zallevia.Framework.Application.ZalleviaMessageBox.ShowMsgBox(strMsg, MsgBoxStyle.Question Or MsgBoxStyle.YesNoCancel, strCaption)
 
                         ' No clears the candidates so every file is added as new. Yes keeps
                         ' the candidates and blanks that file from the add list. Cancel clears
@@ -640,7 +640,7 @@ Public Class ZalleviaAttachmentsControl
                             "Click Yes to update the existing Attachments.  Click No to add the files as new Attachments."
 
                         'Display message; action for response below
-                        msgResult = Zallevia.Framework.Application.ZalleviaMessageBox.ShowMsgBox(strMsg, CType(MsgBoxStyle.Question + MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.OkCancel, MsgBoxStyle), strCaption)
+                        msgResult = Zallevia.Framework.Application.ZalleviaMessageBox.ShowMsgBox(strMsg, MsgBoxStyle.Question Or MsgBoxStyle.YesNoCancel, strCaption)
 
                         If msgResult = MsgBoxResult.No Then
                             ' no updates in place required
@@ -709,9 +709,7 @@ Public Class ZalleviaAttachmentsControl
             Catch ex As System.Exception
                 ' display error message
                 ExceptionManager.Publish(ex)
-                Dim strCaption1 As String
-                strCaption1 = Me.FormTemplateContext.GE.EntityDisplayName & " " & Zallevia.Framework.WindowsControls.BoundControls.BoundControlResourceString.ResourceManager.GetString("Attachments")
-                MsgBox(Zallevia.Framework.WindowsControls.BoundControls.BoundControlResourceString.ResourceManager.GetString("AttachmentNewFailedSingle"), MsgBoxStyle.Information, strCaption1)
+                MsgBox(Zallevia.Framework.WindowsControls.BoundControls.BoundControlResourceString.ResourceManager.GetString("AttachmentNewFailedSingle"), MsgBoxStyle.Information, Me.FormTemplateContext.GE.EntityDisplayName & " " & Zallevia.Framework.WindowsControls.BoundControls.BoundControlResourceString.ResourceManager.GetString("Attachments"))
 
             Finally
                 EndStatusDisplay()
@@ -1098,7 +1096,7 @@ Public Class ZalleviaAttachmentsControl
 
             ElseIf e.Data.GetDataPresent("Object Descriptor") Then
                 'We got sent a Microsoft Outlook Message(s)...
-                Dim stmstrDrop As New System.IO.MemoryStream
+                Dim stmstrDrop As System.IO.MemoryStream
                 stmstrDrop = CType(e.Data.GetData("Object Descriptor"), System.IO.MemoryStream)
                 Dim bytes() As Byte = stmstrDrop.ToArray
                 stmstrDrop.Close()
@@ -1143,7 +1141,7 @@ Public Class ZalleviaAttachmentsControl
                                 strAttachmentFile = strAttachmentFile.Replace("<", "-")
                                 strAttachmentFile = strAttachmentFile.Replace(">", "-")
                                 strAttachmentFile = strAttachmentFile.Replace("|", "-")
-                                strAttachmentFile = strAttachmentFile.Replace(Chr(34), "-")
+                                strAttachmentFile = strAttachmentFile.Replace(ControlChars.Quote, "-")
                             End If
                             ' A name already saved in this drop gets the message's number, e.g.
                             ' "Hello (2).msg", so each message keeps its own file.
@@ -1177,20 +1175,20 @@ Public Class ZalleviaAttachmentsControl
                     End If 'a message is being dragged
                 End If 'we were told the outlook application is providing the info
             ElseIf e.Data.GetDataPresent("FileGroupDescriptor") Then
-                Dim FileGroupDescription As System.IO.Stream, strFileDescriptor() As Byte, sbAttachmentFile As New System.Text.StringBuilder
-                Dim lngValue As Long, strFiles(0) As String
+                Dim FileGroupDescription As System.IO.Stream, bytFileDescriptor() As Byte, sbAttachmentFile As New System.Text.StringBuilder
+                Dim lngOffset As Long, strFiles(0) As String
                 FileGroupDescription = CType(e.Data.GetData("FileGroupDescriptor"), System.IO.Stream)
 
                 ' The name is read as single-byte characters from offset 76 of the first 512
                 ' descriptor bytes, up to the first zero byte. Only one file name is taken, so
                 ' a single file per drop is handled.
-                ReDim strFileDescriptor(512)
-                FileGroupDescription.Read(strFileDescriptor, 0, 512)
+                ReDim bytFileDescriptor(512)
+                FileGroupDescription.Read(bytFileDescriptor, 0, 512)
 
-                lngValue = 76
-                While strFileDescriptor(lngValue) <> 0
-                    sbAttachmentFile.Append(Convert.ToChar(strFileDescriptor(lngValue)))
-                    lngValue += 1
+                lngOffset = 76
+                While bytFileDescriptor(lngOffset) <> 0
+                    sbAttachmentFile.Append(Convert.ToChar(bytFileDescriptor(lngOffset)))
+                    lngOffset += 1
                 End While
 
                 FileGroupDescription.Close()
@@ -1204,7 +1202,7 @@ Public Class ZalleviaAttachmentsControl
                 strAttachmentFile = strAttachmentFile.Replace("<", "-")
                 strAttachmentFile = strAttachmentFile.Replace(">", "-")
                 strAttachmentFile = strAttachmentFile.Replace("|", "-")
-                strAttachmentFile = strAttachmentFile.Replace(Chr(34), "-")
+                strAttachmentFile = strAttachmentFile.Replace(ControlChars.Quote, "-")
 
                 ' The dropped content is written under this name in the drop folder, then
                 ' added and deleted like the Outlook case.
@@ -1214,16 +1212,16 @@ Public Class ZalleviaAttachmentsControl
                     System.IO.Directory.CreateDirectory(strDropPath)
                 End If
 
-                Dim FileGroupDescriptor As New System.IO.MemoryStream
-                FileGroupDescriptor = CType(e.Data.GetData("FileContents", True), System.IO.MemoryStream)
+                Dim stmFileContents As System.IO.MemoryStream
+                stmFileContents = CType(e.Data.GetData("FileContents", True), System.IO.MemoryStream)
 
                 Dim Bytes() As Byte = System.Text.Encoding.ASCII.GetBytes(New Char() {})
-                Array.Resize(Bytes, CType(FileGroupDescriptor.Length, Integer))
+                Array.Resize(Bytes, CType(stmFileContents.Length, Integer))
 
-                FileGroupDescriptor.Position = 0
+                stmFileContents.Position = 0
 
                 ' The buffer holds exactly the content; an empty file reads nothing.
-                FileGroupDescriptor.Read(Bytes, 0, Bytes.Length)
+                stmFileContents.Read(Bytes, 0, Bytes.Length)
 
                 Dim oFileStream As System.IO.FileStream
                 oFileStream = New System.IO.FileStream(strAttachmentFile, System.IO.FileMode.Create)
