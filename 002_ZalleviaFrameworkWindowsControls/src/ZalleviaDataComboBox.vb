@@ -132,19 +132,16 @@ Partial Public Class ZalleviaDataComboBox
             Return MyBase.DataField
         End Get
         Set(ByVal Value As String)
-            Dim b As Boolean
             If InStr(Value, ".") Then
                 'The lookup may be the linked entity, if comes from zallevia_bound_control,
                 'so set the Field property from using DataField property
-                b = (ucCombo.ValueMember Is Nothing)
-                If (b) Then ucCombo.ValueMember = Mid(Value, InStr(Value, ".") + 1)
+                If ucCombo.ValueMember Is Nothing Then ucCombo.ValueMember = Mid(Value, InStr(Value, ".") + 1)
 
                 m_sDataField = Mid(Value, InStr(Value, ".") + 1)
             Else
 
 
-                b = (ucCombo.ValueMember Is Nothing)
-                If (b) Then ucCombo.ValueMember = Value
+                If ucCombo.ValueMember Is Nothing Then ucCombo.ValueMember = Value
                 m_sDataField = Value
             End If
         End Set
@@ -159,9 +156,6 @@ Public Property LabelAutoSize() As Boolean
             lblInner.AutoSize = Value
         End Set
     End Property
-
-    Private m_iKey As Long = -1
-
 
     Private m_sDisplaySQL As String = ""
 
@@ -223,7 +217,7 @@ Public Property LabelAutoSize() As Boolean
             For Each dbCol In dt.Columns
                 ' Both the band column and the measured width are looked up by DataTable ordinal,
                 ' so they match by the column's position in the table.
-                ucCombo.DisplayLayout.Bands(0).Columns(CType(dbCol, DataColumn).Ordinal).Width = aryColumnWidth(CType(dbCol, DataColumn).Ordinal) + intCTLWidthEach
+                ucCombo.DisplayLayout.Bands(0).Columns(dbCol.Ordinal).Width = aryColumnWidth(dbCol.Ordinal) + intCTLWidthEach
             Next
         Catch ex As Exception
         Finally
@@ -317,9 +311,9 @@ Public Property LabelAutoSize() As Boolean
             ' choice when AllowBlank is set.
             Dim drBlank As DataRow = dtLookup.NewRow
             For i = 0 To dtLookup.Columns.Count - 1
-                ' Nothing converts to 0 as a Long, so this takes a numeric field default of zero
-                ' or below for the ValueMember column.
-                If Not (DisableGeDataTransfer) AndAlso DataField.Length > 0 AndAlso IsNumeric(FormTemplateContext.GE.Fields(DataField).DefaultValue) AndAlso CLng(FormTemplateContext.GE.Fields(DataField).DefaultValue) <= Nothing AndAlso String.Compare(dtLookup.Columns(i).ColumnName, ValueMember, True) = 0 Then
+                ' This takes a numeric field default of zero or below for the ValueMember
+                ' column.
+                If Not (DisableGeDataTransfer) AndAlso DataField.Length > 0 AndAlso IsNumeric(FormTemplateContext.GE.Fields(DataField).DefaultValue) AndAlso CLng(FormTemplateContext.GE.Fields(DataField).DefaultValue) <= 0 AndAlso String.Compare(dtLookup.Columns(i).ColumnName, ValueMember, True) = 0 Then
                     drBlank(i) = FormTemplateContext.GE.Fields(DataField).DefaultValue
                 ElseIf IsDBNull(dtLookup.Columns(i).DefaultValue) Then
                     ' Assigning "" fails on numeric columns, and those fall back to 0. Columns that
@@ -491,10 +485,8 @@ Public Property LabelAutoSize() As Boolean
     Private m_sDisplayField As String = ""
     Private m_oSortColumns As SortColumnCollection = New SortColumnCollection()
 
-    Private m_bCaseSensitive As Boolean = False
     Private m_eBehaviors As DataComboBehaviors = DataComboBehaviors.None
 
-    Private m_bLoadedWithBlank As Boolean = False
     Private m_bLoaded As Boolean = False	'Tracks whether the combo data has been loaded
     Private m_oValue As Object
 
@@ -534,14 +526,14 @@ Public Property LabelAutoSize() As Boolean
     Private ReadOnly Property JoinForeignKeyName(ByVal MyColumn As String, ByVal LinkedEntity As String) As String
         Get
             Dim recField As Zallevia.Framework.BusinessLogic.GenericEntity.ZalleviaDataFieldBase
-            Dim recFld As Zallevia.Framework.BusinessLogic.EntityLevelMetaData
+            Dim LinkedEntityMetadata As Zallevia.Framework.BusinessLogic.EntityLevelMetaData
 
             If m_sLinkedFieldName Is Nothing Then
                 If LinkedEntity.Length > 0 AndAlso Not MyApplication.Entity(LinkedEntity) Is Nothing Then
-                    recFld = MyApplication.Entity(LinkedEntity).EntityMetaData
+                    LinkedEntityMetadata = MyApplication.Entity(LinkedEntity).EntityMetaData
                     For Each recField In FormTemplateContext.GE.Fields
                         If recField.JoinForeignKey = MyColumn AndAlso recField.JoinedEntity = LinkedEntity AndAlso _
-                          recFld.Fields(recField.JoinedField).IsNameField Then
+                          LinkedEntityMetadata.Fields(recField.JoinedField).IsNameField Then
                             m_sLinkedFieldName = recField.Name
                             Exit For
                         End If
@@ -598,7 +590,7 @@ Public Property LabelAutoSize() As Boolean
         End Property
         Default Public ReadOnly Property Item(ByVal Index As Integer) As SortColumn
             Get
-                Return CType(List.Item(CType(Index, Integer)), SortColumn)
+                Return CType(List.Item(Index), SortColumn)
 
             End Get
         End Property
