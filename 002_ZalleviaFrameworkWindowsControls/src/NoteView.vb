@@ -98,9 +98,9 @@ Partial Public Class NoteView
         NodeCollection.Key(ID).c.EnsureVisible()
         Me.tvNotes.SelectedNode = NodeCollection.Key(ID).c
         ' Loads the details directly, whether or not setting SelectedNode raised AfterSelect.
-        DoNode(ID)
+        ShowNote(ID)
     End Sub
-    Private Sub DoNode(ByVal ID As Long)
+    Private Sub ShowNote(ByVal ID As Long)
         If Not IsConfig Then Exit Sub
 
 
@@ -112,9 +112,9 @@ Partial Public Class NoteView
                 Dim sText As String
                 ' Tabs after the padded labels line up the values in the fixed-width Courier
                 ' New box.
-                sText = "Date:        " & Chr(9) & NoteGE.GetValue("DateCreated") & vbCrLf
-                sText = sText & "Created By:  " & Chr(9) & NoteGE.GetValue("WhoCreated") & vbCrLf
-                sText = sText & "Subject:     " & Chr(9) & NoteGE.GetValue("Subject") & vbCrLf
+                sText = "Date:        " & vbTab & NoteGE.GetValue("DateCreated") & vbCrLf
+                sText = sText & "Created By:  " & vbTab & NoteGE.GetValue("WhoCreated") & vbCrLf
+                sText = sText & "Subject:     " & vbTab & NoteGE.GetValue("Subject") & vbCrLf
                 sText = sText & "-------------------------------------" & vbCrLf
                 sText = sText & NoteGE.GetValue("Body")
                 rtNote.Text = sText
@@ -143,7 +143,7 @@ Partial Public Class NoteView
             Me.RecordID = RecordID
             SetupEntityMessageObject()
             ' Set last, so if message setup throws the view stays unconfigured and Refresh,
-            ' LoadNotes and DoNode do nothing.
+            ' LoadNotes and ShowNote do nothing.
             IsConfig = True
 
         Catch ex As Exception
@@ -160,7 +160,7 @@ Partial Public Class NoteView
         If tvNotes.Nodes.Count > 0 Then
             tvNotes.Nodes(0).SelectedImageIndex = 0
             ' Shows the details of the first top-level note after each reload.
-            DoNode(TreeRoot.Children(0).ID)
+            ShowNote(TreeRoot.Children(0).ID)
         End If
         MyBase.Refresh()
     End Sub
@@ -396,7 +396,7 @@ Partial Public Class NoteView
         If Not e Is Nothing Then
             ' Skips tree nodes that have no entry in NodeCollection.
             If (Not e.Node Is Nothing) AndAlso (Not NodeCollection.HashNode(e.Node.GetHashCode) Is Nothing) Then
-                DoNode(NodeCollection.HashNode(e.Node.GetHashCode).ID)
+                ShowNote(NodeCollection.HashNode(e.Node.GetHashCode).ID)
             End If
         End If
     End Sub
