@@ -219,7 +219,6 @@ Friend Class frmMultipleSelectList
     End Function
     Private Function LoadSingleCombo(ByVal sSQL As String, ByVal cmb As ComboBox, ByVal lIDMatch As Long) As Boolean
         Dim dt As DataTable
-        Dim LastSelect As Integer
         Dim MyCursor As Cursor
 
         MyCursor = Cursor.Current
@@ -233,7 +232,6 @@ Friend Class frmMultipleSelectList
             cmb.DisplayMember = "Name"
             cmb.ValueMember = "ID"
 
-            LastSelect = -1
             Try
                 ' Any exception from an ID that can't be matched is ignored, so the load still
                 ' returns True.
