@@ -57,11 +57,11 @@ Public NotInheritable Class SelMultLists
         '/           db stored procedure and call that method ourselves.
         '/
 
-        Dim sTmp As String, sCleanList As String, sSql As String
+        Dim sListsDatabase As String, sSql As String
         'Get the lists databases name for the current data connection
-        sTmp = m_Application.GetEntityBaseDatabase("Lists")
+        sListsDatabase = m_Application.GetEntityBaseDatabase("Lists")
         'define the statement
-        sSql = "EXEC " + sTmp + ".dbo.spCreateListDetail "
+        sSql = "EXEC " + sListsDatabase + ".dbo.spCreateListDetail "
         Return ModifyMultLists(lEntityID, arRecords, arLists, sSql)
     End Function
 
@@ -115,21 +115,21 @@ Public NotInheritable Class SelMultLists
         '/           id (the sRecordsID) and the list id itself.
         '/
 
-        Dim dda As DataAction, lListID As Long, lRecID As Long, i As Integer, x As Integer
-        Dim sTmp As System.Text.StringBuilder, ex As Exception
+        Dim dda As DataAction
+        Dim sbSQL As System.Text.StringBuilder, ex As Exception
 
         'set the data action to be used
         dda = New DataAction(m_Application.UserCredentials)
 
-        sTmp = New System.Text.StringBuilder()
+        sbSQL = New System.Text.StringBuilder()
 
         'get the string returned
-        If IterateOutSQL(lEntityID, sPrefix, arRecords, arLists, sTmp) Then
+        If IterateOutSQL(lEntityID, sPrefix, arRecords, arLists, sbSQL) Then
             'execute the sql
             Try
                 ' All the pieces run as one batch in a single call, not one call per record
                 ' and list pair.
-                dda.ExecuteNonQuery(sTmp.ToString())
+                dda.ExecuteNonQuery(sbSQL.ToString())
                 'errors here...
             Catch ex
                 ' Exit Function here leaves the return value at its default of False, so the
