@@ -417,7 +417,7 @@ Public Class FormComponent
     ''' </summary>
     Protected Overridable Sub OnHide()
         ' Hides through the base UserControl; the IFormComponent Hide member reaches here by
-        ' way of d_Hide.
+        ' way of IFormComponent_Hide.
         MyBase.Hide()
     End Sub
 
@@ -428,7 +428,7 @@ Public Class FormComponent
     ''' of any resource-intensive object or values that do not persist through object
     ''' recreation.
     ''' </summary>
-    Private Sub d_Hide() Implements IFormComponent.Hide
+    Private Sub IFormComponent_Hide() Implements IFormComponent.Hide
         OnHide()
     End Sub
 
@@ -496,7 +496,7 @@ Public Class FormComponent
     ''' the current state of its Object.
     ''' </summary>
     ''' <remarks>This also ensures all sub-controls are refreshed as well.</remarks>
-    Private Sub d_Refresh() Implements IFormComponent.Refresh
+    Private Sub IFormComponent_Refresh() Implements IFormComponent.Refresh
         OnRefresh()
     End Sub
 
@@ -512,7 +512,7 @@ Public Class FormComponent
     ''' Defines the standard process for being made visible and performing data update.
     ''' </summary>
     ''' <remarks>This also ensures all sub-controls are set visible, refreshed as well.</remarks>
-    Private Sub d_Show() Implements IFormComponent.Show
+    Private Sub IFormComponent_Show() Implements IFormComponent.Show
         OnShow()
     End Sub
 
@@ -539,7 +539,7 @@ Public Class FormComponent
     ''' <remarks>With <paramref name="Refresh"/> set to TRUE, this is expected to
     ''' act identically
     ''' to subsequently calling [Refresh] followed by [Show]. </remarks>
-    Private Sub d_Show(ByVal Refresh As Boolean) Implements IFormComponent.Show
+    Private Sub IFormComponent_Show(ByVal Refresh As Boolean) Implements IFormComponent.Show
         OnShow(Refresh)
     End Sub
 
@@ -588,7 +588,7 @@ Public Class FormComponent
     ''' </summary>
     ''' <param name="Cancel">Returns true if the save operation should not proceed.</param>
     ''' <remarks>This also ensures all sub-controls are saved as well</remarks>
-    Private Sub d_TransferDataToObject(ByRef Cancel As Boolean) Implements IFormComponent.TransferDataToObject
+    Private Sub IFormComponent_TransferDataToObject(ByRef Cancel As Boolean) Implements IFormComponent.TransferDataToObject
         OnTransferDataToObject(Cancel)
     End Sub
 
