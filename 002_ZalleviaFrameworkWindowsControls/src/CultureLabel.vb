@@ -34,13 +34,13 @@ Public Class CultureLabel
         Set(ByVal Value As String)
             ' Translation needs the context, its GE and the user credentials. Without them, or
             ' when the lookup returns Nothing, the raw text is shown.
-            Dim oRecord As String
+            Dim sTranslated As String
             If Not Me.FormTemplateContext Is Nothing AndAlso Not Me.FormTemplateContext.GE Is Nothing AndAlso Not Me.FormTemplateContext.GE.UserCredentials Is Nothing Then
-                oRecord = Zallevia.Framework.BusinessLogic.CultureUtility.GetCultureLocal(Value, Me.FormTemplateContext.GE.UserCredentials.CultureID, Me.FormTemplateContext.GE.UserCredentials)
-                If oRecord Is Nothing Then
+                sTranslated = Zallevia.Framework.BusinessLogic.CultureUtility.GetCultureLocal(Value, Me.FormTemplateContext.GE.UserCredentials.CultureID, Me.FormTemplateContext.GE.UserCredentials)
+                If sTranslated Is Nothing Then
                     MainLabel.Text = Value
                 Else
-                    MainLabel.Text = oRecord
+                    MainLabel.Text = sTranslated
                 End If
             Else
                 MainLabel.Text = Value
