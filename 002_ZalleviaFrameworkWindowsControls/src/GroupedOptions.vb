@@ -137,12 +137,12 @@ Public Class GroupedOptions
             End If
             ' Entries are not trimmed or de-duplicated. "Red, Blue" yields "Red" and " Blue",
             ' and ",," yields buttons with empty names.
-            For Each Option_Renamed As String In m_sOptions.Split(","c)
+            For Each sOption As String In m_sOptions.Split(","c)
                 Dim RadioButton As New RadioButton()
                 ' The button Name holds the untranslated entry, while Text may be translated.
                 ' The SelectedOption setter finds buttons by Name, and OptionSelected reports
                 ' it.
-                RadioButton.Name = Option_Renamed
+                RadioButton.Name = sOption
 
                 RadioButton.Padding = New Padding(0, 0, 2, 0)
                 RadioButton.AutoSize = True
@@ -150,12 +150,12 @@ Public Class GroupedOptions
 
                 If Me.FormTemplateContext IsNot Nothing Then
                     'need to add this to support string localization.
-                    RadioButton.Text = CultureUtility.GetCultureLocal(Option_Renamed, lCultureID, oUserCredential)
+                    RadioButton.Text = CultureUtility.GetCultureLocal(sOption, lCultureID, oUserCredential)
                     If RadioButton.Text = Nothing Then
-                        RadioButton.Text = Option_Renamed
+                        RadioButton.Text = sOption
                     End If
                 Else
-                    RadioButton.Text = Option_Renamed
+                    RadioButton.Text = sOption
                 End If
 
                 ' CheckedChanged also fires on the button losing its check; the handler ignores that
@@ -337,7 +337,7 @@ Public Class GroupedOptions
             ' rounds halves to even.
             Dim Top As Integer = 4 + CInt(Me.ClientSize.Height / 2 - m_Options(0).Height / 2)
             For Each RadioButton As RadioButton In m_Options
-                RadioButton.Location = New Point(CInt(Left), CInt(Top))
+                RadioButton.Location = New Point(Left, Top)
                 ' Each button starts 4 pixels past the previous one's right edge, so a long
                 ' translated label pushes the rest along.
                 Left = 4 + RadioButton.Right
