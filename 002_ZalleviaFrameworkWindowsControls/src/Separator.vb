@@ -1,5 +1,4 @@
 Imports System.ComponentModel
-Imports System.Drawing.Size
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -100,7 +99,7 @@ Public Class Separator
         End Set
     End Property
 
-    Private m_oStyle As SeparatorStyle = separatorstyle.Horizontal
+    Private m_oStyle As SeparatorStyle = SeparatorStyle.Horizontal
     ''' <summary>
     ''' Separator style as Horizontal or Vertical.  
     ''' </summary>
