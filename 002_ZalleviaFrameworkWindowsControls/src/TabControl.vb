@@ -20,10 +20,9 @@ Imports System.Windows.Forms
     Protected Overrides Sub WndProc(ByRef m As Message)
 
         If m.Msg = WM_LBUTTONDOWN Then
-            Dim pWparam As IntPtr = m.LParam
             ' LParam holds x in the low word and y in the high word, the same packing that the
             ' Point(Integer) constructor reads.
-            Dim p As Point = New Point(pWparam.ToInt32())
+            Dim p As Point = New Point(m.LParam.ToInt32())
 
             For i As Integer = 0 To Me.TabPages.Count - 1
                 If Me.GetTabRect(i).Contains(p) Then
@@ -95,9 +94,7 @@ Imports System.Windows.Forms
 
     Protected Overrides Sub OnDrawItem(ByVal e As System.Windows.Forms.DrawItemEventArgs)
         MyBase.OnDrawItem(e)
-        Dim oTextSize As Drawing.SizeF
 
-        oTextSize = e.Graphics.MeasureString(Me.Text, Me.Font, -1, m_oStringFormat)
         'oTabPageRectangle will define the clickable area
         Dim oTabPageRectangle As System.Drawing.Rectangle = Me.GetTabRect(e.Index)
 
@@ -153,7 +150,6 @@ Imports System.Windows.Forms
 
     Private Sub TabPageEnabledChanged(ByVal Sender As Object, ByVal e As EventArgs)
         If TypeOf Sender Is System.Windows.Forms.TabPage Then
-            Dim oTabPage As System.Windows.Forms.TabPage = CType(Sender, System.Windows.Forms.TabPage)
             ' The whole strip is repainted so that a tab greys out or becomes normal again as soon
             ' as its Enabled value changes.
             Me.Refresh()
