@@ -80,14 +80,14 @@ Public Class ZalleviaActiveButton
             ' width+1 by height+1 pixels; a 75x23 button is framed from 0,0 to 74,22, and
             ' without this the right and bottom edges would be cut off.
             Dim rect As New Rectangle(ClientRectangle.X, ClientRectangle.Y, ClientRectangle.Width - 1, ClientRectangle.Height - 1)
-            Dim PenColor As Pen = New Pen(SystemColors.Highlight, 1)
+            Dim oPen As Pen = New Pen(SystemColors.Highlight, 1)
             ' A dotted frame marks a focused button, so hover looks different when the button
             ' has focus.
             If Me.Focused Then
-                PenColor.DashStyle = DashStyle.Dot
+                oPen.DashStyle = DashStyle.Dot
             End If
-            e.Graphics.DrawRectangle(PenColor, rect)
-            PenColor.Dispose()
+            e.Graphics.DrawRectangle(oPen, rect)
+            oPen.Dispose()
         End If
 
     End Sub
