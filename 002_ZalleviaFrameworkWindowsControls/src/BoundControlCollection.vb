@@ -5,7 +5,7 @@
 Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
 
 #Region "Private Members"
-    Private m_oHashTable As Hashtable
+    Private m_oDataFields As Hashtable
     Private m_oExists As Hashtable
     Shared m_oSync As Object = New Object
 #End Region
@@ -13,7 +13,7 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
 #Region "New"
     Public Sub New()
         ' Case-insensitive keys mean "Name" and "NAME" find the same control.
-        m_oHashTable = New Hashtable(New System.Collections.CaseInsensitiveHashCodeProvider, New System.Collections.CaseInsensitiveComparer)
+        m_oDataFields = New Hashtable(New System.Collections.CaseInsensitiveHashCodeProvider, New System.Collections.CaseInsensitiveComparer)
         m_oExists = New Hashtable(New System.Collections.CaseInsensitiveHashCodeProvider, New System.Collections.CaseInsensitiveComparer)
     End Sub
 #End Region
@@ -29,10 +29,10 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
     Default Public ReadOnly Property Item(ByVal DataField As String) As UserControl
         Get
             ' An unknown field returns Nothing rather than throwing.
-            If m_oHashTable.Item(DataField) Is Nothing Then
+            If m_oDataFields.Item(DataField) Is Nothing Then
                 Return Nothing
             Else
-                Return CType(m_oHashTable.Item(DataField), UserControl)
+                Return CType(m_oDataFields.Item(DataField), UserControl)
             End If
         End Get
     End Property
@@ -52,7 +52,7 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
     Friend Sub LoadDataFields()
         'Call this after Deserialization 
         'to load up the data fields
-        m_oHashTable.Clear()
+        m_oDataFields.Clear()
         Dim i As Integer
         For i = 0 To List.Count - 1
             'Check to see if the item implments the IZalleviaBoundControl Interface
@@ -62,8 +62,8 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
             If Not List.Item(i).GetType.GetInterface("IZalleviaDataFieldControlBase") Is Nothing Then
                 If Not CType(List.Item(i), IZalleviaDataFieldControlBase).DataField Is Nothing _
                 AndAlso CType(List.Item(i), IZalleviaDataFieldControlBase).DataField.Length > 0 _
-                AndAlso m_oHashTable.Item(CType(List.Item(i), IZalleviaDataFieldControlBase).DataField) Is Nothing Then
-                    m_oHashTable.Add(CType(List.Item(i), IZalleviaDataFieldControlBase).DataField, List.Item(i))
+                AndAlso m_oDataFields.Item(CType(List.Item(i), IZalleviaDataFieldControlBase).DataField) Is Nothing Then
+                    m_oDataFields.Add(CType(List.Item(i), IZalleviaDataFieldControlBase).DataField, List.Item(i))
                 End If
             End If
         Next
@@ -85,8 +85,8 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
             AndAlso CType(value, IZalleviaDataFieldControlBase).DataField.Length > 0 Then
                 ' When two controls share a DataField, the first one added keeps the lookup; later
                 ' ones are only in the list.
-                If m_oHashTable.Item(CType(value, IZalleviaDataFieldControlBase).DataField) Is Nothing Then
-                    m_oHashTable.Add(CType(value, IZalleviaDataFieldControlBase).DataField, value)
+                If m_oDataFields.Item(CType(value, IZalleviaDataFieldControlBase).DataField) Is Nothing Then
+                    m_oDataFields.Add(CType(value, IZalleviaDataFieldControlBase).DataField, value)
                 End If
             End If
         End If
@@ -106,8 +106,8 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
                 'therefore we add specific handling here to check for that condition.
                 If Not CType(value, IZalleviaDataFieldControlBase).DataField Is Nothing _
                 AndAlso CType(value, IZalleviaDataFieldControlBase).DataField.Length > 0 _
-                AndAlso m_oHashTable.Item(CType(value, IZalleviaDataFieldControlBase).DataField) Is value Then
-                    m_oHashTable.Remove(CType(value, IZalleviaDataFieldControlBase).DataField)
+                AndAlso m_oDataFields.Item(CType(value, IZalleviaDataFieldControlBase).DataField) Is value Then
+                    m_oDataFields.Remove(CType(value, IZalleviaDataFieldControlBase).DataField)
                 End If
             End If
             MyBase.List.Remove(value)
@@ -117,7 +117,7 @@ Public Class BoundControlCollection : Inherits System.Collections.CollectionBase
 
     Friend Sub Clear()
         SyncLock m_oSync
-            m_oHashTable.Clear()
+            m_oDataFields.Clear()
             m_oExists.Clear()
             MyBase.Clear()
         End SyncLock
