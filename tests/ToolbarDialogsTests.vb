@@ -165,7 +165,7 @@ Public Class ToolbarDialogsTests
                         Assert.Contains("Created By:  " & vbTab & "tester", view.rtNote.Text)
                         ' A removed note is no longer found by its tree node.
                         Dim thread As Node = view.TreeRoot.Children(0)
-                        Dim removed As TreeNode = thread.Children(0).c
+                        Dim removed As TreeNode = thread.Children(0).TreeNode
                         thread.Children.Remove(thread.Children(0).ID)
                         Assert.Null(NodeCollection.HashNode(removed.GetHashCode))
                         CType(f, frmNotes).btnClose.PerformClick()

@@ -31,9 +31,9 @@ Friend NotInheritable Class NodeCollection
     ''' </summary>
     Friend Sub Remove(ByVal ID As Long)
         Try
-            Key(ID).c.Nodes.Clear()
+            Key(ID).TreeNode.Nodes.Clear()
             MyBase.List.Remove(m_Nodes(CStr(ID)))
-            m_HashCode.Remove(CStr(Key(ID).c.GetHashCode))
+            m_HashCode.Remove(CStr(Key(ID).TreeNode.GetHashCode))
             m_Nodes.Remove(CStr(ID))
         Catch ex As Exception
 
@@ -46,7 +46,7 @@ Friend NotInheritable Class NodeCollection
     Friend Sub Add(ByVal Node As Node)
         Try
             m_Nodes.Add(CStr(Node.ID), Node)
-            m_HashCode.Add(CStr(Node.c.GetHashCode), Node)
+            m_HashCode.Add(CStr(Node.TreeNode.GetHashCode), Node)
             List.Add(Node)
         Catch ex As Exception
 
@@ -112,7 +112,7 @@ Friend NotInheritable Class Node
             Return m_ID
         End Get
     End Property
-    Friend ReadOnly Property c() As TreeNode
+    Friend ReadOnly Property TreeNode() As TreeNode
         Get
             Return m_Node
         End Get
@@ -146,7 +146,7 @@ Friend NotInheritable Class Node
         Me.Parent = parent
         m_Node = New TreeNode(text, 0, 0)
         m_Text = text
-        Me.Parent.c.Nodes.Add(m_Node)
+        Me.Parent.TreeNode.Nodes.Add(m_Node)
     End Sub
 
     ''' <summary>

@@ -95,8 +95,8 @@ Partial Public Class NoteView
         End If
 
         ' Scrolls and expands to the node before it is selected.
-        NodeCollection.Key(ID).c.EnsureVisible()
-        Me.tvNotes.SelectedNode = NodeCollection.Key(ID).c
+        NodeCollection.Key(ID).TreeNode.EnsureVisible()
+        Me.tvNotes.SelectedNode = NodeCollection.Key(ID).TreeNode
         ' Loads the details directly, whether or not setting SelectedNode raised AfterSelect.
         ShowNote(ID)
     End Sub
